@@ -1,0 +1,116 @@
+Imports System.IO
+Imports System.Xml
+Imports System.Reflection
+Imports System.Xml.Serialization
+
+
+Public Class ASMPluginSetting
+    ''' <summary>
+    ''' Shared by the whole process and rewritten before every save or load, so the last caller's
+    ''' plugin decides the path.
+    ''' </summary>
+    Public Shared _PluginSettingFilePath = String.Empty
+    Public Shared _PresetSettingFilePath = String.Empty
+
+    ''' <summary>
+    ''' Builds both paths from the running WPF application's assembly folder, so Application.Current
+    ''' must exist. The two named sub-plugins strip their own folder so they share the host's
+    ''' PluginData. For example, X:\Host\SubPlugins\EventMonitorPlugin gives
+    ''' X:\Host\PluginData\PluginSetting.xml.
+    ''' </summary>
+    Private Shared Sub PluginSettingFilePath()
+
+        Dim dllPath = String.Format("{0}", System.IO.Path.GetDirectoryName(System.Windows.Application.Current.GetType().Assembly.Location))
+
+        ' The name must match exactly. Any other plugin uses its own folder as it is.
+        If (Plugin.PluginName = "EventMonitorPlugin") Then
+            _PluginSettingFilePath = String.Format("{0}{1}", dllPath.Replace(String.Format("{0}", "\SubPlugins\EventMonitorPlugin"), String.Empty), "\PluginData\PluginSetting.xml")
+            _PresetSettingFilePath = String.Format("{0}{1}", dllPath.Replace(String.Format("{0}", "\SubPlugins\EventMonitorPlugin"), String.Empty), "\PluginData\PresetSetting.xml")
+        ElseIf (Plugin.PluginName = "RecordingSearchPlugin") Then
+            _PluginSettingFilePath = String.Format("{0}{1}", dllPath.Replace(String.Format("{0}", "\SubPlugins\RecordingSearchPlugin"), String.Empty), "\PluginData\PluginSetting.xml")
+            _PresetSettingFilePath = String.Format("{0}{1}", dllPath.Replace(String.Format("{0}", "\SubPlugins\RecordingSearchPlugin"), String.Empty), "\PluginData\PresetSetting.xml")
+        Else
+            _PluginSettingFilePath = String.Format("{0}{1}", dllPath, "\PluginData\PluginSetting.xml")
+            _PresetSettingFilePath = String.Format("{0}{1}", dllPath, "\PluginData\PresetSetting.xml")
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Serializes on a thread-pool task. Any failure, such as a missing PluginData folder or denied
+    ''' access, is logged and returns False instead of throwing. File.Create overwrites, so the list
+    ''' replaces all earlier settings.
+    ''' </summary>
+    Public Shared Async Function SaveSettingsAsync(settings As List(Of SettingInfo), Optional presetSetting As Boolean = False) As Task(Of Boolean)
+
+        'Add backward compatability
+        ASMPluginSetting.PluginSettingFilePath()
+        ' Paths are resolved on the calling thread before the task starts.
+        Return Await Task.Factory.StartNew(Function()
+
+                                               Dim result = False
+                                               Try
+                                                   Dim xmlFormatter As New List(Of SettingInfo)
+                                                   ' The serializer is built for List(Of SettingInfo),
+                                                   ' so the file's root matches what GetSettingsAsync
+                                                   ' reads back.
+                                                   Dim dataFormatter = New XmlSerializer(xmlFormatter.[GetType]())
+
+                                                   Using settingWriter = New StringWriter()
+                                                       If (presetSetting = True) Then
+                                                           Dim settingFileStream = File.Create(String.Format("{0}", _PresetSettingFilePath))
+                                                           dataFormatter.Serialize(settingFileStream, settings)
+                                                           settingFileStream.Close()
+                                                       Else
+                                                           Dim settingFileStream = File.Create(String.Format("{0}", _PluginSettingFilePath))
+                                                           dataFormatter.Serialize(settingFileStream, settings)
+                                                           settingFileStream.Close()
+                                                       End If
+                                                   End Using
+
+                                                   result = True
+
+                                               Catch ex As Exception
+                                                   Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+                                               End Try
+
+                                               Return result
+                                           End Function)
+    End Function
+
+    ''' <summary>
+    ''' Returns an empty list, never Nothing, when the file is missing or unreadable, so a missing
+    ''' file looks the same as having no settings.
+    ''' </summary>
+    Public Shared Async Function GetSettingsAsync(Optional presetSetting As Boolean = False) As Task(Of List(Of SettingInfo))
+        'Add backward compatability
+        ASMPluginSetting.PluginSettingFilePath()
+        Return Await Task.Factory.StartNew(Function()
+                                               Dim result = New List(Of SettingInfo)()
+                                               Try
+                                                   Dim settingsDeserialized As New List(Of SettingInfo)
+                                                   Dim dataDeserialized = New XmlSerializer(settingsDeserialized.[GetType]())
+
+                                                   ' The flag selects PresetSetting.xml over
+                                                   ' PluginSetting.xml, so saving and loading must pass
+                                                   ' the same value.
+                                                   If (presetSetting = True) Then
+                                                       Using settingsReader = New StreamReader(String.Format("{0}", _PresetSettingFilePath))
+                                                           result = CType(dataDeserialized.Deserialize(settingsReader), List(Of SettingInfo))
+                                                       End Using
+                                                   Else
+                                                       Using settingsReader = New StreamReader(String.Format("{0}", _PluginSettingFilePath))
+                                                           result = CType(dataDeserialized.Deserialize(settingsReader), List(Of SettingInfo))
+                                                       End Using
+                                                   End If
+
+                                               Catch ex As Exception
+                                                   Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+                                               End Try
+
+                                               Return result
+                                           End Function)
+    End Function
+
+
+End Class

@@ -1,0 +1,7 @@
+''' <summary>
+''' Declares no members of its own beyond those inherited from BaseResponse.
+''' </summary>
+Public Class AlarmActionResponse
+    Inherits BaseResponse
+
+End Class

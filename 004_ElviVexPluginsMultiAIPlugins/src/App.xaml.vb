@@ -1,0 +1,7 @@
+Imports System.Windows
+Imports ElviVex.Media.Log
+
+Partial Public Class App
+
+
+End Class

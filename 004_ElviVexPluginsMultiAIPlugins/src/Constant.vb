@@ -1,0 +1,2 @@
+Imports ElviVex.Plugins.MultiAIPlugins.BusinessControls
+Imports System.Resources

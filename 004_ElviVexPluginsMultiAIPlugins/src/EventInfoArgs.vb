@@ -1,0 +1,31 @@
+''' <summary>
+''' Each constructor sets only one property; the other keeps its default, so listeners read
+''' EventInfo for EventNotification and ErrorInfo for ErrorNotification.
+''' </summary>
+Public Class EventInfoArgs
+    Inherits EventArgs
+    Private _EventInfo As AlarmEvent
+    Private _ErrorInfo As AlarmError
+    Public Property EventInfo() As AlarmEvent
+        Get
+            Return _EventInfo
+        End Get
+        Set(ByVal value As AlarmEvent)
+            _EventInfo = value
+        End Set
+    End Property
+    Public Property ErrorInfo() As AlarmError
+        Get
+            Return _ErrorInfo
+        End Get
+        Set(ByVal value As AlarmError)
+            _ErrorInfo = value
+        End Set
+    End Property
+    Public Sub New(ByVal [event] As AlarmEvent)
+        EventInfo = [event]
+    End Sub
+    Public Sub New(ByVal [event] As AlarmError)
+        ErrorInfo = [event]
+    End Sub
+End Class

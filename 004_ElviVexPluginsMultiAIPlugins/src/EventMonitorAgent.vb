@@ -1,0 +1,22 @@
+Public Class EventMonitorAgent
+    ''' <summary>
+    ''' Created once on first use; the private constructor keeps this the only instance every caller
+    ''' shares.
+    ''' </summary>
+    Private Shared ReadOnly _Instance As New EventMonitorAgent
+    Public Shared Function GetInstance() As EventMonitorAgent
+        Return _Instance
+    End Function
+    Public Event EventNotification As EventHandler(Of EventInfoArgs)
+    Public Event ErrorNotification As EventHandler(Of EventInfoArgs)
+    Private Sub New()
+    End Sub
+    Public Sub NotifyEvent(ByVal [event] As AlarmEvent)
+        ' Does nothing without subscribers; handlers run synchronously on the caller's thread, so
+        ' a handler's exception reaches this caller.
+        RaiseEvent EventNotification(Me, New EventInfoArgs([event]))
+    End Sub
+    Public Sub NotifyError(ByVal [event] As AlarmError)
+        RaiseEvent ErrorNotification(Me, New EventInfoArgs([event]))
+    End Sub
+End Class

@@ -1,0 +1,41 @@
+Public Class GenetecServer
+    Public Property ServerID As Guid
+    Public Property Name As String
+
+    ''' <summary>
+    ''' Recomputed from PublicEndPoint on every read. Nothing when PublicEndPoint is null, empty
+    ''' or has no colon.
+    ''' </summary>
+    Public ReadOnly Property IPAddress As String
+        Get
+            If Not String.IsNullOrEmpty(PublicEndPoint) AndAlso PublicEndPoint.Contains(":") Then
+                'tcp://192.168.100.153:5500
+                Dim publicEdps As String() = Split(PublicEndPoint, ":")
+                ' Split cuts at every colon, so this is the text before the first colon.
+                Return publicEdps(0)
+            End If
+
+            Return Nothing
+        End Get
+    End Property
+    Public ReadOnly Property CommandPort As String
+        Get
+            If Not String.IsNullOrEmpty(PublicEndPoint) AndAlso PublicEndPoint.Contains(":") Then
+                'tcp://192.168.100.153:5500
+                Dim publicEdps As String() = Split(PublicEndPoint, ":")
+                ' This is the text between the first and second colon, or up to the end if
+                ' there is only one colon.
+                Return publicEdps(1)
+            End If
+
+            Return Nothing
+        End Get
+    End Property
+    Public Property DataPort As String
+    Public Property IsMainServer As Boolean
+    Public Property Version As String
+    Public Property Status As String
+    Public Property PrivateEndPoint As String
+    Public Property PublicEndPoint As String
+    Public Property IsOnline As Boolean
+End Class
