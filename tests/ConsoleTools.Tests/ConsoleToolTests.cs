@@ -32,7 +32,8 @@ namespace ConsoleTools.Tests
             foreach (var (key, value) in env) info.EnvironmentVariables[key] = value;
             using (var process = Process.Start(info))
             {
-                process.StandardInput.WriteLine();
+                try { process.StandardInput.WriteLine(); process.StandardInput.Close(); }
+                catch (IOException) { } // a tool that ends without waiting for a key has closed its input
                 var output = process.StandardOutput.ReadToEnd();
                 process.WaitForExit();
                 return output;
