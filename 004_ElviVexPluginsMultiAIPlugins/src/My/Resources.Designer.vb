@@ -116,7 +116,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Admin Setup.
+        '''  Looks up a localized string similar to Administrator Setup.
         '''</summary>
         Public ReadOnly Property [AdminSetupTitle]() As String
             Get
@@ -134,7 +134,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to AI Scene Change Detection Area Name.
+        '''  Looks up a localized string similar to Area Name.
         '''</summary>
         Public ReadOnly Property [AISceneChangeDetectionAreaNameTitle]() As String
             Get
@@ -143,7 +143,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to AI Scene Change Detection Area Ratio.
+        '''  Looks up a localized string similar to Area Ratio.
         '''</summary>
         Public ReadOnly Property [AISceneChangeDetectionAreaRatioTitle]() As String
             Get
@@ -152,7 +152,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to AI Scene Change Detection Area.
+        '''  Looks up a localized string similar to Scene Change Detection Area.
         '''</summary>
         Public ReadOnly Property [AISceneChangeDetectionAreaTitle]() As String
             Get
@@ -270,7 +270,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Alarm Result.
+        '''  Looks up a localized string similar to alarms.
         '''</summary>
         Public ReadOnly Property [AlarmResultText]() As String
             Get
@@ -325,7 +325,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Arbitrary.
+        '''  Looks up a localized string similar to Any.
         '''</summary>
         Public ReadOnly Property [Arbitrary]() As String
             Get
@@ -882,7 +882,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Clear Menu.
+        '''  Looks up a localized string similar to Clear.
         '''</summary>
         Public ReadOnly Property [ClearMenuText]() As String
             Get
@@ -1316,7 +1316,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Alarm Camera.
+        '''  Looks up a localized string similar to Camera.
         '''</summary>
         Public ReadOnly Property [DisplayTextAlarmCamera]() As String
             Get
@@ -1343,7 +1343,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Alarm Detected.
+        '''  Looks up a localized string similar to Detected.
         '''</summary>
         Public ReadOnly Property [DisplayTextAlarmDetected]() As String
             Get
@@ -1352,7 +1352,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Alarm Detected Image.
+        '''  Looks up a localized string similar to Detected Image.
         '''</summary>
         Public ReadOnly Property [DisplayTextAlarmDetectedImage]() As String
             Get
@@ -1361,7 +1361,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Alarm Event.
+        '''  Looks up a localized string similar to Event.
         '''</summary>
         Public ReadOnly Property [DisplayTextAlarmEvent]() As String
             Get
@@ -1370,7 +1370,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Alarm Registered.
+        '''  Looks up a localized string similar to Registered.
         '''</summary>
         Public ReadOnly Property [DisplayTextAlarmRegistered]() As String
             Get
@@ -1622,7 +1622,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Direction Bottom Middle.
+        '''  Looks up a localized string similar to Bottom Center.
         '''</summary>
         Public ReadOnly Property [DisplayTextDirectionBottomMiddle]() As String
             Get
@@ -1631,7 +1631,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Direction Lower Left Corner.
+        '''  Looks up a localized string similar to Lower Left Corner.
         '''</summary>
         Public ReadOnly Property [DisplayTextDirectionLowerLeftCorner]() As String
             Get
@@ -1640,7 +1640,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Direction Lower Right Corner.
+        '''  Looks up a localized string similar to Lower Right Corner.
         '''</summary>
         Public ReadOnly Property [DisplayTextDirectionLowerRightCorner]() As String
             Get
@@ -1649,7 +1649,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Direction Middle Left.
+        '''  Looks up a localized string similar to Middle Left.
         '''</summary>
         Public ReadOnly Property [DisplayTextDirectionMiddleLeft]() As String
             Get
@@ -1658,7 +1658,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Direction Middle Right.
+        '''  Looks up a localized string similar to Middle Right.
         '''</summary>
         Public ReadOnly Property [DisplayTextDirectionMiddleRight]() As String
             Get
@@ -1667,7 +1667,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Direction Top Middle.
+        '''  Looks up a localized string similar to Top Center.
         '''</summary>
         Public ReadOnly Property [DisplayTextDirectionTopMiddle]() As String
             Get
@@ -1676,7 +1676,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Direction Upper Left Corner.
+        '''  Looks up a localized string similar to Upper Left Corner.
         '''</summary>
         Public ReadOnly Property [DisplayTextDirectionUpperLeftCorner]() As String
             Get
@@ -1685,7 +1685,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Direction Upper Right Corner.
+        '''  Looks up a localized string similar to Upper Right Corner.
         '''</summary>
         Public ReadOnly Property [DisplayTextDirectionUpperRightCorner]() As String
             Get
@@ -1865,7 +1865,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Hairs Color.
+        '''  Looks up a localized string similar to Hair Color.
         '''</summary>
         Public ReadOnly Property [DisplayTextHairsColor]() As String
             Get
@@ -1874,7 +1874,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Hairs Style.
+        '''  Looks up a localized string similar to Hair Style.
         '''</summary>
         Public ReadOnly Property [DisplayTextHairsStyle]() As String
             Get
@@ -2531,7 +2531,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Show Video Player Menu.
+        '''  Looks up a localized string similar to Show Video Player.
         '''</summary>
         Public ReadOnly Property [DisplayTextShowVideoPlayerMenu]() As String
             Get
@@ -3153,7 +3153,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to File Path Location.
+        '''  Looks up a localized string similar to File path.
         '''</summary>
         Public ReadOnly Property [FilePathLocation]() As String
             Get
@@ -3228,7 +3228,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Golden.
+        '''  Looks up a localized string similar to Gold.
         '''</summary>
         Public ReadOnly Property [Golden]() As String
             Get
@@ -3388,7 +3388,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to In Total.
+        '''  Looks up a localized string similar to in total.
         '''</summary>
         Public ReadOnly Property [InTotal]() As String
             Get
@@ -3642,7 +3642,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to LPR Country.
+        '''  Looks up a localized string similar to Country.
         '''</summary>
         Public ReadOnly Property [LPRCountryTitle]() As String
             Get
@@ -3705,7 +3705,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to LPR State.
+        '''  Looks up a localized string similar to State.
         '''</summary>
         Public ReadOnly Property [LPRStateTitle]() As String
             Get
@@ -3714,7 +3714,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to LPR Stopped.
+        '''  Looks up a localized string similar to Stopped.
         '''</summary>
         Public ReadOnly Property [LPRStopped]() As String
             Get
@@ -3750,7 +3750,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to LPR Vehicle Brand.
+        '''  Looks up a localized string similar to Vehicle Brand.
         '''</summary>
         Public ReadOnly Property [LPRVehicleBrandTitle]() As String
             Get
@@ -3759,7 +3759,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to LPR Vehicle Color.
+        '''  Looks up a localized string similar to Vehicle Color.
         '''</summary>
         Public ReadOnly Property [LPRVehicleColorTitle]() As String
             Get
@@ -3768,7 +3768,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to LPR Vehicle Model.
+        '''  Looks up a localized string similar to Vehicle Model.
         '''</summary>
         Public ReadOnly Property [LPRVehicleModelTitle]() As String
             Get
@@ -3777,7 +3777,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to LPR Vehicle Speed.
+        '''  Looks up a localized string similar to Vehicle Speed.
         '''</summary>
         Public ReadOnly Property [LPRVehicleSpeedTitle]() As String
             Get
@@ -3786,7 +3786,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to LPR Watchlist Add New.
+        '''  Looks up a localized string similar to Add New LPR Watchlist.
         '''</summary>
         Public ReadOnly Property [LPRWatchlistAddNew]() As String
             Get
@@ -4663,7 +4663,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Plugin Status.
+        '''  Looks up a localized string similar to Plug-in Status.
         '''</summary>
         Public ReadOnly Property [PluginStatus]() As String
             Get
@@ -5007,7 +5007,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Results.
+        '''  Looks up a localized string similar to results.
         '''</summary>
         Public ReadOnly Property [Results]() As String
             Get
@@ -5476,7 +5476,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to The destination already holds 1000 faces..
+        '''  Looks up a localized string similar to Over 1000 faces.
         '''</summary>
         Public ReadOnly Property [SyncFacewatchlist_ErrorOver1000]() As String
             Get
@@ -5661,7 +5661,7 @@ Namespace My.Resources
         End Property
 
         '''<summary>
-        '''  Looks up a localized string similar to Cloth Colors.
+        '''  Looks up a localized string similar to Colors.
         '''</summary>
         Public ReadOnly Property [txtClothColors]() As String
             Get
