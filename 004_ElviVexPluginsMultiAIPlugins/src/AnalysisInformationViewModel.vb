@@ -67,12 +67,12 @@ Public Class AnalysisInformationViewModel
         End Set
     End Property
 
-    Private _PluginScreenType As ElviVex.Plugins.Common.Constants.PluginWorkspaceType
-    Public Property PluginScreenType() As ElviVex.Plugins.Common.Constants.PluginWorkspaceType
+    Private _PluginScreenType As Constants.PluginWorkspaceType
+    Public Property PluginScreenType() As Constants.PluginWorkspaceType
         Get
             Return _PluginScreenType
         End Get
-        Set(value As ElviVex.Plugins.Common.Constants.PluginWorkspaceType)
+        Set(value As Constants.PluginWorkspaceType)
             _PluginScreenType = value
             OnPropertyChanged("PluginScreenType")
         End Set

@@ -27,7 +27,7 @@ Partial Public Class EventMonitorViewModel
             Dim listResult As New List(Of String)
             If CameraServerItem IsNot Nothing AndAlso CameraServerItem.Servers IsNot Nothing AndAlso CameraServerItem.Servers.Count > 0 _
                 AndAlso CameraServerItem.CameraInfoList IsNot Nothing AndAlso CameraServerItem.CameraInfoList.Count > 0 Then
-                For Each serviceItem As Common.ServerViewModel In CameraServerItem.Servers
+                For Each serviceItem As ServerViewModel In CameraServerItem.Servers
                     'Find camera selected of Preset in server item
                     Dim camerasOfServer = cameras.Where(Function(c) c.ServerID = serviceItem.ServerId).ToList()
                     If camerasOfServer IsNot Nothing Then

@@ -141,7 +141,7 @@ Partial Public Class EventMonitorViewModel
                         ' The message text takes _NumberMaxResultConfig as its format argument.
                         Utilities.ShowMessageBox(New MessageBoxUI(String.Format(My.Resources.Resources.MaximumSearchResult, _NumberMaxResultConfig),
                                  String.Empty,
-                                 ElviVex.Plugins.Common.Constants.MessageLayoutType.OKLayout, Nothing, False), False, True, 1.0)
+                                 Constants.MessageLayoutType.OKLayout, Nothing, False), False, True, 1.0)
                     End Sub)
                 Return True
             End If

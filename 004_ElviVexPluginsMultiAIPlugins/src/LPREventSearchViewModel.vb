@@ -2,7 +2,7 @@ Imports System.Collections.ObjectModel
 Imports System.ComponentModel
 Imports System.Windows
 Imports System.Windows.Media
-Imports ElviVex.Plugins.FaceMatching.Common.Constants
+Imports ElviVex.Plugins.MultiAIPlugins.Constants
 Imports Elvivex.LIB
 Imports ElviVex.PluginSDK
 Imports ElviVex.Plugins.FaceMatching.Common

@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Runtime.InteropServices
 Imports System.Windows
 Imports System.Windows.Threading
-Imports ElviVex.Plugins.FaceMatching.Common.Constants
+Imports ElviVex.Plugins.MultiAIPlugins.Constants
 Imports ElviVex.Plugins.FaceMatching.Common.Utilities
 
 ''' <summary>

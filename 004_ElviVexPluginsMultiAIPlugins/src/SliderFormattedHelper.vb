@@ -15,7 +15,7 @@ Public Class SliderFormattedHelper
     Public Sub New()
         ' RecordingPanel is the default; setting SliderTooltipFormat to CameraPanel switches the
         ' mode.
-        FormatType = FaceMatching.Common.Constants.SliderFormatMode.RecordingPanel
+        FormatType = Constants.SliderFormatMode.RecordingPanel
     End Sub
 
     Private Property AutoTooltip As ToolTip
@@ -51,7 +51,7 @@ Public Class SliderFormattedHelper
             ' Only CameraPanel changes the mode; any other value leaves FormatType as it was.
             ' Assigning Nothing throws here.
             If (_SliderTooltipFormat.Equals(CameraPanel)) Then
-                FormatType = FaceMatching.Common.Constants.SliderFormatMode.CameraPanel
+                FormatType = Constants.SliderFormatMode.CameraPanel
             End If
         End Set
         Get
@@ -61,16 +61,16 @@ Public Class SliderFormattedHelper
 
     Private _SliderTooltipFormat As String
 
-    Public Property FormatType As FaceMatching.Common.Constants.SliderFormatMode
+    Public Property FormatType As Constants.SliderFormatMode
         Get
             Return _FormatType
         End Get
-        Set(ByVal value As FaceMatching.Common.Constants.SliderFormatMode)
+        Set(ByVal value As Constants.SliderFormatMode)
             _FormatType = value
         End Set
     End Property
 
-    Private _FormatType As FaceMatching.Common.Constants.SliderFormatMode
+    Private _FormatType As Constants.SliderFormatMode
 
     Protected Overloads Overrides Sub OnThumbDragStarted(ByVal e As DragStartedEventArgs)
         ' The base call runs first so the tooltip already holds the new value before it is
@@ -86,7 +86,7 @@ Public Class SliderFormattedHelper
 
     Private Sub FormatAutoTooltipContent()
         Select Case FormatType
-            Case FaceMatching.Common.Constants.SliderFormatMode.CameraPanel
+            Case Constants.SliderFormatMode.CameraPanel
                 If Not AutoTooltip Is Nothing Then
                     ' Content is matched against the text 0, 1 or 2; any other value leaves the
                     ' tooltip unchanged.
@@ -105,7 +105,7 @@ Public Class SliderFormattedHelper
                     End Select
                 End If
                 Exit Select
-            Case FaceMatching.Common.Constants.SliderFormatMode.RecordingPanel
+            Case Constants.SliderFormatMode.RecordingPanel
                 If Not String.IsNullOrEmpty(AutoTooltipFormat) AndAlso Not AutoTooltip Is Nothing Then
                     ' Shows the value minus 2, so content 5 is shown as 3. Content that is not
                     ' numeric makes CInt throw.

@@ -7,7 +7,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Input
 
 Imports ElviVex.Plugins.Common.Utility.ResourceUtility
-Imports ElviVex.Plugins.FaceMatching.Common.Constants
+Imports ElviVex.Plugins.MultiAIPlugins.Constants
 Imports ElviVex.Plugins.MultiAIPlugins.Controls.SysnFaceWatchlist
 Imports ElviVex.Plugins.MultiAIPlugins.Controls.UIComponents
 Imports ElviVex.Plugins.MultiAIPlugins.Packages
