@@ -79,7 +79,7 @@ Public Class ResponseWrapper
             ' Without status details there is nothing to retry on, so the result is returned as it
             ' is, even if it is Nothing.
             If Result IsNot Nothing AndAlso Result.StatusBody IsNot Nothing AndAlso Result.StatusBody.Details IsNot Nothing Then
-                For Each item As VI_Library.APIModel.ItemDetails In Result.StatusBody.Details
+                For Each item As ItemDetails In Result.StatusBody.Details
                     Select Case item.Code
                         Case "00002"
                             isRetry = True
@@ -219,7 +219,7 @@ Public Class ResponseWrapper
             Result = RequestAPI.GetInstance().GetMatchingFaceList(request, client)
             Dim isRetry As Boolean = False
             If Result IsNot Nothing AndAlso Result.StatusBody IsNot Nothing AndAlso Result.StatusBody.Details IsNot Nothing Then
-                For Each item As VI_Library.APIModel.ItemDetails In Result.StatusBody.Details
+                For Each item As ItemDetails In Result.StatusBody.Details
                     Select Case item.Code
                         Case "00002"
                             isRetry = True
