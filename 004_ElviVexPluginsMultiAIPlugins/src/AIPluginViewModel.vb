@@ -466,14 +466,15 @@ Public Class AIPluginViewModel
     ''' Returns Nothing when the ID is empty, not in CameraInfoList, or has no matching ASM300
     ''' camera.
     ''' </summary>
-    Public Function ConvertToCameraInfo(cameraId As String) As AICameraInfo
+    Public Function ConvertToCameraInfo(cameraId As String, Optional isAICameraId As Boolean = True) As AICameraInfo
         If Not String.IsNullOrEmpty(cameraId) Then
-            Dim cameraItem = CameraServerItem.CameraInfoList.FirstOrDefault(Function(a) a.CameraId.Equals(cameraId))
+            ' The VI playback tab passes the host's camera ID (isAICameraId False), as ConvertToCameraId gives it.
+            Dim cameraItem = CameraServerItem.CameraInfoList.FirstOrDefault(Function(a) If(isAICameraId, a.CameraId.Equals(cameraId), CStr(ConvertToCameraId(a.CameraId)) = cameraId))
             If cameraItem IsNot Nothing Then
                 Dim cameraInfo = GetCameraInfo(cameraItem.Camera.ChannelID, cameraItem.NXRIpAddr)
                 If Not cameraInfo Is Nothing Then
                     Return New AICameraInfo() With {
-                                .CameraID = cameraId,
+                                .CameraID = cameraItem.CameraId,
                                 .CameraIP = cameraInfo.IPAddress.ToString(),
                                 .CameraModel = cameraInfo.DispCatalogName,
                                 .CameraBrand = cameraInfo.DispCatalogName,

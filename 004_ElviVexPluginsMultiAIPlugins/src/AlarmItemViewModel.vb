@@ -354,6 +354,12 @@ Public Class AlarmItemViewModel
         End Set
     End Property
 
+    ''' <summary>
+    ''' Set by the VI access-control, LPR and VCA items: a detection image was decoded; no registered image.
+    ''' </summary>
+    Public Property HasDetectedImage As Boolean
+    Public Property IsRegisteredImageEmpty As Boolean
+
     Private _AlarmCategory As String
     Public Property AlarmCategory As String
         Get

@@ -57,6 +57,10 @@ Public Class BaseViewModel
     Public Shared Function ToBase64String(bmp As BitmapImage, imageFormat As ImageFormat) As String
         Return Convert.ToBase64String(Encode(bmp, imageFormat))
     End Function
+    Public Shared Function ConvertByteDataToBase64String(ByVal data As Byte()) As String
+        Return Convert.ToBase64String(data)
+    End Function
+
     ''' <summary>
     ''' Converts image data in Base 64 to an image.
     ''' </summary>

@@ -351,5 +351,10 @@ Public Class Constants
         Color
     End Enum
 
+    Public Enum AccessControlEventType
+        AccessAlarm
+        AccessEntry
+    End Enum
+
 #End Region
 End Class

@@ -323,6 +323,11 @@ Public Class AlarmItemResult
     ''' <returns></returns>
     <JsonProperty(PropertyName:="comment")>
     Public Property Comment As String
+    ''' <summary>
+    ''' Door or device and detail of a VI access-control event (AccessControlEventViewModel).
+    ''' </summary>
+    Public Property AccessControlDoor As String
+    Public Property AccessControlDetail As String
 End Class
 ''' <summary>
 ''' Audio Detect

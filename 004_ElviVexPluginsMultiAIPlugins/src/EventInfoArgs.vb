@@ -1,6 +1,7 @@
 ''' <summary>
-''' Each constructor sets only one property; the other keeps its default, so listeners read
-''' EventInfo for EventNotification and ErrorInfo for ErrorNotification.
+''' Each constructor sets only one property; the others keep their default, so listeners read
+''' EventInfo for EventNotification, ErrorInfo for ErrorNotification and ServerEventInfo for
+''' ServerEventNotification.
 ''' </summary>
 Public Class EventInfoArgs
     Inherits EventArgs
@@ -27,5 +28,9 @@ Public Class EventInfoArgs
     End Sub
     Public Sub New(ByVal [event] As AlarmError)
         ErrorInfo = [event]
+    End Sub
+    Public Property ServerEventInfo As Object
+    Public Sub New(ByVal serverEvent As Object)
+        ServerEventInfo = serverEvent
     End Sub
 End Class

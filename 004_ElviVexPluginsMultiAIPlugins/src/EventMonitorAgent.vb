@@ -19,4 +19,18 @@ Public Class EventMonitorAgent
     Public Sub NotifyError(ByVal [event] As AlarmError)
         RaiseEvent ErrorNotification(Me, New EventInfoArgs([event]))
     End Sub
+    ''' <summary>
+    ''' VI server events other than alarms (access control, LPR, VCA); listeners read
+    ''' EventInfoArgs.ServerEventInfo.
+    ''' </summary>
+    Public Event ServerEventNotification As EventHandler(Of EventInfoArgs)
+    Public Sub NotifyAccessControlEvent(ByVal [event] As AccessControlEvent)
+        RaiseEvent ServerEventNotification(Me, New EventInfoArgs([event]))
+    End Sub
+    Public Sub NotifyLPREvent(ByVal [event] As Elvivex.LIB.LPREvent)
+        RaiseEvent ServerEventNotification(Me, New EventInfoArgs([event]))
+    End Sub
+    Public Sub NotifyVCAEvent(ByVal [event] As VCAEvent)
+        RaiseEvent ServerEventNotification(Me, New EventInfoArgs([event]))
+    End Sub
 End Class

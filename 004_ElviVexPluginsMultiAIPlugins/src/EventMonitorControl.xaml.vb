@@ -55,6 +55,31 @@ Public Class EventMonitorControl
         End If
     End Sub
 
+    ''' <summary>
+    ''' VI workspace (PluginEventMonitorWorkspace): alarms come from the host, not the alarm port.
+    ''' </summary>
+    Public Sub New(currentLoginUser As String)
+        Me.New(False)
+    End Sub
+
+    ''' <summary>
+    ''' A face watchlist changed in the VI recording workspace: reload the registered faces.
+    ''' </summary>
+    Public Sub FaceWatchlistDataChanged(matchingListId As String, serverName As String)
+        _ViewModel?.GetAllFaceRegisteredItem()
+    End Sub
+
+    ''' <summary>
+    ''' VI playback tab: plays the first camera's recorder from startTime in the container.
+    ''' </summary>
+    Public Sub EventMonitor_GetVIPlaybackVideoPlayer(cameras As List(Of Integer), container As Panel, startTime As DateTime, endTime As DateTime, ByRef videoController As ElviVex.PluginSDK.IRecordedVideoController, ByRef videoStatus As ElviVex.PluginSDK.IRecordedVideoStatus, graphicsObjectID As Integer, isNewTab As Boolean)
+        container.Children.Add(VIPlayBackWindow.CreateRecorderPlayer(_ViewModel.ConvertToCameraInfo(CStr(cameras(0)), False), startTime))
+    End Sub
+
+    Public Sub EventMonitor_ReleaseVIPlaybackVideoPlayer(container As Panel, videoController As ElviVex.PluginSDK.IRecordedVideoController, videoStatus As ElviVex.PluginSDK.IRecordedVideoStatus)
+        VIPlayBackWindow.ReleaseRecorderPlayer(container)
+    End Sub
+
 #End Region
 
 #Region "Initialize Screen"

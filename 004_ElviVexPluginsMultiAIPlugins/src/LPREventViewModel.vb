@@ -48,8 +48,8 @@ Public Class LPREventViewModel
             End If
 
             If imageData IsNot Nothing Then
-                .Base64Detection = ConvertByteDataToBase64String(imageData)
-                .BitmapDetection = Base64ToImage(.Base64Detection)
+                .Base64Detection = BaseViewModel.ConvertByteDataToBase64String(imageData)
+                .BitmapDetection = BaseViewModel.Base64ToImage(.Base64Detection)
 
                 ' HasDetectedImage is set only when decoding gave a bitmap. Otherwise the
                 ' placeholder below replaces it and Base64Detection is cleared.
@@ -59,7 +59,7 @@ Public Class LPREventViewModel
             End If
 
             If Not .HasDetectedImage Then
-                .BitmapDetection = BitmapToImageSource(My.Resources.noimage_light_60x60_transparent)
+                .BitmapDetection = BaseViewModel.BitmapToImageSource(My.Resources.noimage_light_60x60_transparent)
                 .Base64Detection = String.Empty
             End If
 
@@ -68,8 +68,8 @@ Public Class LPREventViewModel
             ' The owner image is read only for known plates. IsRegisteredImage becomes True even
             ' if decoding returns Nothing.
             If newEvent.IsKnownPlate AndAlso newEvent.OwnerImage IsNot Nothing Then
-                .Base64Registered = ConvertByteDataToBase64String(newEvent.OwnerImage)
-                .BitmapRegistered = Base64ToImage(.Base64Registered)
+                .Base64Registered = BaseViewModel.ConvertByteDataToBase64String(newEvent.OwnerImage)
+                .BitmapRegistered = BaseViewModel.Base64ToImage(.Base64Registered)
                 .IsRegisteredImage = True
             End If
 
@@ -90,7 +90,7 @@ Public Class LPREventViewModel
     Public Shared Function CreateLPREventForPastTab(ByVal alarmItemResult As AlarmItemResult,
                                                           ByVal alarmDefaultDate As DateTime) As LPREventViewModel
         Try
-            Dim newEvent = Utilities.GetLPREventDetail(alarmItemResult.ServerId, alarmItemResult.MatchingListId)
+            Dim newEvent = Utilities.GetLPREventDetail(alarmItemResult.SrvId, alarmItemResult.MatchingListId)
             If newEvent Is Nothing Then
                 Return Nothing
             End If
@@ -111,8 +111,8 @@ Public Class LPREventViewModel
                 End If
 
                 If imageData IsNot Nothing Then
-                    .Base64Detection = ConvertByteDataToBase64String(imageData)
-                    .BitmapDetection = Base64ToImage(.Base64Detection)
+                    .Base64Detection = BaseViewModel.ConvertByteDataToBase64String(imageData)
+                    .BitmapDetection = BaseViewModel.Base64ToImage(.Base64Detection)
 
                     If .BitmapDetection IsNot Nothing Then
                         .HasDetectedImage = True
@@ -120,15 +120,15 @@ Public Class LPREventViewModel
                 End If
 
                 If Not .HasDetectedImage Then
-                    .BitmapDetection = BitmapToImageSource(My.Resources.noimage_light_60x60_transparent)
+                    .BitmapDetection = BaseViewModel.BitmapToImageSource(My.Resources.noimage_light_60x60_transparent)
                     .Base64Detection = String.Empty
                 End If
 
                 .IsRegisteredFeature = False
                 .IsRegisteredImage = False
                 If newEvent.IsKnownPlate AndAlso newEvent.OwnerImage IsNot Nothing Then
-                    .Base64Registered = ConvertByteDataToBase64String(newEvent.OwnerImage)
-                    .BitmapRegistered = Base64ToImage(.Base64Registered)
+                    .Base64Registered = BaseViewModel.ConvertByteDataToBase64String(newEvent.OwnerImage)
+                    .BitmapRegistered = BaseViewModel.Base64ToImage(.Base64Registered)
                     .IsRegisteredImage = True
                 End If
 

@@ -78,6 +78,8 @@ Public Class LiveEventResultControl
         WeakEventManager(Of EventMonitorAgent, EventArgs).AddHandler(EventMonitorAgent.GetInstance(), LiveEventResultControl.EventNotificationName, AddressOf Me.ReceivedAlarmEvent)
         WeakEventManager(Of EventMonitorAgent, EventArgs).RemoveHandler(EventMonitorAgent.GetInstance(), LiveEventResultControl.ErrorNotificationName, AddressOf Me.ReceivedErrorEvent)
         WeakEventManager(Of EventMonitorAgent, EventArgs).AddHandler(EventMonitorAgent.GetInstance(), LiveEventResultControl.ErrorNotificationName, AddressOf Me.ReceivedErrorEvent)
+        WeakEventManager(Of EventMonitorAgent, EventArgs).RemoveHandler(EventMonitorAgent.GetInstance(), "ServerEventNotification", AddressOf Me.ReceivedServerEvent)
+        WeakEventManager(Of EventMonitorAgent, EventArgs).AddHandler(EventMonitorAgent.GetInstance(), "ServerEventNotification", AddressOf Me.ReceivedServerEvent)
 
         GetCurrentDatetime()
     End Sub
@@ -604,6 +606,19 @@ Public Class LiveEventResultControl
         End Try
     End Sub
 
+    ''' <summary>
+    ''' VI access-control, LPR and VCA events join the live list like alarms.
+    ''' </summary>
+    Public Sub ReceivedServerEvent(sender As Object, e As EventInfoArgs)
+        Try
+            If TypeOf Me.DataContext Is LiveEventResultViewModel Then
+                DirectCast(Me.DataContext, LiveEventResultViewModel).UpdateListServerEvent(e.ServerEventInfo)
+            End If
+        Catch ex As Exception
+            Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+        End Try
+    End Sub
+
     Private Async Sub btnAlarmChangeStatus_Click(sender As Object, e As RoutedEventArgs)
         Try
             If Me.DataContext IsNot Nothing AndAlso Me.DataContext.GetType() Is GetType(LiveEventResultViewModel) Then
@@ -676,6 +691,7 @@ Public Class LiveEventResultControl
                 StopGetCurrentDateTime()
                 ' Dispose all disposable components
                 WeakEventManager(Of EventMonitorAgent, EventArgs).RemoveHandler(EventMonitorAgent.GetInstance(), LiveEventResultControl.EventNotificationName, AddressOf Me.ReceivedAlarmEvent)
+                WeakEventManager(Of EventMonitorAgent, EventArgs).RemoveHandler(EventMonitorAgent.GetInstance(), "ServerEventNotification", AddressOf Me.ReceivedServerEvent)
 
                 If (LiveEventMenuSetting IsNot Nothing) Then
                     LiveEventMenuSetting.Dispose()

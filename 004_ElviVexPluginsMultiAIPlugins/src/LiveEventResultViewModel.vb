@@ -435,6 +435,33 @@ Public Class LiveEventResultViewModel
     End Sub
 
     ''' <summary>
+    ''' VI access-control, LPR and VCA events (EventMonitorAgent.ServerEventNotification): listed
+    ''' like alarms, newest first, at most 100, or queued while the list must not change.
+    ''' </summary>
+    Public Sub UpdateListServerEvent(ByVal serverEvent As Object)
+        Application.Current.Dispatcher.Invoke(Sub()
+                                                  Dim item As AlarmItemViewModel = Nothing
+                                                  If TypeOf serverEvent Is AccessControlEvent Then
+                                                      item = AccessControlEventViewModel.CreateAccessControlEventForLiveTab(serverEvent)
+                                                  ElseIf TypeOf serverEvent Is Elvivex.LIB.LPREvent Then
+                                                      item = LPREventViewModel.CreateLPREventForLiveTab(serverEvent)
+                                                  ElseIf TypeOf serverEvent Is VCAEvent Then
+                                                      item = VCAEventViewModel.CreateVCAEventForLiveTab(serverEvent)
+                                                  End If
+                                                  If item Is Nothing Then Return
+                                                  If Not HasAnotherProgressing() Then
+                                                      ListAlarmItemResult.Insert(0, item)
+                                                      If ListAlarmItemResult.Count > 100 Then
+                                                          ListAlarmItemResult.RemoveAt(ListAlarmItemResult.Count - 1)
+                                                      End If
+                                                  Else
+                                                      AlarmItemCacheQueue.Enqueue(item)
+                                                  End If
+                                                  ListAlarmItemResultToFilter = New ObservableCollection(Of AlarmItemViewModel)(ListAlarmItemResult)
+                                              End Sub)
+    End Sub
+
+    ''' <summary>
     ''' These events are used as queries. The handler fills the ByRef argument, and with no handler
     ''' attached the caller keeps its default (Nothing, False, 0 or -1).
     ''' </summary>

@@ -18,7 +18,7 @@ Public Class MessageBoxUI
         InitializeComponent()
     End Sub
 
-    Public Sub New(message1 As String, strTitle As String, Optional layoutType As Constants.MessageLayoutType = Constants.MessageLayoutType.OKLayout, Optional message2 As String = Nothing, Optional warning As Boolean = True)
+    Public Sub New(message1 As String, strTitle As String, Optional layoutType As Constants.MessageLayoutType = Constants.MessageLayoutType.OKLayout, Optional message2 As String = Nothing, Optional warning As Boolean = True, Optional headerMessage As String = Nothing)
         InitializeComponent()
         ' The text is shown as given. "&#10;" is not turned into a line break here.
         txtMessageContentOne.Text = message1
@@ -39,7 +39,7 @@ Public Class MessageBoxUI
                 BtnNo.Visibility = Visibility.Visible
                 BtnOK.Visibility = Visibility.Collapsed
         End Select
-        HeaderText.Text = My.Resources.TitleMessageBoxUI
+        HeaderText.Text = IIf(String.IsNullOrEmpty(headerMessage), My.Resources.TitleMessageBoxUI, headerMessage)
         InvalidIcon.Visibility = IIf(warning, Visibility.Visible, Visibility.Collapsed)
 
     End Sub

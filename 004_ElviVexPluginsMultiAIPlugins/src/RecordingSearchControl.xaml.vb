@@ -142,6 +142,29 @@ Public Class RecordingSearchControl
 
     End Sub
 
+    ''' <summary>
+    ''' VI workspace (PluginRecordingWorkspace): the login user is the one New() checks.
+    ''' </summary>
+    Sub New(currentLoginUser As String)
+        Me.New()
+    End Sub
+
+    ''' <summary>
+    ''' Raised to the VI workspace when a face watchlist changes.
+    ''' </summary>
+    Public Event OnFaceWatchlistDataChanged(matchingListId As String, serverName As String)
+
+    ''' <summary>
+    ''' VI playback tab: plays the first camera's recorder from startTime in the container.
+    ''' </summary>
+    Public Sub GetVIPlaybackVideoPlayer(cameras As List(Of Integer), container As Panel, startTime As DateTime, endTime As DateTime, ByRef videoController As ElviVex.PluginSDK.IRecordedVideoController, ByRef videoStatus As ElviVex.PluginSDK.IRecordedVideoStatus, graphicsObjectID As Integer, isNewTab As Boolean)
+        container.Children.Add(VIPlayBackWindow.CreateRecorderPlayer(_ViewModel.ConvertToCameraInfo(CStr(cameras(0)), False), startTime))
+    End Sub
+
+    Public Sub ReleaseVIPlaybackVideoPlayer(container As Panel, videoController As ElviVex.PluginSDK.IRecordedVideoController, videoStatus As ElviVex.PluginSDK.IRecordedVideoStatus)
+        VIPlayBackWindow.ReleaseRecorderPlayer(container)
+    End Sub
+
 #Region "Initialize screen"
     ''' <summary>
     ''' Only the first control loaded in the process builds the view model through the background

@@ -41,6 +41,14 @@ Public Class RequestAPI
 		End Get
 	End Property
 	''' <summary>
+	''' One client per configured AI server (PluginConfigUtils.AIServerConnections); empty when none is.
+	''' </summary>
+	Public ReadOnly Property ClientAPIByServer As List(Of DefaultClientApi)
+		Get
+			Return PluginConfigUtils.AIServerConnections.Select(Function(server) Utilities.GetClientRequest(server)).ToList()
+		End Get
+	End Property
+	''' <summary>
 	''' The Nothing check only matters if _Instance has been cleared, because the field is
 	''' initialized when the class is first used.
 	''' </summary>

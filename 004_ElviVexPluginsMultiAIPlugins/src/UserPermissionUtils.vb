@@ -22,6 +22,32 @@ Public Class UserPermissionUtils
     End Function
 
     ''' <summary>
+    ''' Loads the playback and live caches, by camera ID, for the cameras the host makes available to
+    ''' the current user; playback also needs the user's play right.
+    ''' </summary>
+    Public Shared Function GetAllCameraPermission() As Dictionary(Of String, Boolean)
+        Dim user = ASM300Service.GetCurrentUser()
+        AllPlaybackPermission = New Dictionary(Of String, Boolean)
+        AllLivePermission = New Dictionary(Of String, Boolean)
+        For Each camera In If(ASM300Service.GetCameras(), New List(Of ASM300Camera))
+            AllPlaybackPermission(CStr(camera.CameraID)) = user IsNot Nothing AndAlso user.AllowRecorderControl
+            AllLivePermission(CStr(camera.CameraID)) = True
+        Next
+        Return AllPlaybackPermission
+    End Function
+
+    ''' <summary>
+    ''' Loads the resource cache: every camera the host makes available to the current user.
+    ''' </summary>
+    Public Shared Function GetAllResourcesPermission() As Dictionary(Of Integer, Boolean)
+        AllResourcesPermission = New Dictionary(Of Integer, Boolean)
+        For Each camera In If(ASM300Service.GetCameras(), New List(Of ASM300Camera))
+            AllResourcesPermission(camera.CameraID) = True
+        Next
+        Return AllResourcesPermission
+    End Function
+
+    ''' <summary>
     ''' Each cache is cleared before it is set to Nothing, so code still holding a reference sees it
     ''' empty.
     ''' </summary>

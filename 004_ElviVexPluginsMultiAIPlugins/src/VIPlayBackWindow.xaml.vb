@@ -22,6 +22,28 @@ Partial Public Class VIPlayBackWindow
 	Public Function GetElementUserControl() As Windows.Controls.Panel Implements IPlayBackControl.GetElementUserControl
 		Return dockVideo
 	End Function
+
+	''' <summary>
+	''' The plug-in's player for the camera's recorder (as AlarmParam builds it), playing from playDate.
+	''' </summary>
+	Public Shared Function CreateRecorderPlayer(cameraInfo As AICameraInfo, playDate As DateTime) As ASM300VideoPlayer
+		Return New ASM300VideoPlayer(Nothing, 0, 0, New RecoderInfo With {
+			.IPAddress = cameraInfo.NXRIPAddr,
+			.Port = cameraInfo.NXRPort,
+			.UserName = Utilities.AES256Decrypt(cameraInfo.NXRUsername, RequestAPI.Salt),
+			.Password = Utilities.AES256Decrypt(cameraInfo.NXRPassword, RequestAPI.Salt),
+			.ChanelID = cameraInfo.NXRChannel,
+			.CameraID = cameraInfo.CameraID,
+			.Capability = cameraInfo.Capability,
+			.PlayDate = playDate,
+			.CameraTitle = cameraInfo.CameraName})
+	End Function
+
+	Public Shared Sub ReleaseRecorderPlayer(container As Panel)
+		For Each player In container.Children.OfType(Of ASM300VideoPlayer)().ToList()
+			player.Dispose()
+		Next
+	End Sub
 #Region "IDisposable Support"
 	' To detect redundant calls
 	Private _DisposedValue As Boolean
