@@ -10,6 +10,10 @@ Public Class PlaybackWindowExtend
     Implements IDisposable
 
     Event OnHandleReleaseMultiPlaybackView()
+    ''' <summary>
+    ''' Asks the VI playback action (PlaybackFullScreenAction) for a player of the given cameras.
+    ''' </summary>
+    Event OnHandleRequestGetPlaybackVideo(cameras As List(Of Integer), ByRef playbackPannel As IPlayBackControl, ByRef aiCameraInfo As AICameraInfo, graphicsObjectID As Integer)
 
     Dim _ViewModel As PlaybackWindowViewModel = Nothing
     ''' <summary>
