@@ -1,4 +1,4 @@
-' Stand-in for the VI client's data library Elvivex.LIB (server events, LPR and access-control data).
+' Stand-in for the VI client SDK's data library Elvivex.LIB (server events, LPR and access-control data).
 ' The VI client and its libraries can't be had here. Written from the plug-in's call sites only
 ' (VI_MultiAIPlugins, AccessControlEvent(ViewModel), LPREventViewModel, LPRThumbnail,
 ' LPREventSearchViewModel, VCAEventSearchViewModel): the members they call, holding what the host
