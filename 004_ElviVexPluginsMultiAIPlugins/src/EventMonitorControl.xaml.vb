@@ -961,7 +961,7 @@ Public Class EventMonitorControl
     Private Sub RefreshPastEventData()
         Try
             Application.Current.Dispatcher.Invoke(New Action(Sub()
-                                                                 Dim view = CType(PastEventResultControl.Resources("PastAlarmsSource"), CollectionViewSource)
+                                                                 Dim view = CType(PastEventResultControl.GridResult.Resources("PastAlarmsSource"), CollectionViewSource)
                                                                  view.View.Refresh()
 
                                                              End Sub))

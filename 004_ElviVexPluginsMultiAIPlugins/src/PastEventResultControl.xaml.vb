@@ -729,7 +729,7 @@ Partial Public Class PastEventResultControl
     ''' present.
     ''' </summary>
     Private Sub btnSort_Click(sender As Object, e As RoutedEventArgs)
-        Dim view As CollectionViewSource = DirectCast(FindResource("PastAlarmsSource"), CollectionViewSource)
+        Dim view As CollectionViewSource = DirectCast(GridResult.FindResource("PastAlarmsSource"), CollectionViewSource)
         view.SortDescriptions.Add(New SortDescription("CameraInfo", System.ComponentModel.ListSortDirection.Ascending))
         view.SortDescriptions.Add(New SortDescription("DateItem", System.ComponentModel.ListSortDirection.Ascending))
     End Sub
@@ -748,7 +748,7 @@ Partial Public Class PastEventResultControl
 
         If obj IsNot Nothing AndAlso TypeOf obj Is DataGridColumnHeader Then
             Dim header As Primitives.DataGridColumnHeader = TryCast(obj, Primitives.DataGridColumnHeader)
-            Dim view As CollectionViewSource = DirectCast(FindResource("PastAlarmsSource"), CollectionViewSource)
+            Dim view As CollectionViewSource = DirectCast(GridResult.FindResource("PastAlarmsSource"), CollectionViewSource)
             ' Cleared before the Select Case, so a header whose text matches no case leaves the
             ' view with no sort keys. Each matched case adds exactly two keys: the clicked column,
             ' then a tie-breaker.
