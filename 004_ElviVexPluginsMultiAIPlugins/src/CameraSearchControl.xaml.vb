@@ -25,6 +25,15 @@ Partial Public Class CameraSearchControl : Inherits UserControl : Implements IDi
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
+        ' In Genetec (its page sets the workspace first) the host's map takes the map grid.
+        If GenetecVideoPlayer._Workspace IsNot Nothing Then
+            Dim genetecMap As New GenetecMapContainer()
+            genetecMap.Initialize(GenetecVideoPlayer._Workspace)
+            AddHandler genetecMap.OnHandleCameraItemChecked, AddressOf HandleCameraItemChecked
+            MapContainer.Children.Add(genetecMap)
+            AddHandler RefreshCamera, AddressOf RefreshCameraLayout
+            Return
+        End If
         If CType(DataContext, CameraSearchViewModel) IsNot Nothing Then
             If CType(DataContext, CameraSearchViewModel).IsCheckedAll.HasValue Then
                 _MapContainerControl = New MapContainer(CType(DataContext, CameraSearchViewModel).IsCheckedAll)

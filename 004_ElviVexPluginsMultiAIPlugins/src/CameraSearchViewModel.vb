@@ -253,6 +253,13 @@ Public Class CameraSearchViewModel
     End Property
 
 
+    ''' <summary>Genetec: the workspace the host's map control shows (Nothing in the other hosts).</summary>
+    Public ReadOnly Property Workspace As Genetec.Sdk.Workspace.Workspace
+        Get
+            Return GenetecVideoPlayer._Workspace
+        End Get
+    End Property
+
     ''' <summary>
     ''' Every collection starts out empty rather than Nothing, so bindings and loops can run
     ''' before any data is loaded.

@@ -8,7 +8,7 @@ Imports Genetec.Sdk.Plugin
 ''' </summary>
 <PluginProperty(GetType(GenetecPluginDescriptor))>
 Public Class GenetecMultiAIPlugin
-    Inherits Plugin
+    Inherits Genetec.Sdk.Plugin.Plugin
 
 #Region "Variables"
 
@@ -32,7 +32,7 @@ Public Class GenetecMultiAIPlugin
     ''' Disposes managed resources held by the plugin.
     ''' </summary>
     Protected Overrides Sub Dispose(disposing As Boolean)
-        MyBase.Dispose()
+        MyBase.Dispose(disposing)
     End Sub
 
 #End Region

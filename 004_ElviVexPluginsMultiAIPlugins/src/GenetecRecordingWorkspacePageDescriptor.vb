@@ -15,7 +15,7 @@ Public Class GenetecRecordingWorkspacePageDescriptor
 
     Public Overrides ReadOnly Property CategoryId() As Guid
         Get
-            Return Definitions.ID
+            Return PluginGenetecDefinitions.PluginID
         End Get
     End Property
 

@@ -7,6 +7,10 @@ Public Interface ITimelineDataProvider
 #Region "Properties"
     Property CameraID As Guid
     ReadOnly Property TimeZone As TimeZoneInfo
+    ReadOnly Property BeginTime As DateTime
+    ReadOnly Property EndTime As DateTime
+    ReadOnly Property Sequences As List(Of ITimelineEvent)
+    ReadOnly Property Motions As List(Of ITimelineEvent)
 #End Region
 #Region "Events"
     Event MotionsReceived As EventHandler

@@ -1,6 +1,8 @@
 Imports System.Windows
 
 Public Interface ITimelineEvent
+    ReadOnly Property EventTime As Date
+    ReadOnly Property Duration As TimeSpan
     ''' <summary>
     ''' Builds the drawing for an event within the given rectangle.
     ''' </summary>

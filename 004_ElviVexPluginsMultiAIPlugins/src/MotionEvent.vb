@@ -11,7 +11,7 @@ Public Class MotionEvent
     Private _EventTime As Date
     Private _EventValue As UInt32
 
-    Public Property Duration As TimeSpan
+    Public Property Duration As TimeSpan Implements ITimelineEvent.Duration
         Get
             Return _Duration
         End Get
@@ -20,7 +20,7 @@ Public Class MotionEvent
         End Set
     End Property
 
-    Public Property EventTime As Date
+    Public Property EventTime As Date Implements ITimelineEvent.EventTime
         Get
             Return _EventTime
         End Get

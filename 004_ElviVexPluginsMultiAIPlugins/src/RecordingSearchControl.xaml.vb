@@ -92,6 +92,17 @@ Public Class RecordingSearchControl
     End Sub
 
     ''' <summary>
+    ''' Genetec page's view. The page has already set the shared Genetec fields (workspace, engine);
+    ''' the view model is built by UserControl_Loaded.
+    ''' </summary>
+    Sub New(ByVal workspace As Genetec.Sdk.Workspace.Workspace)
+        InitializeComponent()
+        SploadingModel.Visibility = Visibility.Visible
+        PopupMessage.Placement = Primitives.PlacementMode.Top
+        PopupMessage.PlacementTarget = GridMain
+    End Sub
+
+    ''' <summary>
     ''' Only stores the people criteria. The people search runs once the view model exists, because
     ''' _ResearchType is People.
     ''' </summary>

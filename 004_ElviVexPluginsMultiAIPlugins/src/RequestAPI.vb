@@ -35,6 +35,8 @@ Public Class RequestAPI
 	Public Shared Salt As String
 	Public Sub New()
 	End Sub
+	''' <summary>Genetec: the role's settings store, set by the Genetec recording page.</summary>
+	Public Property GenetecPluginSetting As GenetecPluginSetting
 	Public Shared ReadOnly Property ClientAPI() As DefaultClientApi
 		Get
 			Return _ClientAPI
