@@ -178,7 +178,7 @@ Public Class GenetecDownloadProcess
             Try
                 Dim fileInfo As New FileInfo(fileName)
                 While GenetecDownloadTask.IsFileLocked(fileInfo)
-                    Threading.Thread.Sleep(1000)
+                    System.Threading.Thread.Sleep(1000)
                     fileInfo.Delete()
                     Exit While
                 End While

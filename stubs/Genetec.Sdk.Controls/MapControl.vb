@@ -11,8 +11,8 @@ Namespace Genetec.Sdk.Controls.Maps
         Public Property IsPresetsControlVisible As Boolean = True
         Public Property IsSmartClickControlVisible As Boolean = True
         Public Property IsZoomControlVisible As Boolean = True
-        Public ReadOnly Property Workspace As Genetec.Sdk.Workspace.Workspace
-        Public ReadOnly Property Center As Genetec.Sdk.GeoCoordinate
+        Private _Workspace As Genetec.Sdk.Workspace.Workspace
+        Private _Center As Genetec.Sdk.GeoCoordinate
 
         Public Sub Initialize(workspace As Genetec.Sdk.Workspace.Workspace)
             _Workspace = workspace

@@ -92,14 +92,14 @@ Namespace Genetec.Sdk
 
     ''' <summary>Counts the transactions begun and committed; changes apply at once.</summary>
     Public Class TransactionManager
-        Public ReadOnly Property IsTransactionActive As Boolean
+        Private _Active As Boolean
         Public ReadOnly Property CommittedCount As Integer
         Public Sub CreateTransaction()
-            _IsTransactionActive = True
+            _Active = True
         End Sub
         Public Sub CommitTransaction()
-            If Not _IsTransactionActive Then Throw New InvalidOperationException("No transaction to commit.")
-            _IsTransactionActive = False
+            If Not _Active Then Throw New InvalidOperationException("No transaction to commit.")
+            _Active = False
             _CommittedCount += 1
         End Sub
     End Class

@@ -45,9 +45,9 @@ Namespace Genetec.Sdk.Media
         Private _Engine As IEngine
         Private _FrameTime As DateTime
 
-        Public ReadOnly Property CameraGuid As Guid
-        Public ReadOnly Property IsPlaying As Boolean
-        Public ReadOnly Property IsLive As Boolean
+        Private _CameraGuid As Guid
+        Private _IsPlaying As Boolean
+        Private _IsLive As Boolean
         Public Property PlaySpeed As PlaySpeed = PlaySpeed.Normal
         Public Event FrameRendered(sender As Object, e As FrameRenderedEventArgs)
 

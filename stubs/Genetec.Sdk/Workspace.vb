@@ -38,8 +38,6 @@ Namespace Genetec.Sdk.Workspace
             Load()
         End Sub
         Public MustOverride Sub Load()
-        Public Overridable Sub Unload()
-        End Sub
     End Class
 
 End Namespace
@@ -137,7 +135,7 @@ Namespace Genetec.Sdk.Workspace.Monitors
 
     ''' <summary>Tracks the workspace's active page.</summary>
     Public Class WorkspaceMonitor
-        Public ReadOnly Property ActivePage As Page
+        Private _ActivePage As Page
         Public Event ActivePageChanged(sender As Object, e As ActivePageChangedEventArgs)
         Public Sub Activate(page As Page)
             Dim oldPage = _ActivePage
