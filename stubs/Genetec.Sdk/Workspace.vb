@@ -1,6 +1,7 @@
 ' Stand-in for the Genetec host SDK (Genetec.Sdk.Workspace): the client workspace, its component
 ' list, its active-page monitor, the pages, the config pages, the map builders and the client module.
-' The host's part: build a Workspace on an engine, load a Module on it, open pages by descriptor.
+' The host's part: build a Workspace on an engine, load a Module on it, open pages by page type and
+' show the config pages for an entity.
 Imports System.ComponentModel
 Imports Genetec.Sdk.Entities.Maps
 Imports Genetec.Sdk.Workspace.Maps
@@ -18,16 +19,28 @@ Namespace Genetec.Sdk.Workspace
         Public ReadOnly Property Components As Components.ComponentCollection
         Public ReadOnly Property ActiveMonitor As New WorkspaceMonitor()
 
-        ''' <summary>Creates the page its descriptor's <c>Page</c> attribute names, initializes it and makes it the active page.</summary>
-        Public Function OpenPage(descriptor As PageDescriptor) As Page
-            Dim pageType = descriptor.GetType().Assembly.GetTypes().First(
+        ''' <summary>
+        ''' Opens the page of a registered descriptor of this page type, when the user may: creates the
+        ''' class whose <c>Page</c> attribute names the descriptor, initializes it and makes it the active page.
+        ''' </summary>
+        Public Function OpenPage(pageType As Guid) As Page
+            Dim descriptor = Components.Items.OfType(Of PageDescriptor)().FirstOrDefault(Function(d) d.Type = pageType)
+            If descriptor Is Nothing OrElse Not descriptor.HasPrivilege() Then Return Nothing
+            Dim pageClass = descriptor.GetType().Assembly.GetTypes().First(
                 Function(t) t.GetCustomAttributes(GetType(PageAttribute), False).Cast(Of PageAttribute)().Any(Function(a) a.DescriptorType Is descriptor.GetType()))
-            Dim page = CType(Activator.CreateInstance(pageType), Page)
+            Dim page = CType(Activator.CreateInstance(pageClass), Page)
             page.Name = descriptor.Name
             page.Initialize(Me)
             ActiveMonitor.Activate(page)
             Return page
         End Function
+
+        ''' <summary>Shows the registered config pages for an entity (each decides whether it is visible).</summary>
+        Public Sub ShowConfigPages(entity As Guid)
+            For Each page In Components.Items.OfType(Of ConfigPage)()
+                page.Show(entity)
+            Next
+        End Sub
     End Class
 
     ''' <summary>A client module the host loads: Load registers its parts on the workspace.</summary>
@@ -195,8 +208,7 @@ Namespace Genetec.Sdk.Workspace.Pages
             End Set
         End Property
 
-        ''' <summary>The host's part: shows the page for an entity.</summary>
-        Public Sub Show(entity As Guid)
+        Friend Sub Show(entity As Guid)
             Me.Entity = entity
             If IsVisible Then Activate()
         End Sub
