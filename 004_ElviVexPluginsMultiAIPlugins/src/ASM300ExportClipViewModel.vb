@@ -1,4 +1,3 @@
-Imports ASM300.PluginSDK.Common
 Imports System.ComponentModel
 Imports System.Globalization
 Imports System.IO
@@ -92,14 +91,14 @@ Public Class ASM300ExportClipViewModel
             If Me.ExportDestination = ExportDestinationTypes.MP4 Then
                 ' Exactly 60 minutes passes; only a longer window is rejected.
                 If Me.EndTime.Subtract(Me.StartTime) > TimeSpan.FromMinutes(60) Then
-                    Utilities.ShowMessageBox(New ASM300.PluginSDK.Common.MessageBoxUI(My.Resources.ExportTimeInvalid, My.Resources.ExportVideoInvalidTimeSelectionTitle, ASM300.PluginSDK.Common.Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1)
+                    Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.ExportTimeInvalid, My.Resources.ExportVideoInvalidTimeSelectionTitle, Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1)
                     Return False
                 End If
 
             End If
             Return True
         Else
-            Utilities.ShowMessageBox(New ASM300.PluginSDK.Common.MessageBoxUI(My.Resources.ExportVideoInvalidTimeSelection, My.Resources.ExportVideoInvalidTimeSelectionTitle, ASM300.PluginSDK.Common.Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1)
+            Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.ExportVideoInvalidTimeSelection, My.Resources.ExportVideoInvalidTimeSelectionTitle, Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1)
             Return False
         End If
     End Function
