@@ -377,12 +377,12 @@ Public Class ASM300ExportClip
     ''' ExportProcessing to clear. Both callers clear it first, so the loop ends after one sleep.
     ''' </summary>
     Private Sub RunThreadDisposeMediaExport()
-        Dim cancelThread As New Threading.Thread(New ThreadStart(Sub()
+        Dim cancelThread As New Thread(New ThreadStart(Sub()
                                                                      Try
                                                                          Dim endTime As Integer = 30 * 1000
                                                                          Dim stopWatch = Stopwatch.StartNew()
                                                                          While stopWatch.ElapsedMilliseconds < endTime
-                                                                             Threading.Thread.Sleep(2000)
+                                                                             Thread.Sleep(2000)
                                                                              If Not ExportProcessing Then
                                                                                  Exit While
                                                                              End If
