@@ -60,7 +60,7 @@ Public Class AccessControlEventControl : Implements IDisposable
         rectangle = Utilities.GetAbsolutePlacement(Me.BorderAccessControlEventParent, True)
         ' The popup starts one MinHeight above the row top.
         y = rectangle.Top - Me.BorderAccessControlEventParent.MinHeight
-        screen = Utilities.GetScreenFrom(System.Windows.Application.Current.MainWindow)
+        screen = ASM300VideoPlayer.GetScreenFrom(System.Windows.Application.Current.MainWindow)
         heightPopup = screen.Bounds.Height - y - Me.AccessControlEventPopup.Height
 
         ' When the popup would pass the screen bottom, it is lifted so its bottom meets the screen

@@ -150,7 +150,7 @@ Public Class BaseViewModel
     ''' <summary>
     ''' Only PNG, GIF, BMP and JPEG are recognised. Any other format returns Nothing.
     ''' </summary>
-    Private Shared Function Encode(bitmapImage As BitmapImage, format As ImageFormat) As Byte()
+    Friend Shared Function Encode(bitmapImage As BitmapImage, format As ImageFormat) As Byte()
         Dim thisByte As Byte() = Nothing
         Dim encoder As BitmapEncoder = Nothing
         Select Case format.Guid

@@ -129,7 +129,7 @@ Partial Public Class EventMonitorViewModel
     Private Async Function CheckConnectionAsync() As Task(Of Boolean)
         Dim isConnection As Boolean
 
-        Dim testServerResultModel = Await Utilities.CheckSeverAIComunicate(PluginConfigUtils.AIConnectionSetting)
+        Dim testServerResultModel = Await SysnFaceWatchlistViewModel.CheckSeverAIComunicate(PluginConfigUtils.AIConnectionSetting)
         If testServerResultModel IsNot Nothing Then
             If Not String.IsNullOrEmpty(testServerResultModel.Result) Then
                 ' Result holds the numeric value of the status as text, so only ConnectFailure

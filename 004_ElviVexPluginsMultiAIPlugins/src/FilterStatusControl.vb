@@ -38,7 +38,7 @@ Public Class FilterStatusControl
         Dim buttonBounds As Rect = Utilities.GetAbsolutePlacement(Me.FilterButtonBorder, True)
         ' Button top plus 30 plus MinHeight (24 in the XAML). A top of 100 gives 154.
         Dim calcVertivalOffset As Double = buttonBounds.Top + 30 + Me.FilterButtonBorder.MinHeight
-        Dim screenBounds As System.Windows.Forms.Screen = Utilities.GetScreenFrom(Application.Current.MainWindow)
+        Dim screenBounds As System.Windows.Forms.Screen = ASM300VideoPlayer.GetScreenFrom(Application.Current.MainWindow)
         Dim remainBottomSpace As Double = screenBounds.Bounds.Height - calcVertivalOffset - FilterPopup.ActualHeight
         ' If the popup would run past the screen height, its bottom is pinned to the screen
         ' bottom. For example, a 1080 screen and a 200 popup give an offset of 880.

@@ -123,7 +123,7 @@ Public Class LPRWatchlistControl
         Dim rect2 = Utilities.GetAbsolutePlacement(CameraSearchLPRWatchlist, False)
         Dim beginX As Double = rect2.X + CameraSearchLPRWatchlist.ActualWidth
         Dim width As Double = rect1.Width
-        Dim screen = Utilities.GetScreenFrom(Application.Current.MainWindow)
+        Dim screen = ASM300VideoPlayer.GetScreenFrom(Application.Current.MainWindow)
         If screen.Bounds.Width < beginX + width Then
             width = screen.Bounds.Width - beginX
         End If

@@ -1128,7 +1128,7 @@ Public Class LPRWatchlistViewModel
     ''' Get Default Date Format
     ''' </summary>
     ''' <returns>Date format string.</returns>
-    Private Function GetDefaultDateFormat() As String
+    Public Shared Function GetDefaultDateFormat() As String
         ' This is the current culture's short date plus long time pattern, and it is the
         ' single format shared by the expiry writer and the parser. Changing it breaks the
         ' parse of any expiry text already stored on items.

@@ -151,7 +151,7 @@ Public Class LicensePlateItem : Implements IDisposable, INotifyPropertyChanged
         Set(value As String)
             _ExpireDate = value
             Dim tmpValue As DateTime
-            Dim dateFormat As String = Utilities.GetDefaultDateFormat
+            Dim dateFormat As String = LPRWatchlistViewModel.GetDefaultDateFormat
             ' The text must match the default date format exactly under the invariant culture.
             ' Empty or unparsable text clears ExpireDateValue.
             If Not String.IsNullOrEmpty(_ExpireDate) AndAlso DateTime.TryParseExact(_ExpireDate, dateFormat, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, tmpValue) Then

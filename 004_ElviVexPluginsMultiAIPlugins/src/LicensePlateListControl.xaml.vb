@@ -225,7 +225,7 @@ Public Class LicensePlateListControl
         ' edge. Example: screen 1080, startTop 1000 and ActualHeight 105 give an offset of
         ' 975.
         Dim startTop As Double = absoluteLocation.Top + 39 + SettingButtonBorder.MinHeight
-        Dim currentScreen As System.Windows.Forms.Screen = Utilities.GetScreenFrom(System.Windows.Application.Current.MainWindow)
+        Dim currentScreen As System.Windows.Forms.Screen = ASM300VideoPlayer.GetScreenFrom(System.Windows.Application.Current.MainWindow)
         Dim marginTop As Double = currentScreen.Bounds.Height - startTop - ExportPopup.ActualHeight
         ExportPopup.VerticalOffset = IIf(startTop + ExportPopup.Height > currentScreen.Bounds.Height, startTop + marginTop, startTop)
         ExportPopup.HorizontalOffset = absoluteLocation.Right - ExportPopup.Width

@@ -1406,10 +1406,10 @@ Public Class LicensePlateListViewModel
     ''' The string is the UTC "yyyy-MM-dd HH:mm" text built for the request. It is parsed with
     ''' the invariant culture and gives an Unspecified DateTime, which ToLocalTime treats as UTC
     ''' and converts back to local time. The display format comes from
-    ''' Utilities.GetDefaultDateFormat, not the short date and time format used when loading.
+    ''' LPRWatchlistViewModel.GetDefaultDateFormat, not the short date and time format used when loading.
     ''' </summary>
     Private Sub ResetExpireDateValue(expireDate As String)
-        Dim strDefaultFormat = Utilities.GetDefaultDateFormat()
+        Dim strDefaultFormat = LPRWatchlistViewModel.GetDefaultDateFormat()
         Dim dtExpireDate As DateTime
         If Not String.IsNullOrEmpty(expireDate) AndAlso DateTime.TryParse(expireDate, CultureInfo.InvariantCulture, DateTimeStyles.None, dtExpireDate) Then
             dtExpireDate = dtExpireDate.ToLocalTime()

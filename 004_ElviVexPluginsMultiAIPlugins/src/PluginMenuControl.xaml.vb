@@ -21,7 +21,7 @@ Public Class PluginMenuControl
 
         'Set Y offset
         Dim offsetY = mainRect.Top + 39 + Me.SettingButtonBorder.MinHeight
-        Dim currentScreen1 = Utilities.GetScreenFrom(Application.Current.MainWindow)
+        Dim currentScreen1 = ASM300VideoPlayer.GetScreenFrom(Application.Current.MainWindow)
         Dim offsetY1 = currentScreen1.Bounds.Height - offsetY - Me.SettingButtonBorder.ActualHeight
         ' If a popup placed at offsetY would run past the screen bottom, it goes to screen height
         ' minus the border height instead. For example, screen 1080, Top 1000, border 30 and

@@ -708,7 +708,7 @@ Public Class RecordingSearchControl
 
     Private Async Function CheckConnectionAsync() As Task(Of Boolean)
         _ViewModel.ResultSearch.IsLoadingSearchData = True
-        Dim testResult As TestServerResult = Await Utilities.CheckSeverAIComunicate(PluginConfigUtils.AIConnectionSetting)
+        Dim testResult As TestServerResult = Await SysnFaceWatchlistViewModel.CheckSeverAIComunicate(PluginConfigUtils.AIConnectionSetting)
         If testResult IsNot Nothing AndAlso Not String.IsNullOrEmpty(testResult.Result) Then
             ' Only a connect failure blocks the search. The result is compared with the enum's
             ' numeric value as text. A Nothing result or any other value counts as connected, and

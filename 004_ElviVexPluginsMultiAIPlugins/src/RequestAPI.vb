@@ -22,11 +22,11 @@ Public Class RequestAPI
 	''' <summary>
 	''' This is passed to the client constructor with each connection.
 	''' </summary>
-	Private Const Directory As String = "ai"
+	Friend Const Directory As String = "ai"
 	''' <summary>
 	''' This value is assigned to the client's TimeOut after construction.
 	''' </summary>
-	Private Const Timeout As Integer = 30000
+	Friend Const Timeout As Integer = 30000
 	Private Shared _ClientAPI As DefaultClientApi
 	''' <summary>
 	''' This is written by InitialDefaultClientAPI each time a client is built. It is public and

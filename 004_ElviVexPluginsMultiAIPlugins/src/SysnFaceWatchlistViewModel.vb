@@ -715,7 +715,7 @@ Public Class SysnFaceWatchlistViewModel
         Return requestItem
     End Function
 
-    Private Sub IgnoreSSL()
+    Private Shared Sub IgnoreSSL()
         ' Sets only the protocol, TLS 1.2, for every later request in the process.
         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
     End Sub
@@ -942,7 +942,7 @@ Public Class SysnFaceWatchlistViewModel
         Me.IsChangeData = False
         Return Nothing
     End Function
-    Public Async Function CheckSeverAIComunicate(ByVal serverItem As AIConnectionSetting, Optional ByVal token As CancellationToken = Nothing) As Task(Of TestServerResult)
+    Public Shared Async Function CheckSeverAIComunicate(ByVal serverItem As AIConnectionSetting, Optional ByVal token As CancellationToken = Nothing) As Task(Of TestServerResult)
         Dim retObj = New TestServerResult()
         Try
             Dim protocol As String = If(serverItem.HttpCheck, "http", "https")

@@ -343,9 +343,9 @@ Public Class VI_MultiAIPlugins
                 ' none of the formats, such as whole seconds without Z, falls back to the current
                 ' time.
                 If (DateTime.TryParseExact(strServerTime, "yyyy-MM-ddTHH:mm:ss.ffZ", Nothing, Globalization.DateTimeStyles.AssumeUniversal, dt) OrElse DateTime.TryParseExact(strServerTime, "yyyy-MM-ddTHH:mm:ss.fZ", Nothing, Globalization.DateTimeStyles.AssumeUniversal, dt) OrElse DateTime.TryParseExact(strServerTime, "yyyy-MM-ddTHH:mm:ssZ", Nothing, Globalization.DateTimeStyles.AssumeUniversal, dt) OrElse DateTime.TryParseExact(strServerTime, "yyyy-MM-ddTHH:mm:ss.f", Nothing, Globalization.DateTimeStyles.AssumeUniversal, dt) OrElse DateTime.TryParseExact(strServerTime, "yyyy-MM-ddTHH:mm:ss.ff", Nothing, Globalization.DateTimeStyles.AssumeUniversal, dt) OrElse DateTime.TryParseExact(strServerTime, "yyyy-MM-ddTHH:mm:ss.fffZ", Nothing, Globalization.DateTimeStyles.AssumeUniversal, dt)) Then
-                    alarm.EventTime = Utilities.ConvertLocalTimeToServerTime(dt)
+                    alarm.EventTime = Utilities.ConvertLocalToServerTime(dt)
                 Else
-                    alarm.EventTime = Utilities.ConvertLocalTimeToServerTime(DateTime.Now)
+                    alarm.EventTime = Utilities.ConvertLocalToServerTime(DateTime.Now)
                 End If
             End If
 
