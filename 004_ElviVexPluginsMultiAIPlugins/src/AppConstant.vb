@@ -574,6 +574,10 @@ Public Class AppConstant
     Public Const GenetecMapPointerIconPath = "pack://application:,,,/ElviVex.Plugins.MultiAIPlugins;component/Resources/map_pointer.png"
 
     Public Const MaxResult = 5000
+    ''' <summary>
+    ''' Lower-case codes of the countries whose states the plug-in lists (Utilities.GetStates).
+    ''' </summary>
+    Public Shared ReadOnly CountryCodeSupport As String() = {"us"}
     Public Const SessionExceedLimit = "Session upper limit"
 
     Public Const FaceRegistrationControlWindowName = "FaceRegistrationControl"

@@ -683,6 +683,24 @@ Partial Public Module Utilities
     End Sub
 
     ''' <summary>
+    ''' Asks the COD process (over its pipe, as FaceDetectUtils does) for the objects it detects in
+    ''' the image file.
+    ''' </summary>
+    Public Function AnalyticImage(fileName As String) As AnalyticImageResponse
+        InitCODProcess(False)
+        Using pipeClient As New IO.Pipes.NamedPipeClientStream(".", AppConstant.CODPipeName, IO.Pipes.PipeDirection.InOut, IO.Pipes.PipeOptions.None, Security.Principal.TokenImpersonationLevel.Impersonation)
+            pipeClient.Connect()
+            Dim ss As New StreamString(pipeClient)
+            Dim request As New CODThumbnailSearchRequest With {.Application = AppConstant.CODRequestApplication, .Version = AppConstant.CODRequestVersion, .Request = AppConstant.CODRequestDetect, .File = fileName}
+            ss.WriteStringToCpp(JsonConvert.SerializeObject(request))
+            ' The reply lacks its leading {" and quotes its nested objects; FaceDetectUtils mends
+            ' it the same way.
+            Dim message = ("{""" & ss.ReadStringFromCpp()).Replace("\", "").Replace("""{", "{").Replace("}""", "}")
+            Return JsonConvert.DeserializeObject(Of AnalyticImageResponse)(message)
+        End Using
+    End Function
+
+    ''' <summary>
     ''' Stops the COD process started by InitCODProcess.
     ''' </summary>
     Public Sub StopCODProcess()
