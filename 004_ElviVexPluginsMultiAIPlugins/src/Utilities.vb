@@ -206,7 +206,7 @@ Partial Public Module Utilities
     ''' The plug-in's key under HKEY_CURRENT_USER. PreferenceViewModel writes its values; the
     ''' getters below read them with the defaults it writes.
     ''' </summary>
-    Friend Const RegistryKeyPath As String = "Software\" & AppConstant.ProjectMultiAIPluginName
+    Public Const RegistryKeyPath As String = "Software\" & AppConstant.ProjectMultiAIPluginName
 
     ''' <summary>
     ''' The stored value as text, or "" when the key or the value does not exist.
