@@ -33,6 +33,12 @@ Public Class AIPluginViewModel
     Public Property AlarmTypes As List(Of AlarmType)
     Public Property BestShotTypes As List(Of BestShotType)
     Public Shared Property FaceCategorys As List(Of String)
+    ''' <summary>
+    ''' Countries offered by the licence-plate screens (ValueText the country code, DisplayText its
+    ''' name). Nothing fills it yet: the AI server's metadata call (AIAppRequest/AIAppResponse) has no
+    ''' RequestAPI method, so the country lists stay empty.
+    ''' </summary>
+    Public Shared Property Countries As List(Of DataItem)
     Public Shared FlagShowNotice As Boolean
     Public Shared Property MapLocations As List(Of AIMapInfo)
     Public Property HasFacewatchlistPermission As Boolean

@@ -42,6 +42,11 @@ Public Class AlarmEvent
     Public Property AreaName As String
     Public Property AlmAreaRatio As String
     ''' <summary>
+    ''' Plate read and registered plate id of an LPR alarm.
+    ''' </summary>
+    Public Property PlateNumber As String
+    Public Property PlateListID As String
+    ''' <summary>
     ''' Read from Utilities on every access, so it follows the current setting rather than a value
     ''' captured at construction.
     ''' </summary>

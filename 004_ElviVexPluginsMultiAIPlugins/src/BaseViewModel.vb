@@ -192,6 +192,13 @@ Public Class BaseViewModel
 
         Return bmp
     End Function
+    ''' <summary>
+    ''' A copy of the image drawn at the given size, e.g. to fit a preview canvas; the aspect
+    ''' ratio is not kept.
+    ''' </summary>
+    Public Shared Function ResizeImage(image As System.Drawing.Image, size As System.Drawing.Size) As System.Drawing.Image
+        Return New Bitmap(image, size)
+    End Function
     Public Shared Function ConvertBitmapToBase64(bmp As Bitmap) As String
         Using outStream As New MemoryStream()
             ' Always encodes as JPEG, whatever format the bitmap came from.

@@ -312,6 +312,16 @@ Public Class AlarmItemResult
     <JsonProperty(PropertyName:="occupancy")>
     Public Property Occupancy As OccupancytItemResult
     ''' <summary>
+    ''' lpr: the registered plate that matched
+    ''' </summary>
+    <JsonProperty(PropertyName:="lpr")>
+    Public Property LPR As LPRItemResult
+    ''' <summary>
+    ''' Name of the AI server the alarm was read from; not part of the reply.
+    ''' </summary>
+    <JsonIgnore>
+    Public Property MultiAIServerName As String
+    ''' <summary>
     ''' 通知の確認フラグ
     ''' </summary>
     ''' <returns></returns>

@@ -2,7 +2,7 @@ Imports System.ComponentModel
 
 ''' <summary>
 ''' Checkable direction filter entry. Ticking or unticking raises OnHandleDirectionItemChecked with
-''' this item's DirectionValue, then PropertyChanged.
+''' this item's DirectionValue (unless IsFlagNotRaiseChange is set), then PropertyChanged.
 ''' </summary>
 Public Class DirectionItem
     Implements INotifyPropertyChanged, IDisposable
@@ -13,6 +13,11 @@ Public Class DirectionItem
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
     End Sub
 
+    ''' <summary>
+    ''' Set around a change made by code, so that the change is not reported back as a user's tick.
+    ''' </summary>
+    Public Property IsFlagNotRaiseChange As Boolean = False
+
     Private _IsCheckedDirection As Boolean
     Public Property IsCheckedDirection() As Boolean
         Get
@@ -20,9 +25,12 @@ Public Class DirectionItem
         End Get
         Set(ByVal value As Boolean)
             _IsCheckedDirection = value
-            ' This raises on every assignment, even when the value does not change. It sends
-            ' DirectionValue as it is now, so set DirectionValue before the item can be ticked.
-            RaiseEvent OnHandleDirectionItemChecked(DirectionValue, _IsCheckedDirection)
+            ' This raises on every assignment, even when the value does not change, unless
+            ' IsFlagNotRaiseChange is set (as FeatureItem.IsSelect does). It sends DirectionValue
+            ' as it is now, so set DirectionValue before the item can be ticked.
+            If Not IsFlagNotRaiseChange Then
+                RaiseEvent OnHandleDirectionItemChecked(DirectionValue, _IsCheckedDirection)
+            End If
             OnPropertyChanged("IsCheckedDirection")
         End Set
     End Property

@@ -33,6 +33,9 @@ Public Class GetMatchingRequest
     <Newtonsoft.Json.JsonPropertyAttribute(PropertyName:="section_vehicle")>
     Public Property SectionVehicle As SectionVehicleGetRequest
 
+    <Newtonsoft.Json.JsonPropertyAttribute(PropertyName:="section_lpr")>
+    Public Property SectionLPR As SectionLPRGetRequest
+
 End Class
 
 ''' <summary>

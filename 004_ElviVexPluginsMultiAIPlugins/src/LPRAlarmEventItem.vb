@@ -87,6 +87,120 @@ Public Class LPRAlarmEventItem
     End Property
 
     ''' <summary>
+    ''' matching_type of the watchlist: "platelist" or "mmclist"
+    ''' </summary>
+    Private _MatchingType As String
+    Public Property MatchingType() As String
+        Set(ByVal value As String)
+            _MatchingType = value
+        End Set
+        Get
+            Return _MatchingType
+        End Get
+    End Property
+    ''' <summary>
+    ''' Plate groups the watchlist matches
+    ''' </summary>
+    Private _TargetGroups As List(Of String)
+    Public Property TargetGroups() As List(Of String)
+        Set(ByVal value As List(Of String))
+            _TargetGroups = value
+        End Set
+        Get
+            Return _TargetGroups
+        End Get
+    End Property
+    ''' <summary>
+    ''' "registered-plate" or "unregistered-plate"
+    ''' </summary>
+    Private _MatchingRule As String
+    Public Property MatchingRule() As String
+        Set(ByVal value As String)
+            _MatchingRule = value
+        End Set
+        Get
+            Return _MatchingRule
+        End Get
+    End Property
+    Private _CountryCode As String
+    Public Property CountryCode() As String
+        Set(ByVal value As String)
+            _CountryCode = value
+        End Set
+        Get
+            Return _CountryCode
+        End Get
+    End Property
+    ''' <summary>
+    ''' The watchlist's issuing_entity
+    ''' </summary>
+    Private _StateCode As String
+    Public Property StateCode() As String
+        Set(ByVal value As String)
+            _StateCode = value
+        End Set
+        Get
+            Return _StateCode
+        End Get
+    End Property
+    ''' <summary>
+    ''' Speed in m/s, as the server sends it
+    ''' </summary>
+    Private _Speed As Double
+    Public Property Speed() As Double
+        Set(ByVal value As Double)
+            _Speed = value
+        End Set
+        Get
+            Return _Speed
+        End Get
+    End Property
+    Private _VehicleType As String
+    Public Property VehicleType() As String
+        Set(ByVal value As String)
+            _VehicleType = value
+        End Set
+        Get
+            Return _VehicleType
+        End Get
+    End Property
+    Private _VehicleColor As String
+    Public Property VehicleColor() As String
+        Set(ByVal value As String)
+            _VehicleColor = value
+        End Set
+        Get
+            Return _VehicleColor
+        End Get
+    End Property
+    Private _VehicleBrand As String
+    Public Property VehicleBrand() As String
+        Set(ByVal value As String)
+            _VehicleBrand = value
+        End Set
+        Get
+            Return _VehicleBrand
+        End Get
+    End Property
+    Private _VehicleModel As String
+    Public Property VehicleModel() As String
+        Set(ByVal value As String)
+            _VehicleModel = value
+        End Set
+        Get
+            Return _VehicleModel
+        End Get
+    End Property
+    Private _DayNight As String
+    Public Property DayNight() As String
+        Set(ByVal value As String)
+            _DayNight = value
+        End Set
+        Get
+            Return _DayNight
+        End Get
+    End Property
+    ''' <summary>
     ''' A new item always starts with an empty tooltip collection, so entries can be added
     ''' without a null check.
     ''' </summary>

@@ -9,7 +9,7 @@ Public Class LPRSearchViewModel
     Inherits ParentFilterControlViewModel
 #Region "Variables"
     Private _SelectedFilterItemCount As Integer
-    Private _LPRFilterData As ObservableCollection(Of LPRFilterDataItem)
+    Private _LPRFilterData As ObservableCollection(Of FilterDataItem)
     Private _LPRParam As LPRParam
 #End Region '#Region "Variables"
 
@@ -26,11 +26,11 @@ Public Class LPRSearchViewModel
         End Set
     End Property
 
-    Public Property LPRFilterData As ObservableCollection(Of LPRFilterDataItem)
+    Public Property LPRFilterData As ObservableCollection(Of FilterDataItem)
         Get
             Return _LPRFilterData
         End Get
-        Set(value As ObservableCollection(Of LPRFilterDataItem))
+        Set(value As ObservableCollection(Of FilterDataItem))
             _LPRFilterData = value
             OnPropertyChanged("LPRFilterData")
         End Set
@@ -55,7 +55,7 @@ Public Class LPRSearchViewModel
     Public Sub New()
         SelectedFilterItemCount = 0
         If (_LPRFilterData Is Nothing) Then
-            _LPRFilterData = New ObservableCollection(Of LPRFilterDataItem)
+            _LPRFilterData = New ObservableCollection(Of FilterDataItem)
         End If
 
         AddHandlerLPRParamSearch()
@@ -510,14 +510,14 @@ Public Class LPRSearchViewModel
             ' Max at the ceiling means no upper speed limit is applied.
             LPRParam.VehicleSpeed.MaxValue = LPRParam.MaxValueVehicleSpeed
 
-            LPRFilterData.Add(New LPRFilterDataItem With {
+            LPRFilterData.Add(New FilterDataItem With {
                               .DisplayText = My.Resources.LicensePlateTitle,
                               .ValueText = "licenseplate",
                               .Category = FeatureCategory.OtherType,
                               .Selected = False})
 
             For Each data In _LPRParam.Countries
-                LPRFilterData.Add(New LPRFilterDataItem With {
+                LPRFilterData.Add(New FilterDataItem With {
                                   .DisplayText = data.DisplayText,
                                   .ValueText = data.ValueText,
                                   .Category = FeatureCategory.Country,
@@ -527,7 +527,7 @@ Public Class LPRSearchViewModel
             ' States are loaded only for the "us" code.
             Dim states As List(Of DataItem) = Utilities.GetStates("us")
             For Each data In states
-                LPRFilterData.Add(New LPRFilterDataItem With {
+                LPRFilterData.Add(New FilterDataItem With {
                                   .DisplayText = data.DisplayText,
                                   .ValueText = data.ValueText,
                                   .Category = FeatureCategory.State,
@@ -535,20 +535,20 @@ Public Class LPRSearchViewModel
             Next
 
             For Each data In _LPRParam.DirectionItems
-                LPRFilterData.Add(New LPRFilterDataItem With {
+                LPRFilterData.Add(New FilterDataItem With {
                                   .DisplayText = data.DirectionText,
                                   .ValueText = data.DirectionValue,
                                   .Category = FeatureCategory.OtherType,
                                   .Selected = False})
             Next
 
-            LPRFilterData.Add(New LPRFilterDataItem With {
+            LPRFilterData.Add(New FilterDataItem With {
                               .DisplayText = My.Resources.MinVehicleSpeed,
                               .ValueText = "minspeed",
                               .Category = FeatureCategory.OtherType,
                               .Selected = False})
 
-            LPRFilterData.Add(New LPRFilterDataItem With {
+            LPRFilterData.Add(New FilterDataItem With {
                               .DisplayText = My.Resources.MaxVehicleSpeed,
                               .ValueText = "maxspeed",
                               .Category = FeatureCategory.OtherType,
@@ -556,7 +556,7 @@ Public Class LPRSearchViewModel
 
 
             For Each data In _LPRParam.VehicleTypeList
-                LPRFilterData.Add(New LPRFilterDataItem With {
+                LPRFilterData.Add(New FilterDataItem With {
                                   .DisplayText = data.DisplayStr,
                                   .ValueText = data.ValueRequest,
                                   .Category = FeatureCategory.LPRType,
@@ -564,7 +564,7 @@ Public Class LPRSearchViewModel
             Next
 
             For Each data In _LPRParam.VehicleColorList
-                LPRFilterData.Add(New LPRFilterDataItem With {
+                LPRFilterData.Add(New FilterDataItem With {
                                         .DisplayText = data.ToolTipText,
                                         .ValueText = data.ValueRequest,
                                         .Category = FeatureCategory.LPRColor,
@@ -577,7 +577,7 @@ Public Class LPRSearchViewModel
             For Each data In _LPRParam.VehicleBrands
                 ' Brand chips use DisplayText as their ValueText, so ClearFeatureItemSelected
                 ' and UpdateLPRParams match brands by display text.
-                LPRFilterData.Add(New LPRFilterDataItem With {
+                LPRFilterData.Add(New FilterDataItem With {
                                   .DisplayText = data.DisplayText,
                                   .ValueText = data.DisplayText,
                                   .Category = FeatureCategory.LPRBrand,
@@ -598,14 +598,14 @@ Public Class LPRSearchViewModel
             modelOfBrand = modelOfBrand.GroupBy(Function(x) New With {Key .DisplayText = x.DisplayText.ToLower()}).[Select](Function(x) x.FirstOrDefault()).OrderBy(Function(x) x.DisplayText).ToList()
 
             For Each data In modelOfBrand
-                LPRFilterData.Add(New LPRFilterDataItem With {
+                LPRFilterData.Add(New FilterDataItem With {
                                   .DisplayText = data.DisplayText,
                                   .ValueText = data.ValueText,
                                   .Category = FeatureCategory.LPRModel,
                                   .Selected = False})
             Next
 
-            LPRFilterData.Add(New LPRFilterDataItem With {
+            LPRFilterData.Add(New FilterDataItem With {
                               .DisplayText = My.Resources.DisplayTextWithColorImageOnly,
                               .ValueText = "blackwhiteimageonly",
                               .Category = FeatureCategory.OtherType,
@@ -709,7 +709,7 @@ Public Class LPRSearchViewModel
                              ' example, with the first brand chip at 40 and data [A, B, C]
                              ' where B exists, A goes in at 40 and C at 42.
                              If (Not LPRFilterData.Any(Function(p) (p.Category = category) AndAlso (p.ValueText.Equals(item.DisplayText)))) Then
-                                 LPRFilterData.Insert(index, New LPRFilterDataItem With {
+                                 LPRFilterData.Insert(index, New FilterDataItem With {
                                            .DisplayText = item.DisplayText,
                                           .ValueText = item.DisplayText,
                                           .Category = category,

@@ -645,7 +645,7 @@ Public Class LPRWatchlistViewModel
             Dim lstCameraInfo = CameraLPRWatchlistModel.CameraInfoList.Where(Function(x As CameraViewModel) (x.Capability IsNot Nothing AndAlso x.Capability.Contains(SystemType.LPR.ToString().ToLower()))).ToList() 'list of camera info to show in form camera search
             CameraLPRWatchlistModel.CameraInfoList = New ObservableCollection(Of CameraViewModel)(lstCameraInfo)
             For Each camera As CameraViewModel In CameraLPRWatchlistModel.CameraInfoList
-                AddHandler camera.OnHandleCheckedMapCameraItemWatchlist, AddressOf CheckedMapCameraItemWatchList
+                AddHandler camera.OnHandleMenuMapCameraItemChecked, AddressOf CheckedMapCameraItemWatchList
             Next
             CameraLPRWatchlistModel.AvailableCameraText = $"{My.Resources.AvailableCameras} ({CameraLPRWatchlistModel.CameraInfoList.Count()})"
             For Each cam In _CameraLPRWatchlistModel.SupportedCameraList
@@ -658,7 +658,7 @@ Public Class LPRWatchlistViewModel
             GetGroups()
 
 
-            _CameraLPRWatchlistModel.DisplaySelectedCamera(True)
+            _CameraLPRWatchlistModel.SetDisplayNumberCameraSelect(True)
 
         End If
     End Sub
@@ -703,7 +703,7 @@ Public Class LPRWatchlistViewModel
                 If _CameraLPRWatchlistModel.Servers IsNot Nothing Then
                     For Each srvItem As ServerViewModel In _CameraLPRWatchlistModel.Servers
                         For Each camera As CameraViewModel In srvItem.CameraInfo
-                            RemoveHandler camera.OnHandleCheckedMapCameraItemWatchlist, AddressOf CheckedMapCameraItemWatchList
+                            RemoveHandler camera.OnHandleMenuMapCameraItemChecked, AddressOf CheckedMapCameraItemWatchList
                         Next
                     Next
                 End If
@@ -897,7 +897,7 @@ Public Class LPRWatchlistViewModel
             For Each itemType As VehicleTypeItem In Me.LPRParam.VehicleTypeList
                 itemType.IsSelect = False
             Next
-            Dim vType As String = attributeResponseItem?.VehicleType
+            Dim vType As String = attributeResponseItem?.VehicleTypeList
             If (Not String.IsNullOrEmpty(vType)) Then
                 Dim attributeType As VehicleTypeItem = Me.LPRParam.VehicleTypeList.FirstOrDefault(Function(x As VehicleTypeItem) x.ValueRequest.Equals(vType))
                 If (attributeType IsNot Nothing) Then
@@ -911,18 +911,18 @@ Public Class LPRWatchlistViewModel
             For Each itemColor In Me.LPRParam.VehicleColorList
                 itemColor.IsSelect = False
             Next
-            Dim vColor As String = attributeResponseItem?.VehicleColor
+            Dim vColor As String = attributeResponseItem?.VehicleColorList
             If Not String.IsNullOrEmpty(vColor) Then
                 Dim attributeColor As VehicleColorItem = Me.LPRParam.VehicleColorList.FirstOrDefault(Function(x As VehicleColorItem) x.ValueRequest.Equals(vColor))
                 If (attributeColor IsNot Nothing) Then
                     attributeColor.IsSelect = True
                 End If
                 Dim contentControl As New WrapPanel With {.Orientation = Orientation.Horizontal}
-                Dim colorSelection = New ColorSelection() With {.BG = New BrushConverter().ConvertFrom(attributeResponseItem.VehicleColor)}
+                Dim colorSelection = New ColorSelection() With {.BG = New BrushConverter().ConvertFrom(attributeResponseItem.VehicleColorList)}
                 contentControl.Children.Add(colorSelection)
                 Dim attributeItemColor As New AttributeItem() With {
                     .FeatureItemTitle = $"{My.Resources.VehicleColor}:",
-                    .FeatureItemText = attributeResponseItem.VehicleColor,
+                    .FeatureItemText = attributeResponseItem.VehicleColorList,
                     .FeatureItemColor = New ContentControl() With {.Content = contentControl}
                 }
                 LPRAttributes.Add(attributeItemColor)
@@ -1059,7 +1059,7 @@ Public Class LPRWatchlistViewModel
                 Dim lprWatchItem = New LPRWatchListItem()
                 With lprWatchItem
                     .MatchingListName = If(Not String.IsNullOrEmpty(item.MatchingName), item.MatchingName, String.Empty)
-                    .MatchingListID = item.MatchingListID
+                    .MatchingListID = item.matching_list_id
                     .Cameras = item.Cameras
                     ' Any matching type other than "platelist" is loaded in vehicle-attribute
                     ' mode.
@@ -1329,7 +1329,7 @@ Public Class LPRWatchlistViewModel
                     For Each camera As CameraViewModel In CameraLPRWatchlistModel.CameraInfoList
                         Dim itemCamera As New CameraSectionItem()
                         itemCamera.CameraID = camera.CameraId
-                        itemCamera.SrvId = camera.ServerId
+                        itemCamera.SrvId = camera.SrvId
                         .Cameras.Add(itemCamera)
                     Next
                 End With
@@ -1560,7 +1560,7 @@ Public Class LPRWatchlistViewModel
                             camera.IsChecked = False
                             Continue For
                         End If
-                        Dim cameraSection As CameraSectionItem = item.Cameras.FirstOrDefault(Function(a) (a.CameraID.Equals(camera.CameraId) AndAlso a.SrvId.Equals(camera.ServerId)))
+                        Dim cameraSection As CameraSectionItem = item.Cameras.FirstOrDefault(Function(a) (a.CameraID.Equals(camera.CameraId) AndAlso a.SrvId.Equals(camera.SrvId)))
                         camera.IsChecked = cameraSection IsNot Nothing
                     Next
                 End If
@@ -1573,7 +1573,7 @@ Public Class LPRWatchlistViewModel
                 UpdateApperanceBySelectedItem(item, False)
                 _IsCheckedChangeData = True
                 If _CameraLPRWatchlistModel IsNot Nothing Then
-                    _CameraLPRWatchlistModel.DisplaySelectedCamera(False)
+                    _CameraLPRWatchlistModel.SetDisplayNumberCameraSelect(False)
                 End If
             Else
                 DeselectAllFeatureItem(item, True)

@@ -244,10 +244,10 @@ Partial Public Class LicensePlateEditControl
         bitmapImg.Freeze()
         _CurrenRotation = rotation
         'fix bug 27122
-        base64ImageString = BaseViewModel.ToBase64String(BaseViewModel.BitmapToImageSource(BaseViewModel.ConvertBitmapFromSource(bitmapImg)), ImageFormat.Jpeg)
+        base64ImageString = BaseViewModel.ToBase64String(BaseViewModel.BitmapToImageSource(BaseViewModel.BitmapFromSource(bitmapImg)), ImageFormat.Jpeg)
         ' The preview is the resized copy, while the base64 string above keeps the full-size
         ' image.
-        Return BaseViewModel.BitmapToImageSource(DirectCast(BaseViewModel.ResizeImage(BaseViewModel.ConvertBitmapFromSource(bitmapImg), New System.Drawing.Size(CInt(imageCanvas.Width), CInt(imageCanvas.Height))), System.Drawing.Bitmap))
+        Return BaseViewModel.BitmapToImageSource(DirectCast(BaseViewModel.ResizeImage(BaseViewModel.BitmapFromSource(bitmapImg), New System.Drawing.Size(CInt(imageCanvas.Width), CInt(imageCanvas.Height))), System.Drawing.Bitmap))
     End Function
 
     ''' <summary>

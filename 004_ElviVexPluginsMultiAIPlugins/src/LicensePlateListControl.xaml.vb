@@ -724,7 +724,7 @@ Public Class LicensePlateListControl
             gridWatchlistResult.Items.SortDescriptions.Clear()
 
             ' IsChecked binds TwoWay by default, so unchecking it also clears
-            ' FilterLicensePlateVM.IsValidityPeriod and disables the date picker.
+            ' FilterLicensePlateVM.SearchWithExpireDate and disables the date picker.
             ckValidityPeriod.IsChecked = False
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)

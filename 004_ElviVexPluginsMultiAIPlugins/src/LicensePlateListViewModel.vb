@@ -1516,6 +1516,56 @@ Public Class LicensePlateListViewModel
 
 #End Region
 
+#Region "Commands"
+
+    ''' <summary>
+    ''' Context menu of the results grid: parameter "3" exports the plate list as CSV, "0" as PDF.
+    ''' </summary>
+    Public ReadOnly Property ExportResultLPRCMD As ICommand = New RelayCommand(AddressOf ExportLicensePlates)
+    ''' <summary>
+    ''' Context menu of the header grid: reads the plate list from the server again.
+    ''' </summary>
+    Public ReadOnly Property ReloadFacesCMD As ICommand = New RelayCommand(Sub(parameter) GetLicensePlateFromServer(New CancellationTokenSource().Token))
+    ''' <summary>
+    ''' Context menu of the header grid: empties the list on screen (nothing is deleted).
+    ''' </summary>
+    Public ReadOnly Property ClearFacesHeaderCMD As ICommand = New RelayCommand(AddressOf ClearLicensePlateItems)
+
+    ''' <summary>
+    ''' Asks where to save, then writes the server's plate list for the current filter.
+    ''' </summary>
+    Private Sub ExportLicensePlates(parameter As Object)
+        Try
+            Dim isCSV As Boolean = "3".Equals(CStr(parameter))
+            Using saveFileDialog As New System.Windows.Forms.SaveFileDialog() With {.Title = My.Resources.Resources.SaveFileDialogTitle, .RestoreDirectory = True,
+                                                                                    .Filter = If(isCSV, "CSV File (.csv)|*.csv", "PDF File (.pdf)|*.pdf")}
+                If saveFileDialog.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then
+                    Return
+                End If
+                Dim isSuccess As Boolean
+                If isCSV Then
+                    isSuccess = LicensePlateExport.ExportCSV(Me.GetLicensePlateRequest(), saveFileDialog.FileName)
+                Else
+                    isSuccess = LicensePlateExport.ExportPDF(Me.GetLicensePlateRequest(), saveFileDialog.FileName, Me.IsVisibleOwner, Me.IsVisibleCountry)
+                End If
+                Utilities.ShowMessageBox(New MessageBoxUI(If(isSuccess, My.Resources.Resources.DisplayTextSaveSuccess, My.Resources.Resources.DisplayTextSaveFailure), My.Resources.Resources.LicensePlateTitle, Constants.MessageLayoutType.OKLayout, Nothing, Not isSuccess), False, True, 1)
+            End Using
+        Catch ex As Exception
+            Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+        End Try
+    End Sub
+
+    Private Sub ClearLicensePlateItems(parameter As Object)
+        Me.LicensePlateItems = New ObservableCollection(Of LicensePlateItem)
+        Me.TotalCount = 0
+        Me.LoadedCount = 0
+        If Me.HeaderItems IsNot Nothing AndAlso Me.HeaderItems.Any Then
+            Me.HeaderItems(0).IsEnableLinkDelete = False
+        End If
+    End Sub
+
+#End Region
+
 #Region "IDisposable Support"
 
     ''' <summary>

@@ -540,6 +540,37 @@ Public Class RequestAPI
 		Return Nothing
 	End Function
 
+	''' <summary>
+	''' Lists the LPR watchlists through the given client, or through the shared ClientAPI when
+	''' client is Nothing. Like GetPeopleWatchlist it replaces the caller's SectionLPR and SrvId.
+	''' </summary>
+	Public Function GetLPRWatchlist(itemRequest As GetMatchingRequest, client As DefaultClientApi) As SectionLPRGetResponse
+		Try
+			If client Is Nothing Then
+				client = ClientAPI
+			End If
+			itemRequest.SectionLPR = New SectionLPRGetRequest()
+			Dim url As String = client.GetInterfaceUrl("matchinglist/list", True, False, "")
+			itemRequest.SrvId = "9999"
+			Dim responseContent As String = client.PostMethodWithBodyRequest(url, itemRequest.ToJson())
+			Utilities.HasInternalServerError = False
+			If responseContent.Contains("S0001") Then
+				Utilities.HasInternalServerError = True
+			End If
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Dim result As SectionLPRGetResponse = JsonConvert.DeserializeObject(Of SectionLPRGetResponse)(responseContent)
+				responseContent = Nothing
+				If result IsNot Nothing AndAlso result.StatusBody IsNot Nothing AndAlso "true".Equals(result.StatusBody.Status) Then
+					Return result
+				End If
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+
 	Public Function GetMatchingFaceList(itemRequest As GetMatchingRequest) As SectionFaceGetResponse
 		Try
 			If ClientAPI Is Nothing Then
@@ -589,6 +620,31 @@ Public Class RequestAPI
 	End Function
 
 	''' <summary>
+	''' The same as the overload above, sent through the given client, or through the shared
+	''' ClientAPI when client is Nothing.
+	''' </summary>
+	Public Function DeleteMatchingList(section As String, matchingListID As String, client As DefaultClientApi) As DeleteMatchingResponse
+		Try
+			If client Is Nothing Then
+				client = ClientAPI
+			End If
+			Dim url As String = client.GetInterfaceUrl($"matchinglist/{section}/{"9999"}/{matchingListID}", True, False, "")
+			Dim responseContent As String = client.DeleteMethodWithQueryParameter(url)
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Dim result As DeleteMatchingResponse = JsonConvert.DeserializeObject(Of DeleteMatchingResponse)(responseContent)
+				responseContent = Nothing
+				If result IsNot Nothing AndAlso result.StatusBody IsNot Nothing AndAlso "true".Equals(result.StatusBody.Status) Then
+					Return result
+				End If
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+
+	''' <summary>
 	''' No return type is declared, so this returns Object: a SetMatchingResponse or Nothing. The
 	''' result is returned whenever it parses, regardless of Status.
 	''' </summary>
@@ -621,6 +677,156 @@ Public Class RequestAPI
 				responseContent = Nothing
 				' The result is returned whenever it parses. Callers must check its status.
 				If result IsNot Nothing Then
+					Return result
+				End If
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+#End Region
+#Region "License plates"
+	''' <summary>
+	''' Lists the registered plates that match the request's filters: POST licenseplate/list.
+	''' With get_csvfile "yes" the server also returns the list as a Base64 CSV file. The result
+	''' is returned only when its status is "true".
+	''' </summary>
+	Public Function GetLicensePlateList(itemRequest As GetLicensePlateRequest, Optional client As DefaultClientApi = Nothing) As GetLicensePlateResponse
+		Try
+			If client Is Nothing Then
+				client = ClientAPI
+			End If
+			Dim url As String = client.GetInterfaceUrl("licenseplate/list", True, False, "")
+			Dim responseContent As String = client.PostMethodWithBodyRequest(url, itemRequest.ToJson())
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Dim result As GetLicensePlateResponse = JsonConvert.DeserializeObject(Of GetLicensePlateResponse)(responseContent)
+				responseContent = Nothing
+				If result IsNot Nothing AndAlso result.StatusBody IsNot Nothing AndAlso "true".Equals(result.StatusBody.Status) Then
+					Return result
+				End If
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+
+	''' <summary>
+	''' Registers one plate, or a whole CSV file when only license_plate_csvfile is set: POST
+	''' licenseplate. Like SetMatchingList, the parsed result is returned whatever its status.
+	''' </summary>
+	Public Function SetLicensePlateList(itemRequest As SetLicensePlateRequest) As LicensePlateResultResponse
+		Try
+			Dim url As String = ClientAPI.GetInterfaceUrl("licenseplate", True, False, "")
+			Dim responseContent As String = ClientAPI.PostMethodWithBodyRequest(url, itemRequest.ToJson())
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Return JsonConvert.DeserializeObject(Of LicensePlateResultResponse)(responseContent)
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+
+	''' <summary>
+	''' Rewrites the plate with the given id: PUT licenseplate/{plateListID}. The parsed result is
+	''' returned whatever its status.
+	''' </summary>
+	Public Function UpdateLicensePlateList(itemRequest As SetLicensePlateRequest, plateListID As String) As BaseResponse
+		Try
+			Dim url As String = ClientAPI.GetInterfaceUrl($"licenseplate/{plateListID}", True, False, "")
+			Dim responseContent As String = ClientAPI.PutMethodWithBodyRequest(url, itemRequest.ToJson())
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Return JsonConvert.DeserializeObject(Of BaseResponse)(responseContent)
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+
+	''' <summary>
+	''' Deletes the plate with the given id: DELETE licenseplate/{plateListID}. Like
+	''' DeleteMatchingList, only a response with status "true" is returned.
+	''' </summary>
+	Public Function DeleteLicensePlateList(plateListID As String) As BaseResponse
+		Try
+			Dim url As String = ClientAPI.GetInterfaceUrl($"licenseplate/{plateListID}", True, False, "")
+			Dim responseContent As String = ClientAPI.DeleteMethodWithQueryParameter(url)
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Dim result As BaseResponse = JsonConvert.DeserializeObject(Of BaseResponse)(responseContent)
+				responseContent = Nothing
+				If result IsNot Nothing AndAlso result.StatusBody IsNot Nothing AndAlso "true".Equals(result.StatusBody.Status) Then
+					Return result
+				End If
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+
+	''' <summary>
+	''' Lists the plate groups: POST licenseplate/group/list with an empty body. The result is
+	''' returned only when its status is "true".
+	''' </summary>
+	Public Function GetLPRGroupList() As LPRGroupGetResponse
+		Try
+			Dim url As String = ClientAPI.GetInterfaceUrl("licenseplate/group/list", True, False, "")
+			Dim responseContent As String = ClientAPI.PostMethodWithBodyRequest(url, "")
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Dim result As LPRGroupGetResponse = JsonConvert.DeserializeObject(Of LPRGroupGetResponse)(responseContent)
+				responseContent = Nothing
+				If result IsNot Nothing AndAlso result.StatusBody IsNot Nothing AndAlso "true".Equals(result.StatusBody.Status) Then
+					Return result
+				End If
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+
+	''' <summary>
+	''' Adds a group (POST licenseplate/group) or, given its id, renames it (PUT
+	''' licenseplate/group/{groupID}). The parsed result is returned whatever its status.
+	''' </summary>
+	Public Function SetLPRGroup(itemRequest As LPRGroupSetRequest, Optional groupID As String = Nothing) As LPRGroupSetResponse
+		Try
+			Dim responseContent As String
+			If String.IsNullOrEmpty(groupID) Then
+				responseContent = ClientAPI.PostMethodWithBodyRequest(ClientAPI.GetInterfaceUrl("licenseplate/group", True, False, ""), itemRequest.ToJson())
+			Else
+				responseContent = ClientAPI.PutMethodWithBodyRequest(ClientAPI.GetInterfaceUrl($"licenseplate/group/{groupID}", True, False, ""), itemRequest.ToJson())
+			End If
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Return JsonConvert.DeserializeObject(Of LPRGroupSetResponse)(responseContent)
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+
+	''' <summary>
+	''' Deletes a group: DELETE licenseplate/group/{groupID}. Only a response with status "true" is
+	''' returned.
+	''' </summary>
+	Public Function DeleteLPRGroup(groupID As String) As BaseResponse
+		Try
+			Dim url As String = ClientAPI.GetInterfaceUrl($"licenseplate/group/{groupID}", True, False, "")
+			Dim responseContent As String = ClientAPI.DeleteMethodWithQueryParameter(url)
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Dim result As BaseResponse = JsonConvert.DeserializeObject(Of BaseResponse)(responseContent)
+				If result IsNot Nothing AndAlso result.StatusBody IsNot Nothing AndAlso "true".Equals(result.StatusBody.Status) Then
 					Return result
 				End If
 			End If

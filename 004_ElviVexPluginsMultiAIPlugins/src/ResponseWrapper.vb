@@ -249,6 +249,27 @@ Public Class ResponseWrapper
 
 
     ''' <summary>
+    ''' Looks up one registered plate, normally by PlateListID, and returns the first plate the
+    ''' server lists, or Nothing. With a server name the AI server of that name is asked,
+    ''' otherwise the current one.
+    ''' </summary>
+    Public Shared Function GetLicensePlateItemInformation(ByVal request As GetLicensePlateRequest, ByVal serverName As String) As LicensePlateDetailResponse
+        Try
+            Dim client As DefaultClientApi = Nothing
+            If Not String.IsNullOrEmpty(serverName) AndAlso PluginConfigUtils.AIServerConnections IsNot Nothing Then
+                client = Utilities.GetClientRequest(PluginConfigUtils.AIServerConnections.FirstOrDefault(Function(x) x.AIServer IsNot Nothing AndAlso serverName.Equals(x.AIServer.ServerName)))
+            End If
+            Dim result As GetLicensePlateResponse = RequestAPI.GetInstance().GetLicensePlateList(request, client)
+            If result IsNot Nothing AndAlso result.ResultBody IsNot Nothing AndAlso result.ResultBody.LicensePlateList IsNot Nothing Then
+                Return result.ResultBody.LicensePlateList.FirstOrDefault()
+            End If
+        Catch ex As Exception
+            Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+        End Try
+        Return Nothing
+    End Function
+
+    ''' <summary>
     ''' Awaits RequestAPI.InitialDefaultClientAPI with the given setting, which may be Nothing.
     ''' </summary>
     Public Shared Async Function InitAIServerConnection(Optional dataConnectionSetting As AIConnectionSetting = Nothing) As Threading.Tasks.Task(Of Boolean)

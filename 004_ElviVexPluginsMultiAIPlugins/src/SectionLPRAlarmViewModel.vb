@@ -56,7 +56,7 @@ Public Class SectionLPRAlarmViewModel
                                 {.AlarmType = Constants.SystemType.LPR,
                                  .IsCheckedEvent = False,
                                  .EventItemName = item.MatchingName,
-                                 .MatchingListId = item.MatchingListID,
+                                 .MatchingListId = item.matching_list_id,
                                  .Cameras = item.Cameras,
                                  .MatchingListName = item.MatchingName,
                                  .Matchingstatus = item.MatchingStatus,

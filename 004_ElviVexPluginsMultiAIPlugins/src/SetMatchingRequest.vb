@@ -1,6 +1,6 @@
 ''' <summary>
-''' Request to register matching entries for face, people or vehicle. Sections left as Nothing are
-''' omitted from the JSON, so one request can carry any subset of the three.
+''' Request to register matching entries for face, people, vehicle or licence plates. Sections left
+''' as Nothing are omitted from the JSON, so one request can carry any subset of them.
 ''' </summary>
 Public Class SetMatchingRequest
     Inherits BaseRequest
@@ -35,5 +35,11 @@ Public Class SetMatchingRequest
     ''' <remarks></remarks>
     <Newtonsoft.Json.JsonPropertyAttribute(PropertyName:="section_vehicle")>
     Public Property SectionVehicle As SectionVehicleSetRequest
+
+    ''' <summary>
+    ''' Licence-plate watchlist entry
+    ''' </summary>
+    <Newtonsoft.Json.JsonPropertyAttribute(PropertyName:="section_lpr")>
+    Public Property SectionLPR As SectionLPRSetRequest
 
 End Class

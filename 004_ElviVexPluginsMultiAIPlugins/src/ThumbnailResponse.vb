@@ -65,6 +65,16 @@ Public Class DetectInfoThumbnailResponse
     Public Property Direction As String
     <JsonProperty(PropertyName:="likelihood")>
     Public Property Likelihood As String
+    ''' <summary>
+    ''' Licence-plate attributes of an LPR thumbnail: the plate read, its country and its state, each
+    ''' with a likelihood.
+    ''' </summary>
+    <JsonProperty(PropertyName:="license_plate_number")>
+    Public Property LicensePlateNumber As LicensePlateNumberThumbnailResponse
+    <JsonProperty(PropertyName:="license_plate_country")>
+    Public Property LicensePlateCountry As LicensePlateCountryThumbnailResponse
+    <JsonProperty(PropertyName:="license_plate_state")>
+    Public Property LicensePlateState As StateThumbnailResponse
 
 
 End Class
