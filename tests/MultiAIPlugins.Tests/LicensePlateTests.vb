@@ -1,0 +1,262 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+Imports Newtonsoft.Json.Linq
+
+''' <summary>
+''' The licence-plate jobs as the plate list and the LPR watchlist send them, against an AI server
+''' on this machine: a listener on 127.0.0.1 that keeps the plates it is sent.
+''' </summary>
+Public Class LicensePlateTests
+    Implements IDisposable
+
+    Private ReadOnly _Server As New FakeAIServer()
+    Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), "lpr-tests-" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(_Folder)
+        ' The plug-in's own connection path, pointed at the local listener.
+        Dim connected = RequestAPI.InitialDefaultClientAPI(New AIConnectionSetting With {
+            .IPAddress = "127.0.0.1", .HttpPort = _Server.Port.ToString(), .HttpCheck = True,
+            .Username = String.Empty, .Password = String.Empty, .Version = "v1.0"}).Result
+        Assert.True(connected)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _Server.Dispose()
+        Directory.Delete(_Folder, True)
+    End Sub
+
+    ' LicensePlateListControl.ImportButton_Click: ReadCSVImportLPR, ConvertCSVtoBase64, then the
+    ' view model's import request, which carries only the file.
+    <Fact>
+    Public Sub PlatesImportedFromCsvAreRegisteredOnTheServer()
+        Dim csv = Path.Combine(_Folder, "plates.csv")
+        File.WriteAllLines(csv, {"license_plate_number,country,issuing_entity,owner_first_name,owner_last_name",
+                                 "L2N48322,CA,QC,John,Doe",
+                                 "ABC123,US,NY,""Smith, Jr."",Ann"})
+        Dim ok As Boolean
+        Dim workingCopy = Utilities.ReadCSVImportLPR(csv, ok)
+        Assert.True(ok)
+
+        Dim result = RequestAPI.GetInstance().SetLicensePlateList(New SetLicensePlateRequest With {.LicensePlateCSVFile = Utilities.ConvertCSVtoBase64(workingCopy)})
+        File.Delete(workingCopy)
+
+        Assert.Equal("true", result.StatusBody.Status)
+        Dim listed = RequestAPI.GetInstance().GetLicensePlateList(New GetLicensePlateRequest()).ResultBody.LicensePlateList
+        Assert.Equal({"L2N48322", "ABC123"}, listed.Select(Function(p) p.LicensePlateNumber))
+        Assert.Equal("Smith, Jr.", listed(1).OwnerFirstName)
+    End Sub
+
+    ' A row with an unclosed quote makes the read fail, so the control sends nothing.
+    <Fact>
+    Public Sub CsvWithMalformedRowIsRefusedBeforeAnythingIsSent()
+        Dim csv = Path.Combine(_Folder, "bad.csv")
+        File.WriteAllLines(csv, {"license_plate_number,country,issuing_entity,owner_first_name,owner_last_name",
+                                 "L2N48322,CA,QC,John,Doe",
+                                 "XYZ999,US,""NY,Ann,Lee"})
+        Dim ok As Boolean = True
+        Dim workingCopy = Utilities.ReadCSVImportLPR(csv, ok)
+
+        Assert.False(ok)
+        Assert.Null(workingCopy)
+        Assert.Empty(_Server.Requests)
+    End Sub
+
+    ' LicensePlateListViewModel.SaveDataChanged: a new record is added, a saved one updated by its
+    ' PlateListID; DeleteLicensePlates deletes by PlateListID.
+    <Fact>
+    Public Sub PlateAddedEditedAndDeleted()
+        Dim request As New SetLicensePlateRequest With {.LicensePlateNumber = "ABC123", .OwnerFirstName = "Ann", .GroupName = "Staff", .DeleteType = "physical"}
+        Dim added = RequestAPI.GetInstance().SetLicensePlateList(request)
+        Assert.Equal("true", added.StatusBody.Status)
+        Dim id = added.ResultBody.PlateListID
+
+        request.OwnerFirstName = "Anna"
+        Dim updated = RequestAPI.GetInstance().UpdateLicensePlateList(request, id)
+        Assert.Equal("true", updated.StatusBody.Status)
+        Dim plate = RequestAPI.GetInstance().GetLicensePlateList(New GetLicensePlateRequest With {.PlateListID = id}).ResultBody.LicensePlateList.Single()
+        Assert.Equal("Anna", plate.OwnerFirstName)
+        Assert.Equal("Staff", plate.GroupName)
+
+        Assert.NotNull(RequestAPI.GetInstance().DeleteLicensePlateList(id))
+        Assert.Empty(RequestAPI.GetInstance().GetLicensePlateList(New GetLicensePlateRequest()).ResultBody.LicensePlateList)
+        ' A second delete is refused by the server and comes back as Nothing.
+        Assert.Null(RequestAPI.GetInstance().DeleteLicensePlateList(id))
+    End Sub
+
+    ' LPRWatchlistViewModel.SearchLPRWatchingListByServer: the LPR section of the matching lists.
+    <Fact>
+    Public Sub LprWatchlistsAreListed()
+        _Server.Watchlists.Add(New JObject From {{"matching_list_id", "w1"}, {"matching_list_name", "Staff cars"},
+                                                 {"matching_type", "platelist"}, {"matching_rule", "registered-plate"},
+                                                 {"target_group_list", New JArray("Staff")}})
+
+        Dim response = RequestAPI.GetInstance().GetLPRWatchlist(New GetMatchingRequest(), Nothing)
+
+        Dim item = response.ResultBody.MatchingList.Single()
+        Assert.Equal("w1", item.matching_list_id)
+        Assert.Equal("Staff", item.TargetGroups.Single())
+        Dim sent = _Server.Requests.Single()
+        Assert.Equal("POST /ai/v1.0/matchinglist/list", sent.Key)
+        Assert.Equal("9999", CStr(sent.Value("srv_id")))
+        Assert.NotNull(sent.Value("section_lpr"))
+    End Sub
+
+    ' ExportResultLPRCMD with parameter 3 (CSV) and 0 (PDF).
+    <Fact>
+    Public Sub PlateListIsExportedToCsvAndPdf()
+        For i As Integer = 1 To 60
+            RequestAPI.GetInstance().SetLicensePlateList(New SetLicensePlateRequest With {.LicensePlateNumber = $"PLATE{i:00}", .OwnerLastName = "Doe", .ExpireDate = "2030-01-20 10:00"})
+        Next
+        Dim csv = Path.Combine(_Folder, "export.csv")
+        Dim pdf = Path.Combine(_Folder, "export.pdf")
+
+        Assert.True(LicensePlateExport.ExportCSV(New GetLicensePlateRequest(), csv))
+        Assert.True(LicensePlateExport.ExportPDF(New GetLicensePlateRequest(), pdf, True, True))
+
+        Dim lines = File.ReadAllLines(csv)
+        Assert.Equal(61, lines.Length)
+        Assert.StartsWith("PLATE01,", lines(1))
+        Assert.Equal("yes", CStr(_Server.Requests.Last(Function(r) r.Key.EndsWith("/licenseplate/list") AndAlso r.Value("get_csvfile") IsNot Nothing).Value("get_csvfile")))
+        ' 60 rows do not fit one landscape page: the table goes on over three pages.
+        Using document = PdfSharp.Pdf.IO.PdfReader.Open(pdf, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+            Assert.Equal(3, document.PageCount)
+        End Using
+    End Sub
+
+    ' A server that sends no CSV file leaves no export behind.
+    <Fact>
+    Public Sub CsvExportFailsWhenServerSendsNoFile()
+        _Server.SendsCsvFile = False
+        Dim csv = Path.Combine(_Folder, "export.csv")
+
+        Assert.False(LicensePlateExport.ExportCSV(New GetLicensePlateRequest(), csv))
+        Assert.False(File.Exists(csv))
+    End Sub
+
+    ''' <summary>
+    ''' The AI server's plate-list, LPR matching-list paths, kept in memory. Every request is
+    ''' recorded with its path and JSON body.
+    ''' </summary>
+    Private Class FakeAIServer
+        Implements IDisposable
+
+        Private ReadOnly _Listener As New HttpListener()
+        Private ReadOnly _Plates As New List(Of JObject)
+        Public ReadOnly Property Port As Integer
+        Public ReadOnly Property Requests As New List(Of KeyValuePair(Of String, JObject))
+        Public ReadOnly Property Watchlists As New List(Of JObject)
+        Public Property SendsCsvFile As Boolean = True
+
+        Public Sub New()
+            Dim probe As New TcpListener(IPAddress.Loopback, 0)
+            probe.Start()
+            Port = CType(probe.LocalEndpoint, IPEndPoint).Port
+            probe.Stop()
+            _Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
+            _Listener.Start()
+            Dim thread As New Thread(AddressOf Serve) With {.IsBackground = True}
+            thread.Start()
+        End Sub
+
+        Private Sub Serve()
+            While _Listener.IsListening
+                Dim context As HttpListenerContext
+                Try
+                    context = _Listener.GetContext()
+                Catch ex As HttpListenerException
+                    Return
+                Catch ex As ObjectDisposedException
+                    Return
+                End Try
+                Dim body As String
+                Using reader As New StreamReader(context.Request.InputStream)
+                    body = reader.ReadToEnd()
+                End Using
+                Dim json = If(String.IsNullOrWhiteSpace(body), New JObject(), JObject.Parse(body))
+                Dim route = context.Request.HttpMethod & " " & context.Request.Url.AbsolutePath
+                SyncLock Requests
+                    Requests.Add(New KeyValuePair(Of String, JObject)(route, json))
+                End SyncLock
+                Dim reply = Answer(route, json)
+                Dim bytes = Encoding.UTF8.GetBytes(reply.ToString())
+                context.Response.ContentType = "application/json"
+                context.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                context.Response.Close()
+            End While
+        End Sub
+
+        Private Function Answer(route As String, json As JObject) As JObject
+            Dim parts = route.Split(" "c)
+            Dim segments = parts(1).Split({"/"c}, StringSplitOptions.RemoveEmptyEntries).Skip(2).ToArray()
+            Dim path = String.Join("/", segments)
+            SyncLock _Plates
+                If parts(0) = "POST" AndAlso path = "licenseplate" Then
+                    If json("license_plate_csvfile") IsNot Nothing Then
+                        Dim rows = Encoding.UTF8.GetString(Convert.FromBase64String(CStr(json("license_plate_csvfile")))).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+                        For Each row In rows.Skip(1)
+                            Dim fields = CsvFields(row)
+                            AddPlate(New JObject From {{"license_plate_number", fields(0)}, {"country", fields(1)}, {"issuing_entity", fields(2)},
+                                                       {"owner_first_name", fields(3)}, {"owner_last_name", fields(4)}})
+                        Next
+                        Return Status(True)
+                    End If
+                    Dim id = AddPlate(json)
+                    Dim added = Status(True)
+                    added("result_body") = New JObject From {{"plate_list_id", id}}
+                    Return added
+                ElseIf parts(0) = "POST" AndAlso path = "licenseplate/list" Then
+                    Dim found = _Plates.Where(Function(p) json("plate_list_id") Is Nothing OrElse CStr(p("plate_list_id")) = CStr(json("plate_list_id"))).ToList()
+                    Dim result As New JObject From {{"license_plate_list", New JArray(found)}}
+                    If CStr(json("get_csvfile")) = "yes" AndAlso SendsCsvFile Then
+                        Dim csv = "license_plate_number,owner_last_name,expire_date" & vbCrLf &
+                                  String.Join(vbCrLf, found.Select(Function(p) $"{p("license_plate_number")},{p("owner_last_name")},{p("expire_date")}"))
+                        result("license_plate_csvfile") = Convert.ToBase64String(Encoding.UTF8.GetBytes(csv))
+                    End If
+                    Dim listed = Status(True)
+                    listed("result_body") = result
+                    Return listed
+                ElseIf segments.Length = 2 AndAlso segments(0) = "licenseplate" Then
+                    Dim plate = _Plates.FirstOrDefault(Function(p) CStr(p("plate_list_id")) = segments(1))
+                    If plate Is Nothing Then Return Status(False)
+                    If parts(0) = "DELETE" Then
+                        _Plates.Remove(plate)
+                    Else
+                        plate.Merge(json)
+                    End If
+                    Return Status(True)
+                ElseIf parts(0) = "POST" AndAlso path = "matchinglist/list" AndAlso json("section_lpr") IsNot Nothing Then
+                    Dim listed = Status(True)
+                    listed("result_body") = New JObject From {{"result_count", Watchlists.Count}, {"matching_list", New JArray(Watchlists)}}
+                    Return listed
+                End If
+            End SyncLock
+            Return Status(False)
+        End Function
+
+        Private Shared Function CsvFields(row As String) As String()
+            Using parser As New Microsoft.VisualBasic.FileIO.TextFieldParser(New StringReader(row)) With {
+                .TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited, .Delimiters = {","}}
+                Return parser.ReadFields()
+            End Using
+        End Function
+
+        Private Function AddPlate(plate As JObject) As String
+            Dim id = Guid.NewGuid().ToString("N")
+            plate("plate_list_id") = id
+            _Plates.Add(plate)
+            Return id
+        End Function
+
+        Private Shared Function Status(isSuccess As Boolean) As JObject
+            Return New JObject From {{"status_body", New JObject From {{"status", If(isSuccess, "true", "false")}}}}
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _Listener.Close()
+        End Sub
+    End Class
+End Class
