@@ -77,8 +77,10 @@ Public Class LicensePlateExport
     End Function
 
     Private Shared Sub WritePDFTable(fileName As String, title As String, headers As List(Of String), rows As List(Of List(Of String)))
+        ' PDFsharp finds no fonts by itself: its fail-safe resolver gives every face the Segoe WP
+        ' fonts the package ships, so the export needs no font installed on the machine.
         If GlobalFontSettings.FontResolver Is Nothing Then
-            GlobalFontSettings.FontResolver = New FileFontResolver()
+            GlobalFontSettings.FontResolver = New PdfSharp.Snippets.Font.FailsafeFontResolver()
         End If
         Const margin As Double = 30
         Const rowHeight As Double = 18
@@ -135,34 +137,4 @@ Public Class LicensePlateExport
             x += columnWidth
         Next
     End Sub
-
-    ''' <summary>
-    ''' Gives PDFsharp one TrueType font from the machine for every face: Arial from the Windows
-    ''' fonts folder, else DejaVu Sans or the first font found under /usr/share/fonts. Bold is
-    ''' simulated by PDFsharp.
-    ''' </summary>
-    Private Class FileFontResolver
-        Implements IFontResolver
-
-        Private Shared Function FindFontFile() As String
-            Dim windowsFont As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Fonts), "arial.ttf")
-            If File.Exists(windowsFont) Then Return windowsFont
-            Const unixFonts As String = "/usr/share/fonts"
-            If Directory.Exists(unixFonts) Then
-                Dim files = Directory.GetFiles(unixFonts, "*.ttf", SearchOption.AllDirectories)
-                Return If(files.FirstOrDefault(Function(f) Path.GetFileName(f).Equals("DejaVuSans.ttf")), files.FirstOrDefault())
-            End If
-            Return Nothing
-        End Function
-
-        Public Function ResolveTypeface(familyName As String, bold As Boolean, italic As Boolean) As FontResolverInfo Implements IFontResolver.ResolveTypeface
-            Dim fontFile As String = FindFontFile()
-            If fontFile Is Nothing Then Return Nothing
-            Return New FontResolverInfo(fontFile, bold, italic)
-        End Function
-
-        Public Function GetFont(faceName As String) As Byte() Implements IFontResolver.GetFont
-            Return File.ReadAllBytes(faceName)
-        End Function
-    End Class
 End Class

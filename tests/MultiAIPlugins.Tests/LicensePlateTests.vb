@@ -7,8 +7,10 @@ Imports Newtonsoft.Json.Linq
 
 ''' <summary>
 ''' The licence-plate jobs as the plate list and the LPR watchlist send them, against an AI server
-''' on this machine: a listener on 127.0.0.1 that keeps the plates it is sent.
+''' on this machine: a listener on 127.0.0.1 that keeps the plates it is sent. RequestAPI's client
+''' is shared, so tests that point it at a server of their own run in one collection, not side by side.
 ''' </summary>
+<Collection("RequestAPI.ClientAPI")>
 Public Class LicensePlateTests
     Implements IDisposable
 
