@@ -12,24 +12,25 @@ Imports Newtonsoft.Json.Linq
 ''' </summary>
 <Collection("RequestAPI.ClientAPI")>
 Public Class LicensePlateTests
-    Implements IDisposable
+    Implements IAsyncLifetime
 
     Private ReadOnly _Server As New FakeAIServer()
     Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), "lpr-tests-" & Guid.NewGuid().ToString("N"))
 
-    Public Sub New()
+    Public Async Function InitializeAsync() As Task Implements IAsyncLifetime.InitializeAsync
         Directory.CreateDirectory(_Folder)
         ' The plug-in's own connection path, pointed at the local listener.
-        Dim connected = RequestAPI.InitialDefaultClientAPI(New AIConnectionSetting With {
+        Dim connected = Await RequestAPI.InitialDefaultClientAPI(New AIConnectionSetting With {
             .IPAddress = "127.0.0.1", .HttpPort = _Server.Port.ToString(), .HttpCheck = True,
-            .Username = String.Empty, .Password = String.Empty, .Version = "v1.0"}).Result
+            .Username = String.Empty, .Password = String.Empty, .Version = "v1.0"})
         Assert.True(connected)
-    End Sub
+    End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Function DisposeAsync() As Task Implements IAsyncLifetime.DisposeAsync
         _Server.Dispose()
         Directory.Delete(_Folder, True)
-    End Sub
+        Return Task.CompletedTask
+    End Function
 
     ' LicensePlateListControl.ImportButton_Click: ReadCSVImportLPR, ConvertCSVtoBase64, then the
     ' view model's import request, which carries only the file.
