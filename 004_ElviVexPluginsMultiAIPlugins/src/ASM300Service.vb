@@ -61,13 +61,13 @@ Public Class ASM300Service
                 ' The SDK call is expected to fill the variable passed in, and whatever it holds
                 ' afterwards is what gets cached.
                 PluginSDK.GetEquipmentList(equipments)
-                PluginCacheProvider.Set(key:="ASM300EquipmentList", value:=equipments)
+                PluginCacheProvider.Set(key:="ASM300EquipmentList", data:=equipments)
             End If
 
             Dim available = PluginCacheProvider.Get(Of System.Collections.ObjectModel.Collection(Of Integer))(key:="ASM300AvailableCameras")
             If available Is Nothing Then
                 PluginSDK.GetAvailableCameras(True, available)
-                PluginCacheProvider.Set(key:="ASM300AvailableCameras", value:=available)
+                PluginCacheProvider.Set(key:="ASM300AvailableCameras", data:=available)
             End If
 
 
@@ -106,7 +106,7 @@ Public Class ASM300Service
             End If
 
 
-            PluginCacheProvider.Set(key:="ASM300CameraList", value:=cameras)
+            PluginCacheProvider.Set(key:="ASM300CameraList", data:=cameras)
             ' The whole list is serialized into the log each time it is rebuilt, but not on a
             ' cache hit.
             Logger.WriteInfo($"GetCameras {JsonConvert.SerializeObject(cameras)}")
@@ -159,7 +159,7 @@ Public Class ASM300Service
             ' once the cache entry is gone.
             If commands Is Nothing Then
                 PluginSDK.GetAvailableCommands(commands)
-                PluginCacheProvider.Set(key:="ASM300AvailableCommands", value:=commands)
+                PluginCacheProvider.Set(key:="ASM300AvailableCommands", data:=commands)
             End If
 
             Return commands

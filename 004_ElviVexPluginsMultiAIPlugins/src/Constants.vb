@@ -47,8 +47,10 @@ Public Class Constants
         limo = 13
         navy = 14
         gold = 15
+        golden = 16
+        violet = 17
         ''' <summary>
-        ''' Unknown sits at 99, apart from the colours 0 to 15, so new colours can take 16 onward
+        ''' Unknown sits at 99, apart from the colours 0 to 17, so new colours can take 18 onward
         ''' without meeting it.
         ''' </summary>
         Unknown = 99
@@ -59,6 +61,8 @@ Public Class Constants
         Ascending = 1
         Similarity = 2
         Relevance = 3
+        Newest = Descending
+        Oldest = Ascending
     End Enum
 
     Public Enum FeatureCategory
@@ -71,6 +75,14 @@ Public Class Constants
         Beard = 7
         FaceMask = 8
         PeopleFeature = 9
+        Country = 10
+        LPRBrand = 11
+        LPRColor = 12
+        LPRModel = 13
+        LPRType = 14
+        OtherType = 15
+        Shoes = 16
+        State = 17
     End Enum
 
     Public Enum GenderValue As Int32
@@ -140,6 +152,14 @@ Public Class Constants
         PeopleCount
         Other
         Anomaly
+        AccessControl
+        Bag
+        BarricadePlateRead
+        BarricadeReadError
+        Gunshot
+        ObjectType
+        OtherLabel
+        VCA
     End Enum
     ''' <summary>
     ''' Names and values match the first four SystemType members, Face = 1 through Vehicle = 3; an
@@ -193,6 +213,14 @@ Public Class Constants
         FaceWatchlistMenu
         FaceRegistration
         RecordingFaceSearch
+        CameraInfo
+        CooperatedSearch
+        Forensic
+        ImageAnalysis
+        LPRWatchlistMenu
+        Live
+        MainView
+        PlugIn
     End Enum
     Public Enum ReportType As Integer
         Common
@@ -213,6 +241,9 @@ Public Class Constants
         None
         Edit
         AddNew
+        Add = AddNew
+        EditData = Edit
+        ModifiedData = Edit
     End Enum
     Public Enum ImageFaceSearchIndex
         FaceImage1 = 1
@@ -238,6 +269,7 @@ Public Class Constants
         Region_Map
         Region_Alarm
         Button
+        Camera = CameraItem
 
     End Enum
 
@@ -280,6 +312,7 @@ Public Class Constants
         Only_Bike
         Other
         Animal
+        DefaultValue
     End Enum
     Public Enum FilterSearchItemType As Integer
         None
@@ -294,6 +327,11 @@ Public Class Constants
         OtherAlarmEvent = 9
         ServerSearch = 9
         AnomalySearch = 10
+        _None = None
+        AccessControlEvent = 11
+        LPREvent = 12
+        LPRSearch = 13
+        VCAEvent = 14
     End Enum
 
     Public Enum FilterTypeInEventMonitor As Integer
@@ -332,6 +370,7 @@ Public Class Constants
         RecordingSearch
         PeopleWatchlist
         VehicleWatchlist
+        LPRWatchlist
     End Enum
     Public Enum EventMonitorTabSelected As Integer
         None = 100

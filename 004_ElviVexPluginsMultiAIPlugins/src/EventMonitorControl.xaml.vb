@@ -1123,7 +1123,7 @@ Public Class EventMonitorControl
             CType(Me.DataContext, EventMonitorViewModel).SearchAlarmBySearchButton()
             Me.PastEventResultControl.FlagSearchByFilter = True
             Me.PastEventResultControl.SearchPastFilterClicked()
-            If _ViewModel.PastEventResultModel.ModeDisplayItemSelected.ModeDisplayType = Constants.ModeDisplayPastEventType.Default OrElse Not _ViewModel.FacePastEventModel.IsOnFilter Then
+            If _ViewModel.PastEventResultModel.ModeDisplayItemSelected.ModeDisplayType = Constants.ModeDisplayType.List OrElse Not _ViewModel.FacePastEventModel.IsOnFilter Then
                 PastEventResultControl.gridLoadMore.Visibility = Visibility.Visible
             End If
 

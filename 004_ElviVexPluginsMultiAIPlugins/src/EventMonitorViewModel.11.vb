@@ -148,16 +148,6 @@ Partial Public Class EventMonitorViewModel
 
 #End Region
 
-#Region "Update Alarm Item"
-    Private Async Sub UpdateDetailAlarmItem2(ByVal alarmItem As AlarmItemViewModel)
-        ' Runs the row lookup as a separate task, so the caller does not wait for it.
-        Await Task.Factory.StartNew(Sub()
-                                        SearchAlarmItemRowResult(alarmItem)
-                                    End Sub)
-    End Sub
-
-#End Region
-
 #End Region
 
 End Class

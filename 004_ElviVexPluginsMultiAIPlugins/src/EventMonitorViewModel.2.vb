@@ -101,11 +101,6 @@ Partial Public Class EventMonitorViewModel
             OnPropertyChanged("IsExpandFilterSearch")
         End Set
     End Property
-    ''' <summary>
-    ''' This stays Nothing until GetAllFaceRegisteredItem gets a successful response that
-    ''' carries a MatchingList.
-    ''' </summary>
-    Private Property DetailFaceAlamList As List(Of SectionFaceGetResponseItem) = Nothing
     Private _CurrentLocationPoint As Point
     Public Property TempResult As New List(Of AlarmItemViewModel)
 

@@ -15,9 +15,9 @@ Partial Public Class EventMonitorViewModel
     ' Export Video Player VIPlayback SVI/WSVI
     Private Sub ExportVIPlaybackVideoPlayer(cameras As List(Of Integer), startTime As DateTime, endTime As DateTime)
         ' This only raises the export event with the given cameras and time range; the export
-        ' itself is done by handlers of OnHandleExportVideoClipEvent. With no handler
+        ' itself is done by handlers of OnHandleExportVideoClip. With no handler
         ' attached, RaiseEvent does nothing.
-        RaiseEvent OnHandleExportVideoClipEvent(cameras, startTime, endTime)
+        RaiseEvent OnHandleExportVideoClip(cameras, startTime, endTime)
     End Sub
 
 #Region "Validate"
@@ -33,13 +33,13 @@ Partial Public Class EventMonitorViewModel
     End Sub
     ' Get object Selected tab Face control
     Private Sub GetDetailFaceAlarmItem(ByRef detailFaceAlarmItem As SectionFaceGetResponseItem, matchingListId As String)
-        ' Only the first face match of each alarm is compared with matchingListId. Any
+        ' Each registered face's matching_list_id is compared with matchingListId. Any
         ' exception in the query is logged and leaves detailFaceAlarmItem unchanged.
         Try
             If DetailFaceAlamList IsNot Nothing Then
                 ' FirstOrDefault returns Nothing when no alarm matches, which overwrites the
                 ' value passed in.
-                detailFaceAlarmItem = (From selectedAlarm As SectionFaceGetResponseItem In DetailFaceAlamList Where selectedAlarm.FaceMatches.FirstOrDefault().MatchResultId.Equals(matchingListId)).FirstOrDefault()
+                detailFaceAlarmItem = (From selectedAlarm As SectionFaceGetResponseItem In DetailFaceAlamList Where selectedAlarm.matching_list_id.Equals(matchingListId)).FirstOrDefault()
             End If
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
@@ -90,7 +90,7 @@ Partial Public Class EventMonitorViewModel
     ' Refresh filter control after adding/watchlist successfully
     Private Sub RefreshFilterControl(filterSystemType As SystemType)
         ' Handlers refresh the border colour of the filter control for the given system type.
-        RaiseEvent OnHandleRefreshBorderBrushColorEvent(filterSystemType)
+        RaiseEvent OnHandleRefreshBorderBrushColor(filterSystemType)
     End Sub
 #End Region
 
@@ -405,7 +405,7 @@ Partial Public Class EventMonitorViewModel
                     Me.IsPastEventOpen = True
                     Me.IsLiveEventOpen = False
             End Select
-            RaiseEvent OnHandleEventMonitorSizeChangedEvent()
+            RaiseEvent OnHandleEventMonitorSizeChanged()
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
@@ -638,7 +638,7 @@ Partial Public Class EventMonitorViewModel
                 PastEventResultModel.CloseDetailAlarmItem(True)
                 StopThreadGetAlarmBackground()
             End If
-            RaiseEvent OnHandleScrollToTopEvent()
+            RaiseEvent OnHandleScrollToTop()
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
@@ -696,7 +696,7 @@ Partial Public Class EventMonitorViewModel
                         AnomalyPastEventModel.ResetValueToDefault()
                     End If
             End Select
-            RaiseEvent OnHandleEventMonitorSizeChangedEvent()
+            RaiseEvent OnHandleEventMonitorSizeChanged()
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try

@@ -101,6 +101,11 @@ Partial Public Class EventMonitorViewModel
 
     End Sub
 
+    ' Runs SearchAlarmRequest off the UI thread; it sleeps and marshals to the dispatcher itself.
+    Private Function InitializeSearchAlarmTask(token As CancellationToken, scrollFlag As Boolean) As Task
+        Return Task.Run(Sub() SearchAlarmRequest(token, scrollFlag))
+    End Function
+
 #Region "Search alarm request"
     'CHG: Separated function, single responsibility
     Private Function SearchResultAlarmRequest(token As CancellationToken, request As AlarmSearchResultRequest, Optional scrollFlag As Boolean = False, Optional searchLatestSessionID As String = Nothing) As AlarmsResultResponse

@@ -74,10 +74,10 @@ Partial Public Class EventMonitorViewModel
             Select Case alarmItem.[GetType]()
                 Case GetType(FaceAlarmViewModel)
                     If DetailFaceAlamList IsNot Nothing Then
-                        ' This takes the first detail entry whose MatchingListId is contained
+                        ' This takes the first detail entry whose matching_list_id is contained
                         ' in the alarm's MatchingListId. If none matches, Nothing is passed
                         ' on. If DetailFaceAlamList is Nothing, no detail is set at all.
-                        faceGetResponseItem = DetailFaceAlamList.FirstOrDefault(Function(item) CType(alarmItem, FaceAlarmViewModel).MatchingListId IsNot Nothing AndAlso item.MatchingListId IsNot Nothing AndAlso CType(alarmItem, FaceAlarmViewModel).MatchingListId.Contains(item.MatchingListId))
+                        faceGetResponseItem = DetailFaceAlamList.FirstOrDefault(Function(item) CType(alarmItem, FaceAlarmViewModel).MatchingListId IsNot Nothing AndAlso item.matching_list_id IsNot Nothing AndAlso CType(alarmItem, FaceAlarmViewModel).MatchingListId.Contains(item.matching_list_id))
                         CType(alarmItem, FaceAlarmViewModel).SetDetailFaceAlarmItem(alarmItem, faceGetResponseItem, True)
                     End If
                 Case GetType(PeopleAlarmViewModel)

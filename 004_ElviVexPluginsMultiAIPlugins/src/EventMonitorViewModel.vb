@@ -17,12 +17,12 @@ Partial Public Class EventMonitorViewModel
 
 #Region "Event"
     'Event to Excute AlarmItem export video 
-    Public Event OnHandleExportVideoClip(ByVal model As AlarmItemViewModel)
-    Public Event OnHandleEventMonitorSizeChanged(ByVal baseControlWidth As Double, ByVal baseControlHeight As Double)
-    Public Event OnHandleScrollToTop()
-    Public Event OnHandleRefreshBorderBrushColor()
-    Public Event OnHandleGetCurrentViewData(ByVal isFace As Boolean)
-    Public Event OnHandleFilterItemSizeChanged()
+    Public Event OnHandleExportVideoClip As OnHandleExportVideoClipEventHandler
+    Public Event OnHandleEventMonitorSizeChanged As OnHandleEventMonitorSizeChangedEventHandler
+    Public Event OnHandleScrollToTop As OnHandleScrollToTopEventHandler
+    Public Event OnHandleRefreshBorderBrushColor As OnHandleRefreshBorderBrushColorEventHandler
+    Public Event OnHandleGetCurrentViewData As OnHandleGetCurrentViewDataEventHandler
+    Public Event OnHandleFilterItemSizeChanged As OnHandleFilterItemSizeChangedEventHandler
 #End Region
     ''' <summary>
     ''' Shared, so there is one token source per process for every instance of this view model.

@@ -7,10 +7,10 @@ Public Class HttpWebRequestV2
     Public Sub New()
     End Sub
 
-    Private Function GetWebRequest(uri As String) As HttpWebRequest
-        Dim req As HttpWebRequest
+    Private Function GetWebRequest(uri As String) As System.Net.HttpWebRequest
+        Dim req As System.Net.HttpWebRequest
 
-        req = CType(WebRequest.Create(uri), HttpWebRequest)
+        req = CType(WebRequest.Create(uri), System.Net.HttpWebRequest)
         req.AutomaticDecompression = DecompressionMethods.GZip Or DecompressionMethods.Deflate
         req.KeepAlive = False
 
@@ -43,7 +43,7 @@ Public Class HttpWebRequestV2
     End Function
 
     Public Function GetRequestWithQueryParameter(uri As String) As String
-        Dim request As HttpWebRequest
+        Dim request As System.Net.HttpWebRequest
         Dim responseBodyText As String
 
         request = GetWebRequest(uri)

@@ -516,7 +516,7 @@ Public Class LPRSearchViewModel
                               .Category = FeatureCategory.OtherType,
                               .Selected = False})
 
-            For Each data In _LPRParam.Countries
+            For Each data As DataItem In _LPRParam.Countries
                 LPRFilterData.Add(New LPRFilterDataItem With {
                                   .DisplayText = data.DisplayText,
                                   .ValueText = data.ValueText,
@@ -526,7 +526,7 @@ Public Class LPRSearchViewModel
 
             ' States are loaded only for the "us" code.
             Dim states As List(Of DataItem) = Utilities.GetStates("us")
-            For Each data In states
+            For Each data As DataItem In states
                 LPRFilterData.Add(New LPRFilterDataItem With {
                                   .DisplayText = data.DisplayText,
                                   .ValueText = data.ValueText,
@@ -534,7 +534,7 @@ Public Class LPRSearchViewModel
                                   .Selected = False})
             Next
 
-            For Each data In _LPRParam.DirectionItems
+            For Each data As DirectionItem In _LPRParam.DirectionItems
                 LPRFilterData.Add(New LPRFilterDataItem With {
                                   .DisplayText = data.DirectionText,
                                   .ValueText = data.DirectionValue,
@@ -555,7 +555,7 @@ Public Class LPRSearchViewModel
                               .Selected = False})
 
 
-            For Each data In _LPRParam.VehicleTypeList
+            For Each data As VehicleTypeItem In _LPRParam.VehicleTypeList
                 LPRFilterData.Add(New LPRFilterDataItem With {
                                   .DisplayText = data.DisplayStr,
                                   .ValueText = data.ValueRequest,
@@ -563,7 +563,7 @@ Public Class LPRSearchViewModel
                                   .Selected = False})
             Next
 
-            For Each data In _LPRParam.VehicleColorList
+            For Each data As VehicleColorItem In _LPRParam.VehicleColorList
                 LPRFilterData.Add(New LPRFilterDataItem With {
                                         .DisplayText = data.ToolTipText,
                                         .ValueText = data.ValueRequest,
@@ -574,7 +574,7 @@ Public Class LPRSearchViewModel
 
             Dim modelOfBrand As New List(Of DataItem)
 
-            For Each data In _LPRParam.VehicleBrands
+            For Each data As DataItem In _LPRParam.VehicleBrands
                 ' Brand chips use DisplayText as their ValueText, so ClearFeatureItemSelected
                 ' and UpdateLPRParams match brands by display text.
                 LPRFilterData.Add(New LPRFilterDataItem With {
@@ -597,7 +597,7 @@ Public Class LPRSearchViewModel
             ' become one chip.
             modelOfBrand = modelOfBrand.GroupBy(Function(x) New With {Key .DisplayText = x.DisplayText.ToLower()}).[Select](Function(x) x.FirstOrDefault()).OrderBy(Function(x) x.DisplayText).ToList()
 
-            For Each data In modelOfBrand
+            For Each data As DataItem In modelOfBrand
                 LPRFilterData.Add(New LPRFilterDataItem With {
                                   .DisplayText = data.DisplayText,
                                   .ValueText = data.ValueText,

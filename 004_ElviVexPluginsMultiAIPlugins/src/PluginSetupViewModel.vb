@@ -684,7 +684,7 @@ Public Class PluginSetupViewModel
     ''' </summary>
     Private Function GetWebAccessLink(url As String, serverItem As ServerConnection) As ServerItemResult
         Try
-            Dim httpReq = DirectCast(WebRequest.Create(url), HttpWebRequest)
+            Dim httpReq = DirectCast(WebRequest.Create(url), System.Net.HttpWebRequest)
             httpReq.AutomaticDecompression = DecompressionMethods.GZip Or DecompressionMethods.Deflate
             httpReq.KeepAlive = False
             ' This clears the default proxy for every WebRequest in the process, not only this
@@ -1466,7 +1466,7 @@ Public Class PluginSetupViewModel
             ' can append the versioned servers/info path.
             testResult.Url = (New StringBuilder()).Append(protocolAI).Append(":").Append("//").Append(serverItem.IPAddress).Append(":").Append(portAI)
             testResult.Url.Append("/ai/")
-            Dim httpReq = DirectCast(WebRequest.Create(testResult.Url.ToString() & "system/info"), HttpWebRequest)
+            Dim httpReq = DirectCast(WebRequest.Create(testResult.Url.ToString() & "system/info"), System.Net.HttpWebRequest)
             httpReq.AutomaticDecompression = DecompressionMethods.GZip Or DecompressionMethods.Deflate
             httpReq.KeepAlive = False
             WebRequest.DefaultWebProxy = Nothing

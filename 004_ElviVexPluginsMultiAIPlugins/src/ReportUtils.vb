@@ -635,7 +635,7 @@ Public Class ReportUtils
         streamWriter.Write(_StartDivRow)
         ' Every thumbnail of every item goes into one row div as its own floated column, in
         ' collection order. An empty collection produces an empty row div.
-        For Each data In contents
+        For Each data As ThumbnailSearchItem In contents
             For Each thumbnail In data.ListThumbnail
                 ' Write div column
                 streamWriter.Write(streamWriter.NewLine)
