@@ -380,7 +380,7 @@ Public Class ASM300ExportClip
         Dim cancelThread As New Threading.Thread(New ThreadStart(Sub()
                                                                      Try
                                                                          Dim endTime As Integer = 30 * 1000
-                                                                         Dim stopWatch = Stopwatch.StartNew()
+                                                                         Dim stopWatch = System.Diagnostics.Stopwatch.StartNew()
                                                                          While stopWatch.ElapsedMilliseconds < endTime
                                                                              Threading.Thread.Sleep(2000)
                                                                              If Not ExportProcessing Then

@@ -413,7 +413,7 @@ Partial Public Class EventMonitorViewModel
         Try
             If Utilities.GetShowLastestAlarmItem() Then
                 'Separate list alarm
-                Dim separateAlarmList = SeparateAlarmList(resultList)
+                Dim separateAlarmList = Me.SeparateAlarmList(resultList)
 
                 For Each groupAlarmList In separateAlarmList
                     Dim alarmItemsLatest = GetLatestAlarmMultiThread(groupAlarmList)
