@@ -47,6 +47,11 @@ Public Class AIPluginViewModel
     Public Shared IsVehicleAppSupported As Boolean
 
     Public Shared Property VersionSettingItem As VersionSettingItem
+    ''' <summary>
+    ''' The people, vehicle and LPR attributes in use, as last saved by AttributeSettingViewModel.SaveData;
+    ''' Nothing until then.
+    ''' </summary>
+    Public Shared Property AttributeSettings As List(Of AttributeSettingItem)
 
     ''' <summary>
     ''' The setter raises StaticPropertyChanged even when the value is unchanged.
@@ -670,9 +675,11 @@ Public Class AIPluginViewModel
                     Return Nothing
                 End If
 
-                ' Vendor provides update request URL.
+                ' Vendor provides update request URL. The registry value LatestVersionUrl names
+                ' another address.
+                Dim latestVersionUrl = Utilities.VIGetRegistryValue(AppConstant.LatestVersionUrl)
                 Dim request_V2 As New HttpWebRequestV2()
-                Dim result_V2 = request_V2.GetRequestWithQueryParameter("https://updates.example/LatestVersion.xml")
+                Dim result_V2 = request_V2.GetRequestWithQueryParameter(If(String.IsNullOrEmpty(latestVersionUrl), "https://updates.example/LatestVersion.xml", latestVersionUrl))
                 ' This is set as soon as the request returns without an exception. Any exception
                 ' in this method goes to the catch, which clears both flags and returns Nothing.
                 HasInternetConnection = True

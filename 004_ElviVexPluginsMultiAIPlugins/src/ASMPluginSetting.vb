@@ -14,13 +14,14 @@ Public Class ASMPluginSetting
 
     ''' <summary>
     ''' Builds both paths from the running WPF application's assembly folder, so Application.Current
-    ''' must exist. The two named sub-plugins strip their own folder so they share the host's
-    ''' PluginData. For example, X:\Host\SubPlugins\EventMonitorPlugin gives
-    ''' X:\Host\PluginData\PluginSetting.xml.
+    ''' must exist, unless the registry value PluginDataFolder names another folder. The two named
+    ''' sub-plugins strip their own folder so they share the host's PluginData. For example,
+    ''' X:\Host\SubPlugins\EventMonitorPlugin gives X:\Host\PluginData\PluginSetting.xml.
     ''' </summary>
     Private Shared Sub PluginSettingFilePath()
 
-        Dim dllPath = String.Format("{0}", System.IO.Path.GetDirectoryName(System.Windows.Application.Current.GetType().Assembly.Location))
+        Dim dllPath = Utilities.VIGetRegistryValue(AppConstant.PluginDataFolder)
+        If String.IsNullOrEmpty(dllPath) Then dllPath = HostFolder()
 
         ' The name must match exactly. Any other plugin uses its own folder as it is.
         If (Plugin.PluginName = "EventMonitorPlugin") Then
@@ -34,6 +35,25 @@ Public Class ASMPluginSetting
             _PresetSettingFilePath = String.Format("{0}{1}", dllPath, "\PluginData\PresetSetting.xml")
         End If
 
+    End Sub
+
+    Private Shared Function HostFolder() As String
+        Return String.Format("{0}", System.IO.Path.GetDirectoryName(System.Windows.Application.Current.GetType().Assembly.Location))
+    End Function
+
+    ''' <summary>
+    ''' The attribute settings have a file of their own beside PluginSetting.xml, which the setup
+    ''' page rewrites with its settings only.
+    ''' </summary>
+    Private Shared Function AttributeSettingFilePath() As String
+        Return CStr(_PluginSettingFilePath).Replace("\PluginSetting.xml", "\AttributeSetting.xml")
+    End Function
+
+    ''' <summary>
+    ''' Makes the PluginData folder on the first save.
+    ''' </summary>
+    Private Shared Sub CreateSettingFolder(filePath As String)
+        Directory.CreateDirectory(filePath.Substring(0, filePath.LastIndexOf("\"c)))
     End Sub
 
     ''' <summary>
@@ -56,6 +76,7 @@ Public Class ASMPluginSetting
                                                    ' reads back.
                                                    Dim dataFormatter = New XmlSerializer(xmlFormatter.[GetType]())
 
+                                                   CreateSettingFolder(CStr(If(presetSetting, _PresetSettingFilePath, _PluginSettingFilePath)))
                                                    Using settingWriter = New StringWriter()
                                                        If (presetSetting = True) Then
                                                            Dim settingFileStream = File.Create(String.Format("{0}", _PresetSettingFilePath))
@@ -111,6 +132,47 @@ Public Class ASMPluginSetting
                                                Return result
                                            End Function)
     End Function
+    ''' <summary>
+    ''' The attribute settings (ID 1a37bee0-...), read as GetSettingsAsync reads its files: an empty
+    ''' list when the file is missing or unreadable.
+    ''' </summary>
+    Public Shared Async Function GetSettingsAttributeAsync() As Task(Of List(Of SettingInfo))
+        ASMPluginSetting.PluginSettingFilePath()
+        Dim filePath = AttributeSettingFilePath()
+        Return Await Task.Factory.StartNew(Function()
+                                               Dim result = New List(Of SettingInfo)()
+                                               Try
+                                                   If File.Exists(filePath) Then
+                                                       Using settingsReader = New StreamReader(filePath)
+                                                           result = CType(New XmlSerializer(result.GetType()).Deserialize(settingsReader), List(Of SettingInfo))
+                                                       End Using
+                                                   End If
+                                               Catch ex As Exception
+                                                   Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+                                               End Try
+                                               Return result
+                                           End Function)
+    End Function
 
+    ''' <summary>
+    ''' Replaces the whole attribute-settings file with settings. False, logged, on any failure.
+    ''' </summary>
+    Public Shared Async Function SaveAttributeSettingsAsync(settings As List(Of SettingInfo)) As Task(Of Boolean)
+        ASMPluginSetting.PluginSettingFilePath()
+        Dim filePath = AttributeSettingFilePath()
+        Return Await Task.Factory.StartNew(Function()
+                                               Try
+                                                   CreateSettingFolder(filePath)
+                                                   Using settingFileStream = File.Create(filePath)
+                                                       Dim dataFormatter = New XmlSerializer(GetType(List(Of SettingInfo)))
+                                                       dataFormatter.Serialize(settingFileStream, settings)
+                                                   End Using
+                                                   Return True
+                                               Catch ex As Exception
+                                                   Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+                                                   Return False
+                                               End Try
+                                           End Function)
+    End Function
 
 End Class

@@ -143,10 +143,13 @@ Public Class AdminSetupViewModel
         End Try
         Return False
     End Function
-    Public Async Function LoadConfigAsync() As Task
+    ''' <summary>
+    ''' Reads PluginSetting.xml, or the settings given (those of the Genetec role).
+    ''' </summary>
+    Public Async Function LoadConfigAsync(Optional settings As List(Of SettingInfo) = Nothing) As Task
         Try
             ' Each setting is routed by its SettingID. IDs not listed below are ignored.
-            Dim allSettings As List(Of SettingInfo) = Await ASMPluginSetting.GetSettingsAsync(False)
+            Dim allSettings As List(Of SettingInfo) = If(settings, Await ASMPluginSetting.GetSettingsAsync(False))
 
             If allSettings IsNot Nothing Then
                 For Each setting As SettingInfo In allSettings

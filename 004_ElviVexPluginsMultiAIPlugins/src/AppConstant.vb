@@ -365,6 +365,10 @@ Public Class AppConstant
 
     Public Const ShowLastestAlarmItem = "ShowLastestAlarm"
     Public Const CheckUpdateVersion = "CheckUpdateVersion"
+    ''' <summary>Registry value: the address of the latest-version XML, when not the vendor's.</summary>
+    Public Const LatestVersionUrl = "LatestVersionUrl"
+    ''' <summary>Registry value: the folder that holds PluginData, when not the host program's.</summary>
+    Public Const PluginDataFolder = "PluginDataFolder"
 
     Public Const IpAddressAIServer = "AiIpAddress"
     Public Const IpAddressMobileServer = "MobileIpAddress"

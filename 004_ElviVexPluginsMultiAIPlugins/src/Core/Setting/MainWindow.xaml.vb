@@ -74,6 +74,8 @@ Public Partial Class MainWindow
 
             ' This call is required by the designer.
             InitializeComponent()
+            ' The setup page's close button closes this window.
+            AddHandler MainDisplay.OnHandleCloseWindow, AddressOf Me.Close
 
             ' With no managed entry assembly, the window is collapsed to zero size with no frame.
             If Reflection.Assembly.GetEntryAssembly() Is Nothing Then
