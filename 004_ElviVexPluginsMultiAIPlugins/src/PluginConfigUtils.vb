@@ -184,10 +184,10 @@ Public Class PluginConfigUtils
                 End If
 
                 If dicUserLevel IsNot Nothing Then
-                    ' This lookup uses the user name exactly as returned, while
-                    ' LoadUserSettings looks up the lower-cased name.
-                    If dicUserLevel.ContainsKey(CurrentUser.UserName) Then
-                        Dim userLevel = dicUserLevel(CurrentUser.UserName)
+                    ' Keys are the lower-cased user names that UserManagementViewModel
+                    ' saves, as LoadUserSettings looks them up.
+                    If dicUserLevel.ContainsKey(CurrentUser.UserName.ToLower()) Then
+                        Dim userLevel = dicUserLevel(CurrentUser.UserName.ToLower())
 
                         ' A null level, or any level outside 0 to 5, leaves all three flags
                         ' False.

@@ -1,0 +1,227 @@
+Imports System.Collections.ObjectModel
+Imports System.IO
+Imports System.Net
+Imports System.Text
+Imports Microsoft.Win32
+Imports Newtonsoft.Json
+
+''' <summary>
+''' The plug-in's setup as far as it runs without WPF: the settings files with the AI-server
+''' connection, the user levels and the attribute settings (ASMPluginSetting, read by
+''' PluginConfigUtils), the preferences (PreferenceViewModel) and the update check
+''' (AIPluginViewModel) with its version XML served on 127.0.0.1. The setup page's own view models
+''' cannot be made under Mono: ServerConnection holds a WPF image, PluginDefinitions a WPF icon, and
+''' RequestAPI's GET carries a body through private .NET Framework members. PluginData sits in a
+''' folder of the test (registry value PluginDataFolder).
+''' </summary>
+<Collection("RequestAPI.ClientAPI")>
+Public Class SetupTests
+    Implements IDisposable
+
+    Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), "setup-tests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _SavedValues As New Dictionary(Of String, String)
+
+    Public Sub New()
+        For Each name In {AppConstant.PluginDataFolder, AppConstant.LatestVersionUrl, "PlaybackMode", "PrePlaybackTime", "RepeatPlaybackDuration",
+                          "ShowLastestAlarm", "OpenLiveMonitorReceiveAlarm", "PopupDisplayReceiveAlarm", "MultiServerLiveAlarm", "AlarmReceivePort"}
+            _SavedValues(name) = Utilities.VIGetRegistryValue(name)
+        Next
+        Utilities.VISetRegistryValue(AppConstant.PluginDataFolder, _Folder, "")
+        ASM300PluginSDK.PluginSDKHost.Users.Clear()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Using key = Registry.CurrentUser.CreateSubKey(Utilities.RegistryKeyPath)
+            For Each saved In _SavedValues
+                If String.IsNullOrEmpty(saved.Value) Then key.DeleteValue(saved.Key, False) Else key.SetValue(saved.Key, saved.Value)
+            Next
+        End Using
+        ASM300PluginSDK.PluginSDKHost.Users.Clear()
+        PluginConfigUtils.AIServerCheck = Nothing
+        If Directory.Exists(_Folder) Then Directory.Delete(_Folder, True)
+    End Sub
+
+    ''' <summary>An AI server as PluginSetupViewModel.CreateSettings stores it: password under a new salt.</summary>
+    Private Shared Function StoredServer(name As String, port As Integer, version As String, password As String) As AIConnectionSetting
+        Dim salt = Utilities.AES256PackUK(Utilities.RandomString())
+        Return New AIConnectionSetting With {.ServerName = name, .IPAddress = "127.0.0.1", .HttpPort = port.ToString(), .HttpsPort = "8091",
+            .Username = "admin", .Salt = salt, .Password = Utilities.AES256Encrypt(password, salt), .StatusConnection = "Connected",
+            .Version = version, .MultiAISoftVersion = "1.6.0.1", .HttpCheck = True}
+    End Function
+
+    Private Shared Function Setting(id As String, value As Object) As SettingInfo
+        Return New SettingInfo With {.SettingID = New Guid(id), .CharData = JsonConvert.SerializeObject(value)}
+    End Function
+
+    Private Shared Function ClosedPort() As Integer
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Return port
+    End Function
+
+    ' AdminSetupViewModel.SaveConfigAsync → ASMPluginSetting.SaveSettingsAsync; the plug-in reads it
+    ' back through PluginConfigUtils.LoadAuthenticate (RequestAPI.InitialDefaultClientAPI). The
+    ' attribute settings (AttributeSettingViewModel) keep a file of their own.
+    <Fact>
+    Public Async Function FirstRunStartsEmptyAndTheSavedServerIsReadBackWithItsPasswordEncrypted() As Task
+        Assert.Empty(Await ASMPluginSetting.GetSettingsAsync(False))
+        Assert.Empty(Await ASMPluginSetting.GetSettingsAsync(True))
+        Assert.Empty(Await ASMPluginSetting.GetSettingsAttributeAsync())
+        Assert.True(Await PluginConfigUtils.LoadAuthenticate())
+        Assert.Empty(PluginConfigUtils.AIServerConnections)
+
+        ' The PluginData folder does not exist yet: the first save makes it.
+        Assert.True(Await ASMPluginSetting.SaveAttributeSettingsAsync(New List(Of SettingInfo) From {
+            Setting("1a37bee0-ff50-4234-adf4-9ca5c7c607ab", {New AttributeSettingItem With {.Name = "owner", .IsChecked = False}})}))
+        Dim connection As New PluginConnectionSetting()
+        connection.AIConnectionSettings.AddRange({StoredServer("Server B", 8090, "v2.0", "pässword 1"), StoredServer("Server A", 8090, "-", "other")})
+        Assert.True(Await ASMPluginSetting.SaveSettingsAsync(New List(Of SettingInfo) From {Setting("9dbf5693-a21d-4a67-bd88-69cd3f579a01", connection)}))
+        Dim fileText = File.ReadAllText(Path.Combine(_Folder, "PluginData", "PluginSetting.xml"))
+        Assert.Contains("Server B", fileText)
+        Assert.DoesNotContain("pässword 1", fileText)
+
+        Assert.True(Await PluginConfigUtils.LoadAuthenticate())
+        ' A server never connected (version "-") is not offered; the one left is the selected one.
+        Dim server = Assert.Single(PluginConfigUtils.AIServerConnections)
+        Assert.True(server.IsSelected)
+        Dim selected = PluginConfigUtils.AIConnectionSetting
+        Assert.Equal("Server B", selected.ServerName)
+        Assert.Equal("pässword 1", Utilities.AES256Decrypt(selected.Password, selected.Salt))
+        ' Saving the setup page did not take the attribute settings with it.
+        Assert.Contains("owner", Assert.Single(Await ASMPluginSetting.GetSettingsAttributeAsync()).CharData)
+    End Function
+
+    ' PreferenceControl.SaveButton_Click → PreferenceViewModel.SaveConfig; the window reads them with
+    ' LoadConfig when it opens. (The time and port setters show WPF messages on bad input, so those
+    ' values are checked as written by the first LoadConfig.)
+    <Fact>
+    Public Sub PreferencesAreSavedAndReadBack()
+        Using key = Registry.CurrentUser.CreateSubKey(Utilities.RegistryKeyPath)
+            For Each name In _SavedValues.Keys.Skip(2)
+                key.DeleteValue(name, False)
+            Next
+        End Using
+        Dim preferences = PreferenceViewModel.GetInstance()
+        preferences.LoadConfig()
+        Assert.Equal("5", preferences.StartPlaybackTime)
+        Assert.Equal("1819", preferences.AlarmReceivePort)
+        Assert.True(preferences.IsPopupDisplayReceiveAlarm)
+        Assert.False(preferences.IsDisableDuration)
+
+        preferences.SelectedOption = 1
+        preferences.IsOpenLiveMonitorReceiveAlarm = True
+        preferences.IsMultiServerLiveAlarm = True
+        preferences.IsPopupDisplayReceiveAlarm = False
+        preferences.ShowLatestAlarm = True
+        Assert.True(preferences.SaveConfig())
+
+        preferences.SelectedOption = 0
+        preferences.IsMultiServerLiveAlarm = False
+        preferences.LoadConfig()
+        Assert.Equal(1, preferences.SelectedOption)
+        Assert.True(preferences.IsDisableDuration)
+        Assert.True(preferences.IsOpenLiveMonitorReceiveAlarm)
+        Assert.True(preferences.IsMultiServerLiveAlarm)
+        Assert.False(preferences.IsPopupDisplayReceiveAlarm)
+        Assert.True(preferences.ShowLatestAlarm)
+        Assert.Equal("5", preferences.StartPlaybackTime)
+        Assert.Equal(5, Utilities.GetPrePlaybackTime())
+    End Sub
+
+    ' The setup page's user and module levels, as UserManagementViewModel.CreateSettings writes them
+    ' (user names lower-cased); PluginConfigUtils gives each host user their level and the
+    ' watchlists it opens.
+    <Fact>
+    Public Async Function UserLevelsAreStoredPerUserAndOpenTheWatchlistsOfTheirLevel() As Task
+        For Each user In {"Bob", "Carol"}
+            ASM300PluginSDK.PluginSDKHost.Users.Add(New ASM300PluginSDK.PluginSDKUserModel With {.UserId = user, .AdminFlag = False})
+        Next
+        ASM300PluginSDK.PluginSDKHost.Users.Add(New ASM300PluginSDK.PluginSDKUserModel With {.UserId = "Root", .AdminFlag = True})
+        ' Modules in the order of UserManagementViewModel: face, people, vehicle watchlists.
+        Dim moduleNames = New UserManagementViewModel().ModuleLevelList.Select(Function(m) m.FunctionName).ToArray()
+        Dim modules As New Dictionary(Of String, String) From {
+            {moduleNames(0), "True False True False False False"}, {moduleNames(1), "True False False False False False"}, {moduleNames(2), "True False False False False False"}}
+        Dim users As New Dictionary(Of String, Integer?) From {{"bob", 2}, {"carol", 0}, {"root", 3}}
+        Assert.True(Await ASMPluginSetting.SaveSettingsAsync(New List(Of SettingInfo) From {
+            Setting("49a29844-4528-4328-ae54-bda34f953f4a", modules), Setting("48a1579d-a3e3-438f-a92f-f58c2dfd1478", users)}))
+
+        Assert.True(Await PluginConfigUtils.LoadAuthenticate())
+        ' Admins show level 0 and cannot be changed.
+        Assert.Equal({"Bob 2 True", "Carol 0 True", "Root 0 False"},
+                     PluginConfigUtils.UserSettings.Select(Function(u) $"{u.UserName} {u.Level} {u.IsLevelEnabled}"))
+
+        ' The current user is the host's first user, an admin if there is one: admins may use every
+        ' watchlist, Bob (level 2) the face watchlist only.
+        Assert.Equal(Tuple.Create(True, True, True), PluginConfigUtils.AuthenticateUser())
+        ASM300PluginSDK.PluginSDKHost.Users.RemoveAt(2)
+        Assert.Equal(Tuple.Create(True, False, False), PluginConfigUtils.AuthenticateUser())
+    End Function
+
+    ' AIPluginViewModel.SettingNotificationUpgradeVersion reads the vendor's version XML (registry
+    ' value LatestVersionUrl on this machine) with HttpWebRequestV2 and compares it with the
+    ' plug-in's and the AI server's versions. The server's own version comes through RequestAPI,
+    ' which cannot send under Mono, so that part is seen failing: no notice.
+    <Fact>
+    Public Sub UpdateCheckReadsTheVersionsServedFromThisMachine()
+        Using server As New LocalServer()
+            server.Routes("/LatestVersion.xml") = "<xml_data><ASM300plugin_global>1.7.0.0</ASM300plugin_global><ActiveGuardserver_ASM300>1.6.0.1</ActiveGuardserver_ASM300></xml_data>"
+            Utilities.VISetRegistryValue(AppConstant.LatestVersionUrl, $"http://127.0.0.1:{server.Port}/LatestVersion.xml", "")
+
+            Dim latest = AIPluginViewModel.ExtractLatestVersionItem(New HttpWebRequestV2().GetRequestWithQueryParameter(Utilities.VIGetRegistryValue(AppConstant.LatestVersionUrl)))
+            Assert.Equal("1.7.0.0", latest.ASM300plugin_global)
+            Assert.Equal("1.6.0.1", latest.ActiveGuardserver_ASM300)
+            Assert.Equal(String.Empty, latest.VIplugin)
+            Assert.True(Utilities.CompareVersion("1.6.0.1", latest.ASM300plugin_global))
+            Assert.Equal({"GET /LatestVersion.xml"}, server.Requests)
+        End Using
+        ' Another root than xml_data gives no versions.
+        Assert.Null(AIPluginViewModel.ExtractLatestVersionItem("<versions><VIplugin>2.0</VIplugin></versions>").VIplugin)
+
+        ' An admin with a connected AI server that does not answer gets no notice.
+        ASM300PluginSDK.PluginSDKHost.Users.Add(New ASM300PluginSDK.PluginSDKUserModel With {.UserId = "Root", .AdminFlag = True})
+        PluginConfigUtils.AIServerCheck = New List(Of AIServerConnection) From {
+            New AIServerConnection With {.IsSelected = True, .AIServer = StoredServer("S", ClosedPort(), "v2.0", "pw")}}
+        Assert.Null(AIPluginViewModel.SettingNotificationUpgradeVersion())
+        Assert.False(AIPluginViewModel.HasNotificationNewerVersion)
+        Assert.False(AIPluginViewModel.HasInternetConnection)
+    End Sub
+
+    ''' <summary>An HTTP server on 127.0.0.1 that answers GETs from a table of paths.</summary>
+    Private NotInheritable Class LocalServer
+        Implements IDisposable
+
+        Public ReadOnly Port As Integer = ClosedPort()
+        Public ReadOnly Routes As New Concurrent.ConcurrentDictionary(Of String, String)
+        Public ReadOnly Requests As New Concurrent.ConcurrentQueue(Of String)
+        Private ReadOnly _Listener As New HttpListener()
+
+        Public Sub New()
+            _Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
+            _Listener.Start()
+            Task.Run(AddressOf Serve)
+        End Sub
+
+        Private Async Function Serve() As Task
+            While _Listener.IsListening
+                Dim context As HttpListenerContext
+                Try
+                    context = Await _Listener.GetContextAsync()
+                Catch
+                    Return
+                End Try
+                Requests.Enqueue($"{context.Request.HttpMethod} {context.Request.Url.AbsolutePath}")
+                Dim body As String = Nothing
+                context.Response.StatusCode = If(Routes.TryGetValue(context.Request.Url.AbsolutePath, body), 200, 404)
+                Dim bytes = Encoding.UTF8.GetBytes(If(body, String.Empty))
+                context.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                context.Response.Close()
+            End While
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _Listener.Close()
+        End Sub
+    End Class
+End Class
