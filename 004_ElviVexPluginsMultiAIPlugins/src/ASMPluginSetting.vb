@@ -57,9 +57,9 @@ Public Class ASMPluginSetting
     End Sub
 
     ''' <summary>
-    ''' Serializes on a thread-pool task. Any failure, such as a missing PluginData folder or denied
-    ''' access, is logged and returns False instead of throwing. File.Create overwrites, so the list
-    ''' replaces all earlier settings.
+    ''' Serializes on a thread-pool task. A missing PluginData folder is made; any failure, such as
+    ''' denied access, is logged and returns False instead of throwing. File.Create overwrites, so
+    ''' the list replaces all earlier settings.
     ''' </summary>
     Public Shared Async Function SaveSettingsAsync(settings As List(Of SettingInfo), Optional presetSetting As Boolean = False) As Task(Of Boolean)
 
