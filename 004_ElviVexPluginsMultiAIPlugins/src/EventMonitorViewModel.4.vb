@@ -280,16 +280,16 @@ Partial Public Class EventMonitorViewModel
     ''' </summary>
     Public Sub OpenWatchlistSetupWindow(rectPosition As Rect)
         Try
-            Dim watchlistWindow As winWatchList = Nothing
+            Dim watchlistWindow As WatchlistSetupWindow = Nothing
             Select Case SelectedTab
                 Case 0 'Live Event
                     If CameraServerItemLiveModel IsNot Nothing Then
-                        watchlistWindow = New winWatchList(HasFacewatchlistPermission, HasPeoplewatchlistPermission, HasVehiclewatchlistPermission, rectPosition, Constants.PluginWorkspaceType.EventMonitor)
+                        watchlistWindow = New WatchlistSetupWindow(HasFacewatchlistPermission, HasPeoplewatchlistPermission, HasVehiclewatchlistPermission, rectPosition, Constants.PluginWorkspaceType.EventMonitor)
                         watchlistWindow.CreateTabItemControl(CameraServerItemLiveModel)
                     End If
                 Case 1 'pass Event
                     If CameraServerItem IsNot Nothing Then
-                        watchlistWindow = New winWatchList(HasFacewatchlistPermission, HasPeoplewatchlistPermission, HasVehiclewatchlistPermission, rectPosition, Constants.PluginWorkspaceType.EventMonitor)
+                        watchlistWindow = New WatchlistSetupWindow(HasFacewatchlistPermission, HasPeoplewatchlistPermission, HasVehiclewatchlistPermission, rectPosition, Constants.PluginWorkspaceType.EventMonitor)
                         watchlistWindow.CreateTabItemControl(CameraServerItem)
                     End If
             End Select

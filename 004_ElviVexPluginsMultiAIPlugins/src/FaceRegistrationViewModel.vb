@@ -342,8 +342,8 @@ Public Class FaceRegistrationViewModel
 
     Public Sub OpenInformationRegistrationWindow(isNewRegistration As Boolean)
         'Avoid blocking popup
-        If Not Utilities.IsWindowActivated(Of InformationRegistratioWindow)() Then
-            Dim infoWindow As InformationRegistratioWindow = Nothing
+        If Not Utilities.IsWindowActivated(Of InformationRegistrationWindow)() Then
+            Dim infoWindow As InformationRegistrationWindow = Nothing
             Dim categoryList As New List(Of String)
             If Me.ConditionSearchModel IsNot Nothing Then
                 categoryList = Me.ConditionSearchModel.CategoryList.ToList()
@@ -354,12 +354,12 @@ Public Class FaceRegistrationViewModel
             If isNewRegistration = False Then
                 Dim faceRegisteredSelected As FaceRegisteredItem = Me.GetFaceRegisteredItemSelected()
                 If faceRegisteredSelected IsNot Nothing Then
-                    infoWindow = New InformationRegistratioWindow(Me.FaceImageSelected, faceRegisteredSelected, categoryList, Me._ConditionSearchModel)
+                    infoWindow = New InformationRegistrationWindow(Me.FaceImageSelected, faceRegisteredSelected, categoryList, Me._ConditionSearchModel)
                     AddHandler infoWindow.OnHandleUpdateFaceRegisteredItem, AddressOf UpdateRegisteredItemByMatchingListID
                     AddHandler infoWindow.OnHandleDeleteFaceRegisteredItem, AddressOf OnHandleDeleteFaceRegisteredItem
                 End If
             Else
-                infoWindow = New InformationRegistratioWindow(Me.FaceImageSelected, categoryList, Me._ConditionSearchModel) 'SearchModel: checkExisted Empid
+                infoWindow = New InformationRegistrationWindow(Me.FaceImageSelected, categoryList, Me._ConditionSearchModel) 'SearchModel: checkExisted Empid
                 AddHandler infoWindow.OnHandleUpdateFaceRegisteredItem, AddressOf UpdateRegisteredItemByMatchingListID
             End If
 

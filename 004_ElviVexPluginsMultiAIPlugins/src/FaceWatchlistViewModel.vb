@@ -81,7 +81,7 @@ Public Class FaceWatchlistViewModel
 #Region "Open information dlg"
     Public Sub OpenInformationFaceWatchlist(ByVal isAddNewItem As Boolean)
         Try
-            Dim informationWindow As FaceWatchlistDlgViewModel = Nothing
+            Dim informationWindow As InformationRegistrationWindow = Nothing
             Dim categoryList As New List(Of String)
             If ConditionSearchModel IsNot Nothing Then
                 ' ToList copies the categories as they are when the dialog opens; without a search
@@ -92,11 +92,11 @@ Public Class FaceWatchlistViewModel
             ' selected, and is the only mode that subscribes to delete.
             If isAddNewItem = False Then
                 Dim faceRegisteredInfo = GetFaceMatchingSelected()
-                informationWindow = New FaceWatchlistDlgViewModel(Nothing, faceRegisteredInfo, categoryList, _ConditionSearchModel)
+                informationWindow = New InformationRegistrationWindow(Nothing, faceRegisteredInfo, categoryList, _ConditionSearchModel)
                 AddHandler informationWindow.OnHandleUpdateFaceRegisteredItem, AddressOf HandleUpdateFaceRegisterItem
                 AddHandler informationWindow.OnHandleDeleteFaceRegisteredItem, AddressOf HandleDeleteFaceRegisteredItem
             Else
-                informationWindow = New FaceWatchlistDlgViewModel(Nothing, categoryList, _ConditionSearchModel)
+                informationWindow = New InformationRegistrationWindow(Nothing, categoryList, _ConditionSearchModel)
                 AddHandler informationWindow.OnHandleUpdateFaceRegisteredItem, AddressOf HandleUpdateFaceRegisterItem
             End If
             If informationWindow IsNot Nothing Then

@@ -1841,11 +1841,11 @@ ContinueAddThumb:
     ''' </summary>
     Private Sub WatchlistSetUpButton_Click(sender As Object, e As RoutedEventArgs)
         If Me.DataContext IsNot Nothing AndAlso Me.DataContext.GetType Is GetType(RecordingSearchViewModel) Then
-            If Not Utilities.IsWindowActivated(Of WatchlistSetUpControl)() Then
+            If Not Utilities.IsWindowActivated(Of WatchlistSetupWindow)() Then
                 Dim watchdogViewModel = CType(Me.DataContext, RecordingSearchViewModel)
                 Dim cameraList = watchdogViewModel.CameraServerItem.CameraInfoList.ToList()
                 Dim d As Rect = Utilities.GetAbsolutePlacement(BorderParent, True)
-                Dim window As New WatchlistSetUpControl(watchdogViewModel.HasFacewatchlistPermission, watchdogViewModel.HasPeoplewatchlistPermission, watchdogViewModel.HasVehiclewatchlistPermission, d, Constants.PluginWorkspaceType.RecordingSearch)
+                Dim window As New WatchlistSetupWindow(watchdogViewModel.HasFacewatchlistPermission, watchdogViewModel.HasPeoplewatchlistPermission, watchdogViewModel.HasVehiclewatchlistPermission, d, Constants.PluginWorkspaceType.RecordingSearch)
                 window.CreateTabItemControl(watchdogViewModel.CameraServerItem)
                 Utilities.OpenWindowDialog(window)
             End If

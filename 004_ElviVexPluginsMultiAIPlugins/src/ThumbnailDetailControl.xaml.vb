@@ -117,8 +117,8 @@ Partial Public Class ThumbnailDetailControl
                 End If
                 ' The check prevents a second registration dialog. If one is already open, the
                 ' request is dropped silently.
-                If Utilities.IsWindowActivated(Of FaceRegistrationControl)() = False Then
-                    Dim window As FaceRegistrationControl = New FaceRegistrationControl(channelNumber, base64ThumbnailSelected)
+                If Utilities.IsWindowActivated(Of OSDFaceRegistrationWindow)() = False Then
+                    Dim window As OSDFaceRegistrationWindow = New OSDFaceRegistrationWindow(channelNumber, base64ThumbnailSelected)
                     Utilities.OpenSubWindowDialog(window)
                     window.Dispose()
                 End If
@@ -293,10 +293,10 @@ Partial Public Class ThumbnailDetailControl
                 If Me._ViewModel.ResultSearch.DetailThumbnailSelectedItem.CameraInfo IsNot Nothing Then
                     channelNumber = Me._ViewModel.ResultSearch.DetailThumbnailSelectedItem.CameraInfo.NXRChannel
                 End If
-                If Utilities.IsWindowActivated(Of FaceRegistrationControl)() = False Then
+                If Utilities.IsWindowActivated(Of OSDFaceRegistrationWindow)() = False Then
                     ' This overload hands the video player and the selected thumbnail to the
                     ' dialog, while the playback path passes a base64 image.
-                    Utilities.OpenSubWindowDialog(New FaceRegistrationControl(Me._VideoController, channelNumber, Me._ViewModel.ResultSearch.DetailThumbnailSelectedItem))
+                    Utilities.OpenSubWindowDialog(New OSDFaceRegistrationWindow(Me._VideoController, channelNumber, Me._ViewModel.ResultSearch.DetailThumbnailSelectedItem))
                 End If
 
             End If

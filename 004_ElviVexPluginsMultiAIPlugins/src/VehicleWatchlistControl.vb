@@ -15,7 +15,7 @@ Public Class VehicleWatchlistControl
     Private _ViewModel As VehiclewatchlistViewModel
     Private _CameraVehiclewatchlist As CameraSearchViewModel
     Private _UploadImageViewModel As NewRegistrationViewModel
-    Private _watchlistSetup As Setup
+    Private _watchlistSetup As WatchlistSetupWindow
     Private _windows As IEnumerable(Of Window)
 
     Public Property UploadImageViewModel As NewRegistrationViewModel
@@ -37,7 +37,7 @@ Public Class VehicleWatchlistControl
         Me._CameraVehiclewatchlist = cameraVehicleWatchlist
         ' Add any initialization after the InitializeComponent() call.
         _windows = Application.Current.Windows.OfType(Of Window)()
-        Me._watchlistSetup = DirectCast(_windows.FirstOrDefault(Function(w) TypeOf w Is Setup), Setup)
+        Me._watchlistSetup = DirectCast(_windows.FirstOrDefault(Function(w) TypeOf w Is WatchlistSetupWindow), WatchlistSetupWindow)
 
     End Sub
     ''' <summary>
