@@ -1,0 +1,206 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+Imports Newtonsoft.Json.Linq
+
+''' <summary>
+''' Watchlists and face registration as the watchlist and registration view models send them,
+''' against an AI server on this machine: a listener on 127.0.0.1 that keeps the matching lists it
+''' is sent. RequestAPI's client is shared, so this runs in the one collection of such tests.
+''' </summary>
+<Collection("RequestAPI.ClientAPI")>
+Public Class WatchlistTests
+    Implements IAsyncLifetime
+
+    Private ReadOnly _Server As New MatchingListServer()
+
+    Public Async Function InitializeAsync() As Task Implements IAsyncLifetime.InitializeAsync
+        Dim connected = Await RequestAPI.InitialDefaultClientAPI(New AIConnectionSetting With {
+            .IPAddress = "127.0.0.1", .HttpPort = _Server.Port.ToString(), .HttpCheck = True,
+            .Username = String.Empty, .Password = String.Empty, .Version = "v1.0"})
+        Assert.True(connected)
+    End Function
+
+    Public Function DisposeAsync() As Task Implements IAsyncLifetime.DisposeAsync
+        _Server.Dispose()
+        Return Task.CompletedTask
+    End Function
+
+    ' PeoplewatchlistViewModel.SaveDataChanged: a list without id is created, a saved one updated
+    ' by its id; GetPeopleMatchingFromServer lists them; DeleteItemPeopleWatchlist deletes by id.
+    <Fact>
+    Public Sub PeopleWatchlistCreatedUpdatedListedAndDeleted()
+        Dim request As New SetMatchingRequest With {.SectionPeople = New SectionPeopleSetRequest With {
+            .MatchingListName = "Suspicious People 01", .Gender = "male", .UpperColor = "red",
+            .Cameras = New List(Of CameraSectionItem) From {New CameraSectionItem With {.SrvId = "1", .CameraID = "c1"}},
+            .DeleteType = "stop-matching", .MatchingStatus = "enable", .Similarity = "middle"}}
+        Dim created = RequestAPI.GetInstance().SetMatchingList(request)
+        Assert.Equal("true", created.StatusBody.Status)
+        Dim id = created.ResultBody.MatchingListID
+
+        request.SectionPeople.MatchingListName = "Staff entrance"
+        Dim updated As SetMatchingResponse = RequestAPI.GetInstance().UpdateMatchingList(request, id)
+        Assert.Equal("true", updated.StatusBody.Status)
+
+        Dim listed = RequestAPI.GetInstance().GetPeopleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList.Single()
+        Assert.Equal(id, listed.matching_list_id)
+        Assert.Equal("Staff entrance", listed.MatchingListName)
+        Assert.Equal("red", listed.UpperColor)
+        Assert.Equal("c1", listed.Cameras.Single().CameraID)
+
+        Assert.NotNull(RequestAPI.GetInstance().DeleteMatchingList(Constants.SystemType.People.ToString.ToLower, id))
+        Assert.Empty(RequestAPI.GetInstance().GetPeopleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
+        ' Deleting it again is refused by the server and comes back as Nothing.
+        Assert.Null(RequestAPI.GetInstance().DeleteMatchingList("people", id))
+    End Sub
+
+    ' VehiclewatchlistViewModel: the same save, list and delete with the vehicle section; the
+    ' people lists are not listed among the vehicle ones.
+    <Fact>
+    Public Sub VehicleWatchlistCreatedUpdatedListedAndDeleted()
+        RequestAPI.GetInstance().SetMatchingList(New SetMatchingRequest With {.SectionPeople = New SectionPeopleSetRequest With {.MatchingListName = "People"}})
+        Dim request As New SetMatchingRequest With {.SectionVehicle = New SectionVehicleSetRequest With {
+            .MatchingListName = "Suspicious Vehicle 01", .VehicleType = "sedan", .VehicleColor = "white"}}
+        Dim id = RequestAPI.GetInstance().SetMatchingList(request).ResultBody.MatchingListID
+
+        request.SectionVehicle.VehicleColor = "black"
+        Assert.Equal("true", RequestAPI.GetInstance().UpdateMatchingList(request, id).StatusBody.Status)
+
+        Dim listed = RequestAPI.GetInstance().GetVehicleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList.Single()
+        Assert.Equal("black", listed.VehicleColor)
+        Assert.Equal("sedan", listed.VehicleType)
+        Dim sent = _Server.Requests.Last(Function(r) r.Key = "PUT /ai/v1.0/matchinglist/" & id)
+        Assert.Equal("9999", CStr(sent.Value("srv_id")))
+
+        Assert.NotNull(RequestAPI.GetInstance().DeleteMatchingList(Constants.SystemType.Vehicle.ToString.ToLower, id))
+        Assert.Empty(RequestAPI.GetInstance().GetVehicleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
+        Assert.Single(RequestAPI.GetInstance().GetPeopleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
+    End Sub
+
+    ' InformationRegistrationViewModel.SaveData: one face section with a shared new id, the
+    ' detected face as representative image; on another server the id is looked up first.
+    <Fact>
+    Public Async Function PersonRegisteredWithFaceImage() As Task
+        Dim face = Convert.ToBase64String(New Byte() {&HFF, &HD8, &HFF, &HE0, 1, 2, 3})
+        Dim section As New SectionFaceSetRequest With {.FirstName = "Ann", .LastName = "Lee", .DeleteType = "stop-matching",
+                                                       .MatchingListId = Guid.NewGuid().ToString()}
+        section.ImageIDList.Add(New ImageIDListRequest With {.ImageId = Guid.NewGuid().ToString(), .ImageRepresentive = "yes", .Image = face,
+                                                             .FaceCoordinateX = "10", .FaceCoordinateY = "12", .FaceWidth = "80", .FaceHeight = "80"})
+        Assert.False(RequestAPI.IsMatchingListIdExistAsync(RequestAPI.ClientAPI, section.MatchingListId))
+
+        Dim response = Await RequestAPI.SetMatchingListAsync(RequestAPI.ClientAPI, New SetMatchingRequest With {.SectionFace = section})
+
+        Assert.Equal("true", response.StatusBody.Status)
+        Assert.True(RequestAPI.IsMatchingListIdExistAsync(RequestAPI.ClientAPI, section.MatchingListId))
+        Dim stored = _Server.Lists.Single()
+        Assert.Equal("Ann", CStr(stored("first_name")))
+        Assert.Equal(face, CStr(stored("image_id_list")(0)("image")))
+        Assert.Equal("yes", CStr(stored("image_id_list")(0)("image_representive")))
+    End Function
+
+    ''' <summary>
+    ''' The matching-list part of an AI server: lists kept in memory with their section, created
+    ''' under a new id or the id the request carries, replaced by id, listed by section and deleted.
+    ''' </summary>
+    Private Class MatchingListServer
+        Implements IDisposable
+
+        Private ReadOnly _Listener As New HttpListener()
+        Public ReadOnly Property Port As Integer
+        Public ReadOnly Property Lists As New List(Of JObject)
+        Public ReadOnly Property Requests As New List(Of KeyValuePair(Of String, JObject))
+
+        Public Sub New()
+            Dim probe As New TcpListener(IPAddress.Loopback, 0)
+            probe.Start()
+            Port = CType(probe.LocalEndpoint, IPEndPoint).Port
+            probe.Stop()
+            _Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
+            _Listener.Start()
+            Dim worker As New Thread(AddressOf Serve) With {.IsBackground = True}
+            worker.Start()
+        End Sub
+
+        Private Sub Serve()
+            While _Listener.IsListening
+                Dim context As HttpListenerContext
+                Try
+                    context = _Listener.GetContext()
+                Catch ex As HttpListenerException
+                    Return
+                Catch ex As ObjectDisposedException
+                    Return
+                End Try
+                Dim body As String
+                Using reader As New StreamReader(context.Request.InputStream)
+                    body = reader.ReadToEnd()
+                End Using
+                Dim path = context.Request.Url.AbsolutePath
+                Dim request = If(String.IsNullOrEmpty(body), New JObject(), JObject.Parse(body))
+                SyncLock Lists
+                    Requests.Add(New KeyValuePair(Of String, JObject)($"{context.Request.HttpMethod} {path}", request))
+                    Reply(context, Answer(context.Request.HttpMethod, path, request))
+                End SyncLock
+            End While
+        End Sub
+
+        Private Function Answer(method As String, path As String, request As JObject) As JObject
+            Dim parts = path.Trim("/"c).Split("/"c) ' ai, v1.0, matchinglist, ...
+            If parts.Length < 3 OrElse parts(2) <> "matchinglist" Then
+                Return Status(True)
+            End If
+            If method = "POST" AndAlso parts.Length = 4 AndAlso parts(3) = "list" Then
+                Dim section = {"section_face", "section_people", "section_vehicle"}.First(Function(s) request(s) IsNot Nothing AndAlso request(s).Type <> JTokenType.Null)
+                Dim found = Lists.Where(Function(l) CStr(l("section")) = section)
+                Dim cond = request.SelectToken("section_face.cond[0].value")
+                If cond IsNot Nothing Then found = found.Where(Function(l) CStr(l("matching_list_id")) = CStr(cond))
+                Dim items = New JArray(found.Select(Function(l) l.DeepClone()))
+                Dim answered = Status(True)
+                answered("result_body") = New JObject From {{"result_count", items.Count.ToString()}, {"matching_list", items}}
+                Return answered
+            End If
+            If method = "POST" AndAlso parts.Length = 3 Then
+                Dim section = {"section_face", "section_people", "section_vehicle"}.First(Function(s) request(s) IsNot Nothing AndAlso request(s).Type <> JTokenType.Null)
+                Dim list = CType(request(section), JObject)
+                If String.IsNullOrEmpty(CStr(list("matching_list_id"))) Then list("matching_list_id") = Guid.NewGuid().ToString()
+                list("section") = section
+                Lists.Add(list)
+                Dim answered = Status(True)
+                answered("result_body") = New JObject From {{"matching_list_id", list("matching_list_id")}}
+                Return answered
+            End If
+            If method = "PUT" AndAlso parts.Length = 4 Then
+                Dim index = Lists.FindIndex(Function(l) CStr(l("matching_list_id")) = parts(3))
+                If index < 0 Then Return Status(False)
+                Dim section = CStr(Lists(index)("section"))
+                Dim list = CType(request(section), JObject)
+                list("matching_list_id") = parts(3)
+                list("section") = section
+                Lists(index) = list
+                Return Status(True)
+            End If
+            If method = "DELETE" AndAlso parts.Length = 6 Then
+                Return Status(Lists.RemoveAll(Function(l) CStr(l("matching_list_id")) = parts(5) AndAlso CStr(l("section")) = "section_" & parts(3)) > 0)
+            End If
+            Return Status(False)
+        End Function
+
+        Private Shared Function Status(ok As Boolean) As JObject
+            Return New JObject From {{"status_body", New JObject From {{"status", If(ok, "true", "false")}, {"details", New JArray()}}}}
+        End Function
+
+        Private Shared Sub Reply(context As HttpListenerContext, answer As JObject)
+            Dim bytes = Encoding.UTF8.GetBytes(answer.ToString())
+            context.Response.ContentType = "application/json"
+            context.Response.ContentLength64 = bytes.Length
+            context.Response.OutputStream.Write(bytes, 0, bytes.Length)
+            context.Response.Close()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _Listener.Close()
+        End Sub
+    End Class
+End Class
