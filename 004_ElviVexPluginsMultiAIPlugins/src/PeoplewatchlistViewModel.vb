@@ -357,10 +357,10 @@ Public Class PeoplewatchlistViewModel
         Set(value As Boolean)
             _IsChangedData = value
             ' Only items already stored on the server (non-empty MatchingListId) are stamped
-            ' EditData. New or copied items keep their AddNew stamp, so SaveDataChanged still
+            ' Edit. New or copied items keep their AddNew stamp, so SaveDataChanged still
             ' creates them with SetMatchingList instead of updating them.
             If _IsChangedData AndAlso PeopleItemSelected IsNot Nothing AndAlso Not String.IsNullOrEmpty(PeopleItemSelected.MatchingListId) Then
-                PeopleItemSelected.ModifiedTextType = CInt(Constants.ModifiedType.EditData)
+                PeopleItemSelected.ModifiedTextType = CInt(Constants.ModifiedType.Edit)
             End If
             OnPropertyChanged("IsChangedData")
         End Set

@@ -949,7 +949,7 @@ Public Class SysnFaceWatchlistViewModel
             Dim port As String = If(serverItem.HttpCheck, (If(serverItem.HttpPort, "8090")), (If(serverItem.HttpsPort, "8091")))
             retObj.Url = New System.Text.StringBuilder().Append(protocol).Append(":").Append("//").Append(serverItem.IPAddress).Append(":").Append(port)
             retObj.Url.Append("/ai/")
-            Dim httpRequest As HttpWebRequest = CType(WebRequest.Create(retObj.Url.ToString() & "system/info"), HttpWebRequest)
+            Dim httpRequest As System.Net.HttpWebRequest = CType(WebRequest.Create(retObj.Url.ToString() & "system/info"), System.Net.HttpWebRequest)
             httpRequest.AutomaticDecompression = DecompressionMethods.GZip Or DecompressionMethods.Deflate
             httpRequest.KeepAlive = False
             ' These settings are process-wide, so every later WebRequest in the process skips the

@@ -278,10 +278,10 @@ Public Class VehiclewatchlistViewModel
         End Get
         Set(value As Boolean)
             _IsChangedData = value
-            ' Only items already on the server (non-empty MatchingListId) switch to ModifiedData.
-            ' New and copied items keep their Add mark, so the save still posts them as additions.
+            ' Only items already on the server (non-empty MatchingListId) switch to Edit.
+            ' New and copied items keep their AddNew mark, so the save still posts them as additions.
             If _IsChangedData AndAlso VehicleItemSelected IsNot Nothing AndAlso Not String.IsNullOrEmpty(VehicleItemSelected.MatchingListId) Then
-                VehicleItemSelected.ModifiedTextType = Constants.ModifiedType.ModifiedData
+                VehicleItemSelected.ModifiedTextType = Constants.ModifiedType.Edit
             End If
 
             OnPropertyChanged("IsChangedData")
@@ -1004,8 +1004,8 @@ Public Class VehiclewatchlistViewModel
                 Next
             End If
             ' Set before selecting the item. SelectedChangeItem resets a mark that was Nothing on
-            ' entry, and the IsChangedData setter never replaces Add on an item without an id.
-            vehicleItem.ModifiedTextType = Constants.ModifiedType.Add
+            ' entry, and the IsChangedData setter never replaces AddNew on an item without an id.
+            vehicleItem.ModifiedTextType = Constants.ModifiedType.AddNew
             VehicleItems.Add(vehicleItem)
             VehicleItemSelected = vehicleItem
             IsChangedData = True
