@@ -50,7 +50,7 @@ Public Class WatchlistTests
         Assert.Equal("red", listed.UpperColor)
         Assert.Equal("c1", listed.Cameras.Single().CameraID)
 
-        Assert.NotNull(RequestAPI.GetInstance().DeleteMatchingList(Constants.SystemType.People.ToString.ToLower, id))
+        Assert.NotNull(RequestAPI.GetInstance().DeleteMatchingList(ElviVex.Plugins.MultiAIPlugins.Constants.SystemType.People.ToString.ToLower, id))
         Assert.Empty(RequestAPI.GetInstance().GetPeopleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
         ' Deleting it again is refused by the server and comes back as Nothing.
         Assert.Null(RequestAPI.GetInstance().DeleteMatchingList("people", id))
@@ -66,7 +66,8 @@ Public Class WatchlistTests
         Dim id = RequestAPI.GetInstance().SetMatchingList(request).ResultBody.MatchingListID
 
         request.SectionVehicle.VehicleColor = "black"
-        Assert.Equal("true", RequestAPI.GetInstance().UpdateMatchingList(request, id).StatusBody.Status)
+        Dim updated As SetMatchingResponse = RequestAPI.GetInstance().UpdateMatchingList(request, id)
+        Assert.Equal("true", updated.StatusBody.Status)
 
         Dim listed = RequestAPI.GetInstance().GetVehicleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList.Single()
         Assert.Equal("black", listed.VehicleColor)
@@ -74,7 +75,7 @@ Public Class WatchlistTests
         Dim sent = _Server.Requests.Last(Function(r) r.Key = "PUT /ai/v1.0/matchinglist/" & id)
         Assert.Equal("9999", CStr(sent.Value("srv_id")))
 
-        Assert.NotNull(RequestAPI.GetInstance().DeleteMatchingList(Constants.SystemType.Vehicle.ToString.ToLower, id))
+        Assert.NotNull(RequestAPI.GetInstance().DeleteMatchingList(ElviVex.Plugins.MultiAIPlugins.Constants.SystemType.Vehicle.ToString.ToLower, id))
         Assert.Empty(RequestAPI.GetInstance().GetVehicleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
         Assert.Single(RequestAPI.GetInstance().GetPeopleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
     End Sub
