@@ -2,7 +2,7 @@ Imports Newtonsoft.Json
 Imports System.ComponentModel
 Imports System.Collections.ObjectModel
 Imports System.Drawing
-Imports ElviVex.Plugins.MultiAIPlugins.Common
+Imports ElviVex.Plugins.MultiAIPlugins.Constants
 Public Class HairParam
     Inherits FeatureParam
     Private _HairTypeList As ObservableCollection(Of HairTypeItem)
