@@ -52,7 +52,7 @@ Partial Public Class WatchlistSetupWindow
         Dim newButton As New Button With {.Content = My.Resources.DisplayTextNewRegistration, .Margin = New Thickness(5), .MinWidth = 120}
         newButton.SetBinding(Button.IsEnabledProperty, New Binding("IsEnableNewRegistrationButton") With {.Source = _FaceWatchlistViewModel})
         AddHandler newButton.Click, Sub() _FaceWatchlistViewModel.OpenInformationFaceWatchlist(True)
-        Dim changeButton As New Button With {.Content = My.Resources.DisplayTextFaceRegistration, .Margin = New Thickness(5), .MinWidth = 120}
+        Dim changeButton As New Button With {.Content = My.Resources.EditToolTip, .Margin = New Thickness(5), .MinWidth = 120}
         changeButton.SetBinding(Button.IsEnabledProperty, New Binding("IsEnableChangeButton") With {.Source = _FaceWatchlistViewModel})
         AddHandler changeButton.Click, Sub() _FaceWatchlistViewModel.OpenInformationFaceWatchlist(False)
 
