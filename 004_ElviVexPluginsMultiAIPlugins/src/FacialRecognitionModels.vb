@@ -305,7 +305,7 @@ Public Class FaceThumbnail
     ''' <summary>
     ''' obj must be a ThumbnailItemResult, or CType throws InvalidCastException.
     ''' </summary>
-    Public Sub ConvertObjectToModel(obj As Object, base64Thumbnail As String)
+    Public Sub ConvertObjectToModel(obj As Object, base64Thumbnail As String) Implements IThumbnail.ConvertObjectToModel
         Dim thumbnailItem = CType(obj, ThumbnailItemResult)
         Me.SystemType = thumbnailItem.SystemType
         Me.SourceType = thumbnailItem.SourceType

@@ -102,6 +102,9 @@ Public Class FilterSearchViewModel
 
     End Sub
 
+    ''' <summary>Enter in the preset name box saves the preset, as the save button does.</summary>
+    Public ReadOnly Property UpdatePresetCommand As ICommand = New RelayCommand(Sub(name) SavePresetSetting())
+
     Public Sub SavePresetSetting()
         Try
             ' Names are compared trimmed and case-insensitively, so "Preset 01" and " preset 01"

@@ -230,6 +230,10 @@ Public Class NewRegistrationViewModel
         End Set
     End Property
 
+    ''' <summary>Up and Down keys in the similarity box: one step, within 0 to 100.</summary>
+    Public ReadOnly Property IncreaseSimilarityCommand As ICommand = New RelayCommand(Sub(p) PhotoSimilarity = Math.Min(100, PhotoSimilarity + 1))
+    Public ReadOnly Property DecreaseSimilarityCommand As ICommand = New RelayCommand(Sub(p) PhotoSimilarity = Math.Max(0, PhotoSimilarity - 1))
+
     Public Property SliderValue As Integer
         Get
             Return _SliderValue

@@ -1537,4 +1537,23 @@ Public Class RecordingSearchViewModel
 
     Public ExportSearchResult As List(Of ThumbnailItemResult)
     Public SearchRequest As ThumbnailSearchRequest
+
+    ''' <summary>
+    ''' Export button of the result pane: the shown results as an HTML report
+    ''' (ReportManager.ReportRecording) at the path the user picks.
+    ''' </summary>
+    Public Async Function ExportRecordingSearchResult() As Task
+        Try
+            Using save As New System.Windows.Forms.SaveFileDialog()
+                save.Filter = "HTML Files|*.html"
+                save.FileName = String.Format("Recording_{0}_{1}.html", DateSearch.DateFrom.ToString("yyyyMMddHHmmss"), DateSearch.DateTo.ToString("yyyyMMddHHmmss"))
+                If save.ShowDialog = System.Windows.Forms.DialogResult.OK Then
+                    Dim rm As New ReportManager(save.FileName, CameraServerItem)
+                    Await rm.ReportRecording(ResultSearch, Me)
+                End If
+            End Using
+        Catch ex As Exception
+            Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+        End Try
+    End Function
 End Class

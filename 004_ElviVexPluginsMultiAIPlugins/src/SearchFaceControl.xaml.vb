@@ -294,7 +294,9 @@ Public Class SearchFaceControl
         ' in OnSuitablExampleClosing.
         If Not Utilities.IsWindowActivated(Of SuitablExampleControl)() Then
             SearchFacePopup.IsOpen = False
-            Utilities.OpenWindowDialog(New SuitablExampleControl())
+            Dim exampleWindow As New SuitablExampleControl()
+            AddHandler exampleWindow.Closing, AddressOf OnSuitablExampleClosing
+            Utilities.OpenWindowDialog(exampleWindow)
         End If
     End Sub
 

@@ -387,7 +387,7 @@ Public Class SearchVehicleControl
                         ' The task thread waits for the UI-thread work and then sleeps, so the
                         ' Processing overlay stays up for at least a second. ContinueWith runs
                         ' even if the task faults, so the overlay is always hidden again.
-                        Threading.Tasks.Task _
+                        System.Threading.Tasks.Task _
                         .Factory _
                         .StartNew(
                             Sub()

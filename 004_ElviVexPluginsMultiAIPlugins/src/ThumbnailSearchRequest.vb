@@ -1,7 +1,7 @@
 Imports Newtonsoft.Json
 
 ''' <summary>
-''' The three sections are public fields, not properties. Newtonsoft still serializes them under
+''' The sections are public fields, not properties. Newtonsoft still serializes them under
 ''' their JsonProperty names, and an unset section is written as null.
 ''' </summary>
 Public Class ThumbnailSearchRequest
@@ -22,5 +22,8 @@ Public Class ThumbnailSearchRequest
 
     <JsonProperty(PropertyName:="section_vehicle")>
     Public SectionVehicle As Section_Vehicle
+
+    <JsonProperty(PropertyName:="section_lpr")>
+    Public SectionLPR As SectionLPR
 
 End Class

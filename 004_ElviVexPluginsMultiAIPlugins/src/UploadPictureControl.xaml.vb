@@ -8,6 +8,21 @@ Public Class UploadPictureControl
     Public Event OnCancelButtonClick()
     Public Event OnchangeStayOpenDialog()
 
+    Private _DisplatOnlyPhoto As Boolean
+    ''' <summary>
+    ''' True (SearchPeopleControl) shows the photo only, without the threshold and the OK/Cancel buttons.
+    ''' </summary>
+    Public Property DisplatOnlyPhoto As Boolean
+        Get
+            Return _DisplatOnlyPhoto
+        End Get
+        Set(value As Boolean)
+            _DisplatOnlyPhoto = value
+            SliderThreshold.Visibility = If(value, Visibility.Collapsed, Visibility.Visible)
+            GridActionControl.Visibility = If(value, Visibility.Collapsed, Visibility.Visible)
+        End Set
+    End Property
+
     Public Sub UpdateBorderBushColor()
         Try
 
