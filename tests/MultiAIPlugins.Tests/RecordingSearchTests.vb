@@ -160,7 +160,7 @@ Friend Class ThumbnailSearchServer
             If Not path.EndsWith("/s1") Then
                 Return "{""status_body"":{""status"":""false"",""details"":[{""code"":""E0001"",""message"":""unknown session""}]}}"
             End If
-            Dim query = Web.HttpUtility.ParseQueryString(url.Query)
+            Dim query = url.Query.TrimStart("?"c).Split("&"c).Select(Function(p) p.Split("="c)).ToDictionary(Function(p) p(0), Function(p) p(1))
             Dim from = Integer.Parse(query("result-from"))
             Dim size = Integer.Parse(query("result-count"))
             PagesAskedFrom.Add(from.ToString())
