@@ -1,8 +1,8 @@
 ''' <summary>
 ''' Result pane of the recording search (RecordingSearchControl's RecordingResultConntrol): the
-''' found thumbnails grouped by date, sort and display mode, load-more by scrolling or button,
-''' the HTML export and, on a click, the thumbnail's detail window with its playback. Its
-''' DataContext is the RecordingSearchViewModel of the screen.
+''' found thumbnails grouped by date (list) or by camera and time (timeline), sort and display mode,
+''' load-more by scrolling or button, the HTML export and, on a click, the thumbnail's detail window
+''' with its playback. Its DataContext is the RecordingSearchViewModel of the screen.
 ''' </summary>
 Partial Public Class ResultRecordingSearchControl
     Implements IDisposable
@@ -44,13 +44,13 @@ Partial Public Class ResultRecordingSearchControl
 
     ''' <summary>
     ''' Opens the detail window of the clicked thumbnail, with the recorder's playback at the
-    ''' thumbnail's time. Any detail already open is closed first.
+    ''' thumbnail's time. Any detail already open is closed first; an empty timeline cell opens nothing.
     ''' </summary>
     Private Sub ThumbnailItem_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs)
         Try
             Dim thumbnail As BaseThumbnail = TryCast(DirectCast(sender, FrameworkElement).DataContext, BaseThumbnail)
             Dim model As RecordingSearchViewModel = ViewModel
-            If thumbnail Is Nothing OrElse model Is Nothing OrElse model.ResultSearch Is Nothing OrElse thumbnail.CameraInfo Is Nothing Then
+            If thumbnail Is Nothing OrElse thumbnail.ThumbnailImage Is Nothing OrElse model Is Nothing OrElse model.ResultSearch Is Nothing OrElse thumbnail.CameraInfo Is Nothing Then
                 Return
             End If
             CloseDetailThumbnailItem(True, True)
