@@ -1,8 +1,9 @@
 Imports System.Windows.Input
 
 ''' <summary>
-''' Command that runs the given action with the command parameter. It can always execute, so
-''' CanExecuteChanged is never raised.
+''' Command that runs the given action with the command parameter (the plate list's context menu,
+''' FilterSearchViewModel.UpdatePresetCommand, NewRegistrationViewModel's similarity commands). It
+''' can always execute, so CanExecuteChanged is never raised.
 ''' </summary>
 Public Class RelayCommand
     Implements ICommand
