@@ -35,10 +35,15 @@ Public Class AIPluginViewModel
     Public Shared Property FaceCategorys As List(Of String)
     ''' <summary>
     ''' Countries offered by the licence-plate screens (ValueText the country code, DisplayText its
-    ''' name). Nothing fills it yet: the AI server's metadata call (AIAppRequest/AIAppResponse) has no
-    ''' RequestAPI method, so the country lists stay empty.
+    ''' name), from the AI server's LPR app data (GetAIAppData).
     ''' </summary>
     Public Shared Property Countries As List(Of DataItem)
+    ''' <summary>
+    ''' The vehicle brands of the AI server's LPR app data, each with its models; AIAppDataChanged
+    ''' hands a new list to the open LPR filters.
+    ''' </summary>
+    Public Shared Property AppDataItems As List(Of DataItem)
+    Public Shared Event AIAppDataChanged As LPRParam.DataLPRItem
     Public Shared FlagShowNotice As Boolean
     Public Shared Property MapLocations As List(Of AIMapInfo)
     Public Property HasFacewatchlistPermission As Boolean
@@ -104,6 +109,7 @@ Public Class AIPluginViewModel
                     InitializeFaceCategoryList()
                     CollectSupportedApp()
                     VersionSettingItem = SettingNotificationUpgradeVersion()
+                    GetAIAppData()
                 Else
                     Return False
                 End If
@@ -113,6 +119,36 @@ Public Class AIPluginViewModel
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
         Return False
+    End Function
+
+    ''' <summary>
+    ''' Reads the AI server's LPR app data: the country codes become Countries, and the brands (with
+    ''' their models) become AppDataItems and reach every open LPR filter through AIAppDataChanged.
+    ''' Without an answer both keep what they held.
+    ''' </summary>
+    Private Sub GetAIAppData()
+        Dim response = RequestAPI.GetInstance().GetAIAppData(New AIAppRequest With {.SectionLPR = New AIAppSectionLPR()})
+        If response Is Nothing OrElse response.ResultBody Is Nothing Then
+            Exit Sub
+        End If
+        If response.ResultBody.AIAppDataResponseItem IsNot Nothing AndAlso response.ResultBody.AIAppDataResponseItem.Countries IsNot Nothing Then
+            Countries = response.ResultBody.AIAppDataResponseItem.Countries.Select(Function(code) New DataItem With {.ValueText = code, .DisplayText = CountryName(code)}).ToList()
+        End If
+        If response.ResultBody.AppDataItems IsNot Nothing Then
+            AppDataItems = response.ResultBody.AppDataItems
+            RaiseEvent AIAppDataChanged(AppDataItems, Constants.LPRDataType.Brand)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The country's name in the user's language; a code .NET does not know is shown as it is.
+    ''' </summary>
+    Private Shared Function CountryName(code As String) As String
+        Try
+            Return New Globalization.RegionInfo(code).DisplayName
+        Catch ex As ArgumentException
+            Return code
+        End Try
     End Function
 
     ''' <summary>

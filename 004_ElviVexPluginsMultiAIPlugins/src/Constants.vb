@@ -395,5 +395,22 @@ Public Class Constants
         AccessEntry
     End Enum
 
+    ''' <summary>
+    ''' Which list of the AI server's LPR app data (AIAppResponse) an AIAppDataChanged event carries.
+    ''' </summary>
+    Public Enum LPRDataType
+        Brand
+    End Enum
+
+    ''' <summary>
+    ''' Which criterion an LPR event search filters plates by.
+    ''' </summary>
+    Public Enum LPRSearchType
+        None
+        GroupName
+        OwnerName
+        LicensePlate
+    End Enum
+
 #End Region
 End Class

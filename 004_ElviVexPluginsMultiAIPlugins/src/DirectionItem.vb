@@ -7,6 +7,7 @@ Imports System.ComponentModel
 Public Class DirectionItem
     Implements INotifyPropertyChanged, IDisposable
     Public Event OnHandleDirectionItemChecked(ByVal directionValue As String, ByVal state As Boolean)
+    Public Event OnHandleWatchlistItemSelectionChanged()
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
     Sub OnPropertyChanged(ByVal propertyName As String)
@@ -32,6 +33,10 @@ Public Class DirectionItem
                 RaiseEvent OnHandleDirectionItemChecked(DirectionValue, _IsCheckedDirection)
             End If
             OnPropertyChanged("IsCheckedDirection")
+            ' Like FeatureItem.IsSelect, a tick also reaches the watchlist handler, unless suppressed.
+            If Not IsFlagNotRaiseChange Then
+                RaiseEvent OnHandleWatchlistItemSelectionChanged()
+            End If
         End Set
     End Property
 

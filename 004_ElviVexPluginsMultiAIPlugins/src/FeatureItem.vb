@@ -525,6 +525,11 @@ End Class
 Public Class VehicleTypeItem
     Inherits FeatureItem
 
+    ''' <summary>
+    ''' The vehicle type's icon as path markup (an empty string where the type has none).
+    ''' </summary>
+    Public Property PathData As String
+
     Private _VehicleType As String
     Public Property VehicleType() As String
         Get

@@ -123,6 +123,20 @@ Public Class FilterDataItem
         End Set
     End Property
 
+    ''' <summary>
+    ''' An LPR event filter entry: one plate (PlateId, with ValueText the plate text) or a named
+    ''' group/owner entry (PlateList and PlateIDList, index-aligned, with ValueText empty).
+    ''' </summary>
+    Property PlateId As Integer
+    Property PlateList As New List(Of String)
+    Property PlateIDList As New List(Of Integer)
+
+    ''' <summary>
+    ''' A VCA event filter entry: the camera model and VCA name its DisplayText joins.
+    ''' </summary>
+    Property CameraModel As String
+    Property EventItemName As String
+
 #Region "IDisposable Support"
     ''' <summary>
     ''' Set once the first Dispose call has run. Later calls do nothing.

@@ -5,6 +5,16 @@ Public Class LPRItemPreset : Implements IDisposable
     ''' </summary>
     Public Property LPRItems As List(Of LPRItem) = New List(Of LPRItem)
 
+    ''' <summary>
+    ''' The recording search's selected vehicle types, colours and directions (request values),
+    ''' "yes"/"no" for colour images only, and the speed unit the speeds were saved in.
+    ''' </summary>
+    Public Property SelectedItems As List(Of String) = New List(Of String)
+    Public Property SelectedItemColors As List(Of String) = New List(Of String)
+    Public Property SelectedDirections As List(Of String) = New List(Of String)
+    Public Property ColorOnlyImage As String
+    Public Property CurrentVechileSpeedUnit As String
+
     Public Property IsFilterControlTurnOn As Boolean
     Public Property IsFilterControlVisible As Boolean
 

@@ -11,6 +11,11 @@ Public Class LPRParam
 
 
 #Region "Properties"
+    ''' <summary>
+    ''' The colour kept (its request value) when similar colours are included.
+    ''' </summary>
+    Public Property ColorIncludedValue As String
+
     Private _LicensePlate As String = String.Empty
     Public Property LicensePlate As String
         Get
@@ -738,7 +743,7 @@ Public Class LPRParam
         ' With similar colours included and a colour selected, only the colour whose ValueRequest
         ' equals Utilities.CurrentTag is kept. Every other colour is reset to False and its
         ' summary item removed, and the kept colour becomes ColorIncludedValue.
-        If IsIncludedSimilar Then
+        If IsIncludeSimilar Then
 
             If VehicleColorList.Where(Function(x) (If(x.IsSelect, False))).Count > 0 Then
                 ' Utilities.IsResetColor stays True while colour items are being reset here and
@@ -807,9 +812,9 @@ Public Class LPRParam
         ' The similar-colour option is enabled only when exactly one colour is True. Two or more,
         ' or none, disable it.
         If VehicleColorList.Where(Function(a) (If(a.IsSelect, False))).ToList.Count() <> 1 Then
-            IsEnabledSimilar = False
+            IsEnabledCheckboxSimilar = False
         Else
-            IsEnabledSimilar = True
+            IsEnabledCheckboxSimilar = True
         End If
 
         'add direction

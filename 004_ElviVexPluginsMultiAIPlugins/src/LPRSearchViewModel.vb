@@ -45,6 +45,11 @@ Public Class LPRSearchViewModel
             OnPropertyChanged("LPRParam")
         End Set
     End Property
+
+    ''' <summary>
+    ''' True while the mouse is over the LPR filter popup (SearchLPRControl sets it).
+    ''' </summary>
+    Public Property IsMouseEnter As Boolean
 #End Region '#Region "Public Property"
 
 #Region "Public Method"
@@ -110,10 +115,10 @@ Public Class LPRSearchViewModel
                     For Each item In LPRParam.VehicleColorList
                         If (item.ValueRequest.Equals(itemSelected.ValueText)) Then
                             ' Removing a colour chip while similar colours are included turns
-                            ' IsIncludedSimilar off. It also deselects every colour named in
+                            ' IsIncludeSimilar off. It also deselects every colour named in
                             ' that colour's ListVehicleSimilarColors, matched by DisplayStr.
-                            If (LPRParam.IsIncludedSimilar = True) Then
-                                LPRParam.IsIncludedSimilar = False
+                            If (LPRParam.IsIncludeSimilar = True) Then
+                                LPRParam.IsIncludeSimilar = False
                                 For Each ordinaryColor In item.ListVehicleSimilarColors
                                     For Each vehiceColor In LPRParam.VehicleColorList
                                         If (ordinaryColor.Equals(vehiceColor.DisplayStr)) Then

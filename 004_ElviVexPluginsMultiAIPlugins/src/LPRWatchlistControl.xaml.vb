@@ -88,10 +88,10 @@ Public Class LPRWatchlistControl
         Dispatcher.Invoke(Sub()
                               If _ViewModel IsNot Nothing Then
                                   CameraSearchLPRWatchlist.DataContext = _ViewModel.CameraLPRWatchlistModel
-                                  If CameraSearchLPRWatchlist.MapContainerControl IsNot Nothing AndAlso TypeOf CameraSearchLPRWatchlist.MapContainerControl Is MapContainer Then
-                                      CameraSearchLPRWatchlist.MapContainerControl.ChangeMapItemType(Constants.MapItemTypes.VehicleWatchlistPane)
+                                  If CameraSearchLPRWatchlist._MapContainerControl IsNot Nothing AndAlso TypeOf CameraSearchLPRWatchlist._MapContainerControl Is MapContainer Then
+                                      CameraSearchLPRWatchlist._MapContainerControl.ChangeMapItemType(Constants.MapItemTypes.VehicleWatchlistPane)
                                   End If
-                                  AddHandler CameraSearchLPRWatchlist.MapContainerControl.OnHandlePreviewMouseWheel, AddressOf StopScrollMapContainer
+                                  AddHandler CameraSearchLPRWatchlist._MapContainerControl.OnHandlePreviewMouseWheel, AddressOf StopScrollMapContainer
                                   AddHandler CameraSearchLPRWatchlist.OnHandleRenderPositionLayout, AddressOf GetRenderPositionScreen
                                   AddHandler CameraSearchLPRWatchlist.OnHandleUpdateBorderBrushColor, AddressOf UpdateborderThickness
                                   AddHandler CameraSearchLPRWatchlist.OnHandleStopParentScrollForCamera, AddressOf StopScrollCameraList
@@ -166,7 +166,7 @@ Public Class LPRWatchlistControl
                 eventForChild.Source = sender
 
                 If CType(Me.DataContext, LPRWatchlistViewModel).StopParentScrollMapContainer = False Then
-                    CameraSearchLPRWatchlist.MapContainerControl.RaiseEvent(eventForChild)
+                    CameraSearchLPRWatchlist._MapContainerControl.RaiseEvent(eventForChild)
 
                 End If
 
@@ -291,8 +291,8 @@ Public Class LPRWatchlistControl
                     RemoveHandler CameraSearchLPRWatchlist.OnHandleUpdateBorderBrushColor, AddressOf UpdateborderThickness
                     RemoveHandler CameraSearchLPRWatchlist.OnHandleStopParentScrollForCamera, AddressOf StopScrollCameraList
                     RemoveHandler CameraSearchLPRWatchlist.OnHandleStopParentScrollForMapList, AddressOf StopScrollMapLocationList
-                    If CameraSearchLPRWatchlist.MapContainerControl IsNot Nothing Then
-                        RemoveHandler CameraSearchLPRWatchlist.MapContainerControl.OnHandlePreviewMouseWheel, AddressOf StopScrollMapContainer
+                    If CameraSearchLPRWatchlist._MapContainerControl IsNot Nothing Then
+                        RemoveHandler CameraSearchLPRWatchlist._MapContainerControl.OnHandlePreviewMouseWheel, AddressOf StopScrollMapContainer
                     End If
 
                 End If

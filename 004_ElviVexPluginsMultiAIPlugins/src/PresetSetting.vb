@@ -121,6 +121,7 @@ Public Class UserPresetData : Implements IDisposable
     Public Property BeardPreset As BeardItemPreset
     Public Property FaceMaskPreset As FaceMaskItemPreset
     Public Property DatetimePreset As DatetimeItemPreset
+    Public Property LPRPreset As LPRItemPreset
 
     Public Property CameraSelectPreset As List(Of CameraItemSelectPreset)
 
@@ -146,6 +147,7 @@ Public Class UserPresetData : Implements IDisposable
         Me.BeardPreset = New BeardItemPreset
         Me.FaceMaskPreset = New FaceMaskItemPreset
         Me.DatetimePreset = New DatetimeItemPreset
+        Me.LPRPreset = New LPRItemPreset
         Me.CameraSelectPreset = New List(Of CameraItemSelectPreset)
     End Sub
 
@@ -205,6 +207,10 @@ Public Class UserPresetData : Implements IDisposable
                 If Me.DatetimePreset IsNot Nothing Then
                     Me.DatetimePreset.Dispose()
                     Me.DatetimePreset = Nothing
+                End If
+                If Me.LPRPreset IsNot Nothing Then
+                    Me.LPRPreset.Dispose()
+                    Me.LPRPreset = Nothing
                 End If
                 If Me.CameraSelectPreset IsNot Nothing Then
 

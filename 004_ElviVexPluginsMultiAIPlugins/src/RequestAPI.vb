@@ -497,15 +497,18 @@ Public Class RequestAPI
 		Return Nothing
 	End Function
 
-	Public Function GetPeopleWatchlist(itemRequest As GetMatchingRequest) As SectionPeopleGetResponse
+	Public Function GetPeopleWatchlist(itemRequest As GetMatchingRequest, Optional client As DefaultClientApi = Nothing) As SectionPeopleGetResponse
 		Try
+			If client Is Nothing Then
+				client = ClientAPI
+			End If
 			' This replaces any SectionPeople the caller set, and SrvId below is overwritten too.
 			' The caller's request object is changed by this call.
 			itemRequest.SectionPeople = New SectionPeopleGetRequest()
 
-			Dim url As String = ClientAPI.GetInterfaceUrl("matchinglist/list", True, False, "")
+			Dim url As String = client.GetInterfaceUrl("matchinglist/list", True, False, "")
 			itemRequest.SrvId = "9999"
-			Dim responseContent As String = ClientAPI.PostMethodWithBodyRequest(url, itemRequest.ToJson())
+			Dim responseContent As String = client.PostMethodWithBodyRequest(url, itemRequest.ToJson())
 			Utilities.HasInternalServerError = False
 			If responseContent.Contains("S0001") Then
 				Utilities.HasInternalServerError = True
@@ -524,14 +527,17 @@ Public Class RequestAPI
 		Return Nothing
 	End Function
 
-	Public Function GetVehicleWatchlist(itemRequest As GetMatchingRequest) As SectionVehicleGetResponse
+	Public Function GetVehicleWatchlist(itemRequest As GetMatchingRequest, Optional client As DefaultClientApi = Nothing) As SectionVehicleGetResponse
 		Try
+			If client Is Nothing Then
+				client = ClientAPI
+			End If
 			' This replaces any SectionVehicle the caller set, and SrvId below is overwritten. The
 			' caller's request object is changed.
 			itemRequest.SectionVehicle = New SectionVehicleGetRequest()
-			Dim url As String = ClientAPI.GetInterfaceUrl("matchinglist/list", True, False, "")
+			Dim url As String = client.GetInterfaceUrl("matchinglist/list", True, False, "")
 			itemRequest.SrvId = "9999"
-			Dim responseContent As String = ClientAPI.PostMethodWithBodyRequest(url, itemRequest.ToJson())
+			Dim responseContent As String = client.PostMethodWithBodyRequest(url, itemRequest.ToJson())
 			Utilities.HasInternalServerError = False
 			If responseContent.Contains("S0001") Then
 				Utilities.HasInternalServerError = True
@@ -836,6 +842,28 @@ Public Class RequestAPI
 			Dim responseContent As String = ClientAPI.DeleteMethodWithQueryParameter(url)
 			If Not String.IsNullOrEmpty(responseContent) Then
 				Dim result As BaseResponse = JsonConvert.DeserializeObject(Of BaseResponse)(responseContent)
+				If result IsNot Nothing AndAlso result.StatusBody IsNot Nothing AndAlso "true".Equals(result.StatusBody.Status) Then
+					Return result
+				End If
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+#End Region
+#Region "AI app data"
+	''' <summary>
+	''' Reads the AI server's LPR app data (country codes, vehicle brands with their models): POST
+	''' aiapp/data with the section_lpr body. The result is returned only when its status is "true".
+	''' </summary>
+	Public Function GetAIAppData(itemRequest As AIAppRequest) As AIAppResponse
+		Try
+			Dim url As String = ClientAPI.GetInterfaceUrl("aiapp/data", True, False, "")
+			Dim responseContent As String = ClientAPI.PostMethodWithBodyRequest(url, itemRequest.ToJson())
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Dim result As AIAppResponse = JsonConvert.DeserializeObject(Of AIAppResponse)(responseContent)
 				If result IsNot Nothing AndAlso result.StatusBody IsNot Nothing AndAlso "true".Equals(result.StatusBody.Status) Then
 					Return result
 				End If
