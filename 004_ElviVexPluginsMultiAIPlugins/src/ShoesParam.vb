@@ -40,6 +40,13 @@ End Class
 Public Class ShoesParam
     Inherits FeatureParam
 
+    ''' <summary>
+    ''' Whether picking every colour may switch exclusion off, and whether the exclude option is
+    ''' enabled (False while every colour is picked).
+    ''' </summary>
+    Public Property IsFlagNotChangeExcluded As Boolean
+    Public Property IsEnabledExcluded As Boolean
+
     Private _ShoesColorList As ObservableCollection(Of ShoesColorItem)
     ''' <summary>
     ''' The palette is not serialized. Each instance rebuilds it in its constructor.
@@ -172,7 +179,7 @@ Public Class ShoesParam
             ' The shared Utilities.IsResetColor flag is set around the IsSelect writes below, and
             ' each branch sets it back to False once those writes are done.
             Utilities.IsResetColor = True
-            If ShoesColorList.Count(Function(a) If(a.IsSelect Is Nothing, False, a.IsSelect)) > 0 Then
+            If ShoesColorList.Where(Function(a) If(a.IsSelect Is Nothing, False, a.IsSelect)).Count() > 0 Then
                 ' The tag is set only while it is empty and is then kept across calls. With Black
                 ' and White picked and no tag, Black becomes the tag because it is first in
                 ' palette order, and White is deselected below.
@@ -248,7 +255,7 @@ Public Class ShoesParam
         Dim countSelectItem As Integer = ShoesColorList.Where(Function(a) (If(a.IsSelect, False)) = True).Count
 
         ' Similar colours can be switched on only when exactly one colour is picked.
-        IsEnabledSimilar = IIf(countSelectItem = 1, True, False)
+        IsEnabledCheckboxSimilar = IIf(countSelectItem = 1, True, False)
         ' With all seven colours picked, exclusion is switched off, but only when
         ' IsFlagNotChangeExcluded allows it. The exclude option is then disabled.
         If countSelectItem = ShoesColorList.Count AndAlso IsExcluded AndAlso IsFlagNotChangeExcluded Then

@@ -728,4 +728,20 @@ Partial Public Module Utilities
     End Sub
 #End Region
 
+#Region "VI host"
+    ''' <summary>
+    ''' The VI client's camera of that ID, or Nothing.
+    ''' </summary>
+    Public Function GetCameraByID(cameraId As Integer) As Elvivex.LIB.LibCamera
+        Return ElviVex.PluginSDK.ClientPlugin.GetDataStore().GetLibCameras().FirstOrDefault(Function(c) c.Id = cameraId)
+    End Function
+
+    ''' <summary>
+    ''' The VI client's detail of the server's LPR event (frames, owner), or Nothing.
+    ''' </summary>
+    Public Function GetLPREventDetail(serverId As Integer, eventId As Integer) As Elvivex.LIB.LPREvent
+        Return ElviVex.PluginSDK.ClientPlugin.GetDataStore().GetLPREvent(serverId, eventId)
+    End Function
+#End Region
+
 End Module

@@ -2,7 +2,7 @@
 ' host services it reaches. The VI client program and its SDK can't be had here. Written from the
 ' plug-in's call sites only (VI_MultiAIPlugins, PluginEventMonitorWorkspace, PluginRecordingWorkspace,
 ' VIPlayBackWindow, VICameraLiveWindow, AccessControlEventViewModel, LPREventSearchViewModel,
-' VCAEventSearchViewModel). The host program (or a test) hands its window controller and data store
+' VCAEventSearchViewModel, Utilities' VI lookups). The host program (or a test) hands its window controller and data store
 ' over with ClientPlugin.SetHost; nothing here is fixed.
 Imports System.Windows.Media
 Imports Elvivex.LIB
@@ -104,6 +104,14 @@ Namespace ElviVex.PluginSDK
 
         Public Function GetLibCameras() As List(Of LibCamera)
             Return LibCameras
+        End Function
+
+        ''' <summary>The LPR events the host raised, each with the detail it keeps (frames, owner).</summary>
+        Public ReadOnly Property LPREvents As New List(Of LPREvent)
+
+        ''' <summary>The host's detail of the server's LPR event, or Nothing.</summary>
+        Public Function GetLPREvent(serverId As Integer, eventId As Integer) As LPREvent
+            Return LPREvents.FirstOrDefault(Function(e) e.ServerId = serverId AndAlso e.Id = eventId)
         End Function
     End Class
 
