@@ -479,6 +479,11 @@ Public Class BaseThumbnail
         End Set
     End Property
 
+    ''' <summary>
+    ''' The licence plate of an LPR thumbnail (LPRThumbnail); Nothing for other kinds.
+    ''' </summary>
+    Public Property PlateNumber As String
+
     Private _SourceType As String
     Public Property SourceType As String
         Get

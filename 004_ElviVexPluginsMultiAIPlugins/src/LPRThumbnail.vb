@@ -17,7 +17,6 @@ Public Class LPRThumbnail
     ''' </summary>
     Public Property CameraName As String = ""
     Public Property PlateId As Integer
-    Public Property LicensePlate As String = ""
     Public Property PlateTypeCode As Integer
     Public Property PlateTypeDescription As String = ""
     Public Property PlateColor As String = ""
@@ -48,8 +47,8 @@ Public Class LPRThumbnail
             Me.CameraId = objThumbnail.CameraId
             Me.CameraName = objThumbnail.CameraName
             Me.PlateId = objThumbnail.PlateId
-            ' The event's Plate property maps to LicensePlate.
-            Me.LicensePlate = objThumbnail.Plate
+            ' The event's Plate property maps to PlateNumber, which the HTML report prints.
+            Me.PlateNumber = objThumbnail.Plate
             Me.PlateTypeCode = objThumbnail.PlateTypeCode
             Me.PlateTypeDescription = objThumbnail.PlateTypeDescription
             Me.PlateColor = objThumbnail.PlateColor
