@@ -585,9 +585,24 @@ Public Class AlarmParam
             Else
                 peopleAttributes = ResponseWrapper.GetAttributesSimilarLessMissResult(peopleAlarmItem.PeopleAttributes)
             End If
+            ' The reduced subset is the search for fewer missed results, so it runs at low similarity.
+            OpenResearchWorkspace(peopleAttributes, Not isDefaultResearch)
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Hands the research on to a recording search of its own in a workspace of the VI host, as
+    ''' PluginRecordingWorkspace opens one. ASM300 runs recording search as a sub-plug-in by name and
+    ''' Genetec as a page, and neither can take the attributes: there the host has no window
+    ''' controller and nothing opens.
+    ''' </summary>
+    Private Sub OpenResearchWorkspace(attributes As List(Of HighScoreAttribute), isSetSimilarityToLow As Boolean)
+        Dim controller = ElviVex.PluginSDK.ClientPlugin.GetWindowController()
+        If controller IsNot Nothing Then
+            controller.OpenWorkspace(My.Resources.MultiAIRecordingSearch, String.Empty, New RecordingSearchControl(attributes, ResponseWrapper.GetCurrentLoginUser(), isSetSimilarityToLow), ElviVex.PluginSDK.WorkspaceOptions.WorkspaceOption.HideSidePanel)
+        End If
     End Sub
 
     ''' <summary>

@@ -124,9 +124,9 @@ Partial Public Class EventMonitorViewModel
 
     Private _IsShowMultiServerSelect As Boolean = False
 
-    Private _GetLeftAlarmRequestItem As AlarmRequestItem
+    Private _GetLeftAlarmRequestItem As AlarmSearchResultRequest
 
-    Private _CurrentAlarmRequestItem As AlarmRequestItem
+    Private _CurrentAlarmRequestItem As AlarmSearchResultRequest
 
     Private _MaintainPastEventPosition As Double
 

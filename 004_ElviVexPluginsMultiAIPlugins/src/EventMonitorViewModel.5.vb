@@ -376,11 +376,11 @@ Partial Public Class EventMonitorViewModel
             ' Tabs other than Live and Past return Nothing. Only the first match by MatchingListID
             ' is used.
             Select Case SelectedTab
-                Case EventMonitorTab.Live
+                Case Constants.EventMonitorTabSelected.LiveEventTab
                     If PeopleLiveEventModel IsNot Nothing AndAlso PeopleLiveEventModel.AlarmEventList IsNot Nothing Then
                         foundEventItem = PeopleLiveEventModel.AlarmEventList.FirstOrDefault(Function(a) a.MatchingListID = matchingListId)
                     End If
-                Case EventMonitorTab.Past
+                Case Constants.EventMonitorTabSelected.PastEventTab
                     If PeoplePastEventModel IsNot Nothing AndAlso PeoplePastEventModel.AlarmEventList IsNot Nothing Then
                         foundEventItem = PeoplePastEventModel.AlarmEventList.FirstOrDefault(Function(a) a.MatchingListID = matchingListId)
                     End If
@@ -396,11 +396,11 @@ Partial Public Class EventMonitorViewModel
         Try
             Dim foundEventItem As AlarmEventItem = Nothing
             Select Case SelectedTab
-                Case EventMonitorTab.Live
+                Case Constants.EventMonitorTabSelected.LiveEventTab
                     If VehicleLiveEventModel IsNot Nothing AndAlso VehicleLiveEventModel.AlarmEventList IsNot Nothing Then
                         foundEventItem = VehicleLiveEventModel.AlarmEventList.FirstOrDefault(Function(a) a.MatchingListID = matchingListId)
                     End If
-                Case EventMonitorTab.Past
+                Case Constants.EventMonitorTabSelected.PastEventTab
                     If VehiclePastEventModel IsNot Nothing AndAlso VehiclePastEventModel.AlarmEventList IsNot Nothing Then
                         foundEventItem = VehiclePastEventModel.AlarmEventList.FirstOrDefault(Function(a) a.MatchingListID = matchingListId)
                     End If
@@ -433,6 +433,9 @@ Partial Public Class EventMonitorViewModel
                 For Each item In alarmSorted
                     If item.BitmapDetection IsNot Nothing Then
                         TimelineItemVM = New TimeHeader() With {.Id = id, .DateItem = item.DateItem} 'CHG property DateItem to type DateTime
+                        ' The slot of a header runs from the previous header's time to its own.
+                        TimelineItemVM.DateTimeMin = If(PastEventResultModel.ListTimeHeader.Count > 0, PastEventResultModel.ListTimeHeader.Last().DateItem, Date.MinValue)
+                        TimelineItemVM.DateTimeMax = item.DateItem
                         ' A header carries the date line only when CompareDate returns False.
                         ' Every other header shows the time alone.
                         If CompareDate(lastDate, item.DateItem) = False Then

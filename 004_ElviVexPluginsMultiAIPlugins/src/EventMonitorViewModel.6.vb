@@ -41,7 +41,7 @@ Partial Public Class EventMonitorViewModel
                         ' later alarms in the same slot are not placed. The window is open at
                         ' DateTimeMin and closed at DateTimeMax, so an alarm exactly on a boundary
                         ' goes to the earlier slot. Alarms with no Camera are skipped.
-                        Dim _selectAlarmItem = PastEventResultModel.ListAlarmItemResult.FirstOrDefault(Function(obj) obj.Camera IsNot Nothing AndAlso obj.Camera.CameraID = _AlarmModel.Camera.CameraID AndAlso obj.ShotDateTime > time.DateTimeMin AndAlso obj.ShotDateTime <= time.DateTimeMax)
+                        Dim _selectAlarmItem = PastEventResultModel.ListAlarmItemResult.FirstOrDefault(Function(obj) obj.CameraInfo IsNot Nothing AndAlso obj.CameraInfo.CameraID = _AlarmModel.Camera.CameraID AndAlso obj.DateItem > time.DateTimeMin AndAlso obj.DateItem <= time.DateTimeMax)
                         If _selectAlarmItem IsNot Nothing Then
                             ' The matched result item itself goes into the row, not a copy, so
                             ' setting IndexDisplay below also changes the item held in

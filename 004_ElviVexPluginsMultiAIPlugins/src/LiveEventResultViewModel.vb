@@ -513,6 +513,25 @@ Public Class LiveEventResultViewModel
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
     End Sub
+    ''' <summary>
+    ''' The latest alarms found on the server (EventMonitorViewModel, from a worker thread): put in
+    ''' front of the list in their order, on the UI thread, with the same cap of 100.
+    ''' </summary>
+    Public Sub AddFirstRange(alarmItems As List(Of AlarmItemViewModel))
+        Try
+            Application.Current.Dispatcher.Invoke(Sub()
+                                                      For i = alarmItems.Count - 1 To 0 Step -1
+                                                          ListAlarmItemResult.Insert(0, alarmItems(i))
+                                                      Next
+                                                      While ListAlarmItemResult.Count > 100
+                                                          ListAlarmItemResult.RemoveAt(ListAlarmItemResult.Count - 1)
+                                                      End While
+                                                      ListAlarmItemResultToFilter = New ObservableCollection(Of AlarmItemViewModel)(ListAlarmItemResult)
+                                                  End Sub)
+        Catch ex As Exception
+            Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+        End Try
+    End Sub
     Public Function FilterAlarmItemByCondition(alarmItem As AlarmItemViewModel, filterControlStatusList As Dictionary(Of Constants.SystemType, Boolean)) As Boolean
         Try
             If alarmItem Is Nothing Then

@@ -10,6 +10,9 @@ Public Class TimeHeader
     Public Property Id As Integer
     Public Property Header As String
     Public Property DateItem As DateTime
+    ' The alarms a timeline slot shows: after DateTimeMin, up to and including DateTimeMax.
+    Public Property DateTimeMin As DateTime
+    Public Property DateTimeMax As DateTime
     Public Property ItemWidth As Integer = 160
     ' Width Define width of one item in header and one video panel
     Public Property ItemMargin As Thickness = New Thickness(0)
