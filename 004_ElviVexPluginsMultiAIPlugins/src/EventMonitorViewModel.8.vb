@@ -138,10 +138,10 @@ Partial Public Class EventMonitorViewModel
             Select Case SelectedTab
                 Case 0
                     For Each cameraItem As CameraViewModel In CameraServerItemLiveModel.CameraInfoList
-                        ' A camera counts only if its server SrvId is in SupportedCameraList
+                        ' A camera counts only if SupportedCameraList has this system type
                         ' and that entry's IsCheckedSupported is not False. Duplicates are not
                         ' removed.
-                        Dim supportedCameraItem As SupportedCameraItem = CameraServerItemLiveModel.SupportedCameraList.FirstOrDefault(Function(itemSupported) itemSupported.SrvId = cameraItem.SrvId)
+                        Dim supportedCameraItem As SupportedCameraItem = CameraServerItemLiveModel.SupportedCameraList.FirstOrDefault(Function(itemSupported) itemSupported.SupportedValue.Equals(systemType.ToString.ToLower()))
                         Dim isCheckedSupported As Boolean?
                         If supportedCameraItem Is Nothing OrElse supportedCameraItem.IsCheckedSupported.Equals(False) Then
                             isCheckedSupported = False
@@ -167,7 +167,7 @@ Partial Public Class EventMonitorViewModel
                 Case 1
                     If CameraServerItem IsNot Nothing AndAlso CameraServerItem.CameraInfoList IsNot Nothing Then
                         For Each cameraItem As CameraViewModel In CameraServerItem.CameraInfoList
-                            Dim supportedCameraItem As SupportedCameraItem = CameraServerItem.SupportedCameraList.FirstOrDefault(Function(itemSupported) itemSupported.SrvId = cameraItem.SrvId)
+                            Dim supportedCameraItem As SupportedCameraItem = CameraServerItem.SupportedCameraList.FirstOrDefault(Function(itemSupported) itemSupported.SupportedValue.Equals(systemType.ToString.ToLower()))
                             Dim isCheckedSupported As Boolean?
                             If supportedCameraItem Is Nothing OrElse supportedCameraItem.IsCheckedSupported.Equals(False) Then
                                 isCheckedSupported = False

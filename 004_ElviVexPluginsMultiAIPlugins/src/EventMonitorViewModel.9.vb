@@ -68,28 +68,17 @@ Partial Public Class EventMonitorViewModel
                                      IO.Path.GetDirectoryName(path), strImageMatchingItem)
 
                             Dim syncImageTask = Task.Run(
-                                Async Sub()
-                                    Dim img As New System.Windows.Controls.Image()
-                                    Dim _faceService As IFaceServiceMatching = PluginUtils.GetFaceService()
-                                    ' The image bytes come from the face service by matching-list
-                                    ' id and are written to imgPath, replacing any earlier file.
-                                    Dim bytes = Await _faceService.GetImage(
-                                        FacePastEventModel.WatchlistItem.MatchingListId)
-
-                                    If bytes IsNot Nothing Then
-                                        If bytes IsNot Nothing Then
-                                            Dim wop = ElviVex.AppSettings.GetInstance(
-                                                LoginViewModel.Instance.UserName)
-                                            If Not Directory.Exists(wop.AppData) Then _
-                                                Directory.CreateDirectory(wop.AppData)
-                                            Using fs = New FileStream(imgPath, FileMode.Create)
-                                                Await fs.WriteAsync(bytes, 0, bytes.Length)
-                                            End Using
-                                        End If
-
-                                        If IO.File.Exists(imgPath) Then
-                                            img.Source = BitmapFromUriPath(imgPath)
-                                            Return
+                                Sub()
+                                    ' The image is the person's representative registered face on
+                                    ' the AI server, fetched as ReportEngine fetches it, and is
+                                    ' written to imgPath, replacing any earlier file.
+                                    Dim face = DetailFaceAlamList?.FirstOrDefault(Function(a) FacePastEventModel.WatchlistItem.MatchingListId.Equals(a.matching_list_id))
+                                    Dim representive = face?.ImageIDList?.FirstOrDefault(Function(a) "yes".Equals(a.ImageRepresentive))
+                                    If representive IsNot Nothing Then
+                                        Dim base64 = ResponseWrapper.GetThumbnailImageToBase64(representive.ThumbnailKey)
+                                        If Not String.IsNullOrEmpty(base64) Then
+                                            Directory.CreateDirectory(IO.Path.GetDirectoryName(imgPath))
+                                            File.WriteAllBytes(imgPath, Convert.FromBase64String(base64))
                                         End If
                                     End If
                                 End Sub)
