@@ -5,15 +5,15 @@ Imports System.Runtime.Serialization
 Imports System.Text
 
 ''' <summary>
-''' Event monitor: the alarm message of the ASM300 listener, the per-camera report the report engine
+''' Event monitor: the alarm message of the ASM300 listener, the report groupings the report engine
 ''' writes from an alarm search, and the alarm status change sent to an AI server on this machine.
-''' The alarm list classes (AlarmItemViewModel, EventMonitorViewModel) hold WPF types and cannot
-''' be loaded under Mono, so the common CSV and HTML reports and the past-search request are not
-''' run here.
+''' AlarmItemViewModel, SupportedCameraItem and EventMonitorViewModel hold WPF types, which Mono
+''' cannot load: the common CSV and HTML reports (lists of AlarmItemViewModel) and the past-search
+''' request are not run here.
 ''' </summary>
 Public Class EventMonitorTests
 
-    ''' <summary>A one-shot AI server on 127.0.0.1: answers each request by its path and keeps what was sent.</summary>
+    ''' <summary>An AI server on 127.0.0.1: answers each request by its path and keeps what was sent.</summary>
     Private NotInheritable Class LocalAIServer
         Implements IDisposable
         Private ReadOnly _Listener As New HttpListener()
@@ -37,7 +37,7 @@ Public Class EventMonitorTests
                 Dim context As HttpListenerContext
                 Try
                     context = _Listener.GetContext()
-                Catch ex As HttpListenerException
+                Catch ex As Exception
                     Return
                 End Try
                 Using reader As New StreamReader(context.Request.InputStream)
@@ -57,14 +57,14 @@ Public Class EventMonitorTests
         End Sub
     End Class
 
-    ''' <summary>The plug-in's server setting, pointed at the local server.</summary>
+    ''' <summary>The plug-in's AI server setting, pointed at the local server.</summary>
     Private Shared Sub PointServerSettingAt(server As LocalAIServer)
         Dim setting As New AIConnectionSetting With {.IPAddress = "127.0.0.1", .HttpPort = server.Port.ToString(), .HttpCheck = True, .Version = "v1"}
         Assert.True(RequestAPI.InitialDefaultClientAPI(setting).Result)
     End Sub
 
     <Fact>
-    Public Sub SoundAlarmMessageCarriesItsLevelAndThreshold()
+    Public Sub AiVmdMessageReadsItsChannelBeforeTheLikelihoodAtTheEnd()
         ElviVex.Plugins.MultiAIPlugins.Plugin.IsPluginAlreadyLoaded = True
         Dim received As New TaskCompletionSource(Of AlarmEvent)
         Dim handler As EventHandler(Of EventInfoArgs) = Sub(sender, e) received.TrySetResult(e.EventInfo)
@@ -72,25 +72,25 @@ Public Class EventMonitorTests
         Try
             Dim listenerType = GetType(ElviVex.Plugins.MultiAIPlugins.Plugin).Assembly.GetType("ElviVex.Plugins.MultiAIPlugins.ASM300EventListenner")
             Dim listener = FormatterServices.GetUninitializedObject(listenerType)
-            listenerType.GetMethod("SendLiveAlarm", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(listener, New Object() {"4", "127.0.0.1",
-                "EVENTTIME=2026-01-02T03:04:05.000Z GUID=cam-9 ALERTNAME=Glass\sbreak IP=127.0.0.9 IMG1NAME=s.jpg DCTPATH=/tmp/s.jpg LEVEL=78 THRESHOLD=60 CH=1"})
+            listenerType.GetMethod("SendLiveAlarm", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(listener, New Object() {"3", "127.0.0.1",
+                "EVENTTIME=2026-01-02T03:04:05.000Z GUID=cam-9 ALERTNAME=Intrusion IP=127.0.0.9 IMG1NAME=v.jpg DCTPATH=/tmp/v.jpg OBJECT=person AREA=2 CH=3 LIKELIHOOD=0.8"})
             Assert.True(received.Task.Wait(5000))
         Finally
             RemoveHandler EventMonitorAgent.GetInstance.EventNotification, handler
         End Try
 
         Dim alarm = received.Task.Result
-        Assert.Equal("Glass break", alarm.AlertName)
-        Assert.Equal("78", alarm.Other1)
-        Assert.Equal("60", alarm.Other2)
-        Assert.Equal("/tmp/s.jpg", alarm.Image1Data)
+        Assert.Equal("person", alarm.Other1)
+        Assert.Equal("2", alarm.Area)
+        Assert.Equal("3", alarm.ChNumber)
+        Assert.Equal("0.8", alarm.Likelihood)
     End Sub
 
     <Fact>
     Public Sub DismissIsPostedToTheServersAlarmCheck()
         Using server As New LocalAIServer(Function(path) "{""status_body"":{""status"":""true""}}")
             PointServerSettingAt(server)
-            ' As AlarmParam.SendActionAlarmRequest builds it for "Dismissed".
+            ' As AlarmParam.SendActionAlarmRequest builds it for the Dismissed status.
             Dim request As New AlarmActionRequest With {.CameraID = "7", .AlarmDateTime = "2026-01-02 03:04:05.006", .Command = "checked"}
 
             Dim response = RequestAPI.SendAlarmActionAsync(request).Result
@@ -105,37 +105,66 @@ Public Class EventMonitorTests
         End Using
     End Sub
 
+    ''' <summary>An AI server that opens a search session and lists these face alarms for it.</summary>
+    Private Shared Function AlarmSearchServer(ParamArray alarms As String()) As LocalAIServer
+        Dim results = String.Join(",", alarms)
+        Return New LocalAIServer(Function(path) If(path.EndsWith("/ai-alarm/search"),
+                                                   "{""status_body"":{""status"":""true""},""result_body"":{""search_session_id"":""s1""}}",
+                                                   "{""status_body"":{""status"":""true""},""result_body"":{""search_session_id"":""s1"",""search_result"":[" & results & "]}}"))
+    End Function
+
+    Private Shared Function Alarm(time As String, cameraId As String, matchingListId As String) As String
+        Return $"{{""alarm_date_time"":""{time}"",""camera_id"":""{cameraId}"",""matching_list_id"":""{matchingListId}""}}"
+    End Function
+
+    ''' <summary>Writes one CSV grouping for 2026-01-01 to 2026-01-03 and returns the file's lines.</summary>
+    Private Shared Function WriteReport(reportType As Constants.ReportType, cameras As CameraSearchViewModel, faces As List(Of SectionFaceGetResponseItem)) As String()
+        Dim reportPath = Path.Combine(Path.GetTempPath(), $"Report_{Guid.NewGuid():N}.csv")
+        Dim engine As New ReportEngine With {.ReportPath = reportPath, .CameraSearchModel = cameras, .FaceRegistedItems = faces,
+            .SearchTimePastEventModel = New DateTimeViewModel With {.IsQuickSearchDate = False, .DateFrom = New Date(2026, 1, 1), .DateTo = New Date(2026, 1, 3)}}
+        engine.ExtractCsvData(reportType, Nothing).Wait()
+        Dim lines = File.ReadAllLines(reportPath)
+        File.Delete(reportPath)
+        Return lines
+    End Function
+
+    ''' <summary>24 hourly counts, zero except the given (hour, count) pairs.</summary>
+    Private Shared Function Hours(ParamArray hourCounts As Integer()) As String
+        Dim row = Enumerable.Repeat("0", 24).ToArray()
+        For i = 0 To hourCounts.Length - 1 Step 2
+            row(hourCounts(i)) = hourCounts(i + 1).ToString()
+        Next
+        Return String.Join(",", row)
+    End Function
+
     <Fact>
-    Public Sub CameraTimeReportCountsTheFoundFaceAlarmsPerHour()
-        Dim results = "[{""alarm_date_time"":""2026-01-02 03:10:00"",""camera_id"":""7"",""matching_list_id"":""m1""}," &
-                      "{""alarm_date_time"":""2026-01-02 03:50:00"",""camera_id"":""7"",""matching_list_id"":""m2""}," &
-                      "{""alarm_date_time"":""2026-01-02 17:00:00"",""camera_id"":""7"",""matching_list_id"":""m1""}]"
-        Using server As New LocalAIServer(Function(path) If(path.EndsWith("/ai-alarm/search"),
-                                                            "{""status_body"":{""status"":""true""},""result_body"":{""search_session_id"":""s1""}}",
-                                                            "{""status_body"":{""status"":""true""},""result_body"":{""search_session_id"":""s1"",""search_result"":" & results & "}}"))
+    Public Sub CameraReportCountsEachCamerasAlarmsPerHourWithAGuardedName()
+        Using server = AlarmSearchServer(Alarm("2026-01-02 03:10:00", "7", "m1"), Alarm("2026-01-02 03:50:00", "7", "m2"), Alarm("2026-01-02 17:00:00", "7", "m1"))
             PointServerSettingAt(server)
             Dim cameras As New CameraSearchViewModel()
-            cameras.SupportedCameraList = New ObjectModel.ObservableCollection(Of SupportedCameraItem) From {New SupportedCameraItem With {.SupportedValue = "face", .IsCheckedSupported = True}}
-            cameras.CameraInfoList = New ObjectModel.ObservableCollection(Of CameraViewModel) From {
-                New CameraViewModel With {.CameraId = "7", .CameraName = "Gate", .SrvId = "1", .IsChecked = True, .Capability = New List(Of String) From {"face"}},
-                New CameraViewModel With {.CameraId = "8", .CameraName = "Hall", .SrvId = "1", .IsChecked = True, .Capability = New List(Of String) From {"people"}}}
-            Dim reportPath = Path.Combine(Path.GetTempPath(), $"CountbyCamera_{Guid.NewGuid():N}.csv")
-            Dim engine As New ReportEngine With {.ReportPath = reportPath, .CameraSearchModel = cameras,
-                .SearchTimePastEventModel = New DateTimeViewModel With {.IsQuickSearchDate = False, .DateFrom = New Date(2026, 1, 2), .DateTo = New Date(2026, 1, 3)}}
+            cameras.CameraInfoList.Add(New CameraViewModel With {.CameraId = "7", .CameraName = "=Gate"})
 
-            engine.ExtractCsvData(Constants.ReportType.CameraTime, Nothing).Wait()
+            Dim lines = WriteReport(Constants.ReportType.CameraTime, cameras, Nothing)
 
-            ' Only the face camera is searched; the search covers the fixed range.
-            Dim search = server.Received.First()
-            Assert.Contains("""camera_id"":""7""", search)
-            Assert.DoesNotContain("""camera_id"":""8""", search)
-            Dim lines = File.ReadAllLines(reportPath)
-            File.Delete(reportPath)
             Assert.Equal(2, lines.Length)
-            Dim hours = Enumerable.Repeat("0", 24).ToArray()
-            hours(3) = "2"
-            hours(17) = "1"
-            Assert.Equal("""Gate"",3," & String.Join(",", hours), lines(1))
+            Assert.StartsWith("Camera,Total,0:00,", lines(0))
+            Assert.Equal("""'=Gate"",3," & Hours(3, 2, 17, 1), lines(1))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PersonReportsCountOnlyRegisteredPeopleByDayAndByHour()
+        Dim faces As New List(Of SectionFaceGetResponseItem) From {New SectionFaceGetResponseItem With {.matching_list_id = "m1", .FirstName = "Ann", .LastName = "Lee"}}
+        Using server = AlarmSearchServer(Alarm("2026-01-01 08:00:00", "7", "m1"), Alarm("2026-01-03 09:00:00", "7", "m1"),
+                                         Alarm("2026-01-03 09:30:00", "7", "m1"), Alarm("2026-01-02 10:00:00", "7", "m2"))
+            PointServerSettingAt(server)
+
+            Dim byDate = WriteReport(Constants.ReportType.PersonDate, New CameraSearchViewModel(), faces)
+            Dim byTime = WriteReport(Constants.ReportType.PersonTime, New CameraSearchViewModel(), faces)
+
+            Assert.Equal({"Name,Total,2026/01/01,2026/01/02,2026/01/03", """Ann Lee"",3,1,0,2"}, byDate)
+            Assert.Equal(2, byTime.Length)
+            Assert.Equal("""Ann Lee "",3," & Hours(8, 1, 9, 2), byTime(1))
         End Using
     End Sub
 End Class
