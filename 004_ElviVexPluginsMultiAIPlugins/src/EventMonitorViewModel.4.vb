@@ -413,9 +413,9 @@ Partial Public Class EventMonitorViewModel
         Try
             If Utilities.GetShowLastestAlarmItem() Then
                 'Separate list alarm
-                Dim alarmGroups = SeparateAlarmList(resultList)
+                Dim separateAlarmList = SeparateAlarmList(resultList)
 
-                For Each groupAlarmList In alarmGroups
+                For Each groupAlarmList In separateAlarmList
                     Dim alarmItemsLatest = GetLatestAlarmMultiThread(groupAlarmList)
                     If alarmItemsLatest IsNot Nothing Then
                         ' The dictionary returns items in no fixed order, so they are sorted

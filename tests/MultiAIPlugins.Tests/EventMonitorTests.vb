@@ -11,6 +11,7 @@ Imports System.Text
 ''' cannot load: the common CSV and HTML reports (lists of AlarmItemViewModel) and the past-search
 ''' request are not run here.
 ''' </summary>
+<Collection("RequestAPI.ClientAPI")>
 Public Class EventMonitorTests
 
     ''' <summary>An AI server on 127.0.0.1: answers each request by its path and keeps what was sent.</summary>
@@ -58,10 +59,11 @@ Public Class EventMonitorTests
     End Class
 
     ''' <summary>The plug-in's AI server setting, pointed at the local server.</summary>
-    Private Shared Sub PointServerSettingAt(server As LocalAIServer)
-        Dim setting As New AIConnectionSetting With {.IPAddress = "127.0.0.1", .HttpPort = server.Port.ToString(), .HttpCheck = True, .Version = "v1"}
-        Assert.True(RequestAPI.InitialDefaultClientAPI(setting).Result)
-    End Sub
+    Private Shared Async Function PointServerSettingAt(server As LocalAIServer) As Task
+        Dim setting As New AIConnectionSetting With {.IPAddress = "127.0.0.1", .HttpPort = server.Port.ToString(), .HttpCheck = True,
+            .Username = String.Empty, .Password = String.Empty, .Version = "v1"}
+        Assert.True(Await RequestAPI.InitialDefaultClientAPI(setting))
+    End Function
 
     <Fact>
     Public Sub AiVmdMessageReadsItsChannelBeforeTheLikelihoodAtTheEnd()
@@ -87,13 +89,13 @@ Public Class EventMonitorTests
     End Sub
 
     <Fact>
-    Public Sub DismissIsPostedToTheServersAlarmCheck()
+    Public Async Function DismissIsPostedToTheServersAlarmCheck() As Task
         Using server As New LocalAIServer(Function(path) "{""status_body"":{""status"":""true""}}")
-            PointServerSettingAt(server)
+            Await PointServerSettingAt(server)
             ' As AlarmParam.SendActionAlarmRequest builds it for the Dismissed status.
             Dim request As New AlarmActionRequest With {.CameraID = "7", .AlarmDateTime = "2026-01-02 03:04:05.006", .Command = "checked"}
 
-            Dim response = RequestAPI.SendAlarmActionAsync(request).Result
+            Dim response = Await RequestAPI.SendAlarmActionAsync(request)
 
             Assert.Equal("true", response.StatusBody.Status)
             Dim sent = server.Received.Single()
@@ -103,7 +105,7 @@ Public Class EventMonitorTests
             Assert.Contains("""camera_id"":""7""", sent)
             Assert.Contains("""alarm_date_time"":""2026-01-02 03:04:05.006""", sent)
         End Using
-    End Sub
+    End Function
 
     ''' <summary>An AI server that opens a search session and lists these face alarms for it.</summary>
     Private Shared Function AlarmSearchServer(ParamArray alarms As String()) As LocalAIServer
@@ -118,11 +120,11 @@ Public Class EventMonitorTests
     End Function
 
     ''' <summary>Writes one CSV grouping for 2026-01-01 to 2026-01-03 and returns the file's lines.</summary>
-    Private Shared Function WriteReport(reportType As Constants.ReportType, cameras As CameraSearchViewModel, faces As List(Of SectionFaceGetResponseItem)) As String()
+    Private Shared Async Function WriteReport(reportType As Constants.ReportType, cameras As CameraSearchViewModel, faces As List(Of SectionFaceGetResponseItem)) As Task(Of String())
         Dim reportPath = Path.Combine(Path.GetTempPath(), $"Report_{Guid.NewGuid():N}.csv")
         Dim engine As New ReportEngine With {.ReportPath = reportPath, .CameraSearchModel = cameras, .FaceRegistedItems = faces,
             .SearchTimePastEventModel = New DateTimeViewModel With {.IsQuickSearchDate = False, .DateFrom = New Date(2026, 1, 1), .DateTo = New Date(2026, 1, 3)}}
-        engine.ExtractCsvData(reportType, Nothing).Wait()
+        Await engine.ExtractCsvData(reportType, Nothing)
         Dim lines = File.ReadAllLines(reportPath)
         File.Delete(reportPath)
         Return lines
@@ -138,33 +140,33 @@ Public Class EventMonitorTests
     End Function
 
     <Fact>
-    Public Sub CameraReportCountsEachCamerasAlarmsPerHourWithAGuardedName()
+    Public Async Function CameraReportCountsEachCamerasAlarmsPerHourWithAGuardedName() As Task
         Using server = AlarmSearchServer(Alarm("2026-01-02 03:10:00", "7", "m1"), Alarm("2026-01-02 03:50:00", "7", "m2"), Alarm("2026-01-02 17:00:00", "7", "m1"))
-            PointServerSettingAt(server)
+            Await PointServerSettingAt(server)
             Dim cameras As New CameraSearchViewModel()
             cameras.CameraInfoList.Add(New CameraViewModel With {.CameraId = "7", .CameraName = "=Gate"})
 
-            Dim lines = WriteReport(Constants.ReportType.CameraTime, cameras, Nothing)
+            Dim lines = Await WriteReport(Constants.ReportType.CameraTime, cameras, Nothing)
 
             Assert.Equal(2, lines.Length)
             Assert.StartsWith("Camera,Total,0:00,", lines(0))
             Assert.Equal("""'=Gate"",3," & Hours(3, 2, 17, 1), lines(1))
         End Using
-    End Sub
+    End Function
 
     <Fact>
-    Public Sub PersonReportsCountOnlyRegisteredPeopleByDayAndByHour()
+    Public Async Function PersonReportsCountOnlyRegisteredPeopleByDayAndByHour() As Task
         Dim faces As New List(Of SectionFaceGetResponseItem) From {New SectionFaceGetResponseItem With {.matching_list_id = "m1", .FirstName = "Ann", .LastName = "Lee"}}
         Using server = AlarmSearchServer(Alarm("2026-01-01 08:00:00", "7", "m1"), Alarm("2026-01-03 09:00:00", "7", "m1"),
                                          Alarm("2026-01-03 09:30:00", "7", "m1"), Alarm("2026-01-02 10:00:00", "7", "m2"))
-            PointServerSettingAt(server)
+            Await PointServerSettingAt(server)
 
-            Dim byDate = WriteReport(Constants.ReportType.PersonDate, New CameraSearchViewModel(), faces)
-            Dim byTime = WriteReport(Constants.ReportType.PersonTime, New CameraSearchViewModel(), faces)
+            Dim byDate = Await WriteReport(Constants.ReportType.PersonDate, New CameraSearchViewModel(), faces)
+            Dim byTime = Await WriteReport(Constants.ReportType.PersonTime, New CameraSearchViewModel(), faces)
 
             Assert.Equal({"Name,Total,2026/01/01,2026/01/02,2026/01/03", """Ann Lee"",3,1,0,2"}, byDate)
             Assert.Equal(2, byTime.Length)
             Assert.Equal("""Ann Lee "",3," & Hours(8, 1, 9, 2), byTime(1))
         End Using
-    End Sub
+    End Function
 End Class
