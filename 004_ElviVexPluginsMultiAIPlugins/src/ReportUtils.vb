@@ -672,13 +672,14 @@ Public Class ReportUtils
                 streamWriter.WriteLine(String.Format("{0} {1}{2}", _DevItemContent.Replace(CameraNameParam, encodedCameraName), encodedCameraName, _EndDiv))
                 streamWriter.WriteLine(_EndDiv)
 
-                ' write html td genration for plate number
-                If Not String.IsNullOrEmpty(thumbnail.PlateNumber) Then
+                ' write html td genration for plate number (licence-plate thumbnails carry one)
+                Dim plateNumber = TryCast(thumbnail, LPRThumbnail)?.LicensePlate
+                If Not String.IsNullOrEmpty(plateNumber) Then
                     streamWriter.WriteLine(_DevItem)
                     streamWriter.WriteLine(String.Format("{0} {1}:&nbsp;{2}", _DevItemLabel, My.Resources.Resources.PlateLabel, _EndDiv))
                     ' The plate text is encoded the same way as the camera name, so markup
                     ' characters appear as text.
-                    streamWriter.WriteLine(String.Format("{0} {1}{2}", _DevItemContent, WebUtility.HtmlEncode(thumbnail.PlateNumber), _EndDiv))
+                    streamWriter.WriteLine(String.Format("{0} {1}{2}", _DevItemContent, WebUtility.HtmlEncode(plateNumber), _EndDiv))
                     streamWriter.WriteLine(_EndDiv)
                 End If
 
