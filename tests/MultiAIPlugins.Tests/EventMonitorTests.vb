@@ -124,7 +124,10 @@ Public Class EventMonitorTests
         Dim reportPath = Path.Combine(Path.GetTempPath(), $"Report_{Guid.NewGuid():N}.csv")
         Dim engine As New ReportEngine With {.ReportPath = reportPath, .CameraSearchModel = cameras, .FaceRegistedItems = faces,
             .SearchTimePastEventModel = New DateTimeViewModel With {.IsQuickSearchDate = False, .DateFrom = New Date(2026, 1, 1), .DateTo = New Date(2026, 1, 3)}}
-        Await engine.ExtractCsvData(reportType, Nothing)
+        ' ExtractCsvData's steps for these groupings; its body also builds the common report from
+        ' AlarmItemViewModel, which Mono cannot load.
+        Await engine.SearchFaceAlarmRequest(reportType)
+        engine.SaveCsvCameraTime(reportType)
         Dim lines = File.ReadAllLines(reportPath)
         File.Delete(reportPath)
         Return lines
