@@ -5,11 +5,11 @@ Imports System.Runtime.Serialization
 Imports System.Text
 
 ''' <summary>
-''' Event monitor: the alarm message of the ASM300 listener, the report groupings the report engine
-''' writes from an alarm search, and the alarm status change sent to an AI server on this machine.
-''' AlarmItemViewModel, SupportedCameraItem and EventMonitorViewModel hold WPF types, which Mono
-''' cannot load: the common CSV and HTML reports (lists of AlarmItemViewModel) and the past-search
-''' request are not run here.
+''' Event monitor: the alarm message of the ASM300 listener, and an alarm's status change and
+''' action sent to an AI server on this machine. The report groupings, the common CSV and HTML
+''' reports and the past-search request are not run here: ReportEngine, AlarmItemViewModel,
+''' SupportedCameraItem and EventMonitorViewModel hold WPF images in their fields or method
+''' bodies, which Mono cannot load.
 ''' </summary>
 <Collection("RequestAPI.ClientAPI")>
 Public Class EventMonitorTests
@@ -89,87 +89,38 @@ Public Class EventMonitorTests
     End Sub
 
     <Fact>
-    Public Async Function DismissIsPostedToTheServersAlarmCheck() As Task
+    Public Async Function StatusChangeIsPostedWithItsCommentToTheServersAlarmCheck() As Task
         Using server As New LocalAIServer(Function(path) "{""status_body"":{""status"":""true""}}")
             Await PointServerSettingAt(server)
-            ' As AlarmParam.SendActionAlarmRequest builds it for the Dismissed status.
-            Dim request As New AlarmActionRequest With {.CameraID = "7", .AlarmDateTime = "2026-01-02 03:04:05.006", .Command = "checked"}
+            ' As AlarmItemViewModel.UpdateAlarm("viewed") builds it for a commented alarm.
+            Dim request As New AlarmActionRequest With {.CameraID = "7", .AlarmDateTime = "2026-01-02 03:04:05.006", .Comment = "guard sent", .Command = "viewed"}
 
-            Dim response = Await RequestAPI.SendAlarmActionAsync(request)
+            Dim response = RequestAPI.GetInstance().AlarmCheck(request)
 
             Assert.Equal("true", response.StatusBody.Status)
             Dim sent = server.Received.Single()
             Assert.StartsWith("POST /", sent)
             Assert.Contains("/v1.1/alarm/check ", sent)
-            Assert.Contains("""command"":""checked""", sent)
+            Assert.Contains("""command"":""viewed""", sent)
+            Assert.Contains("""comment"":""guard sent""", sent)
             Assert.Contains("""camera_id"":""7""", sent)
             Assert.Contains("""alarm_date_time"":""2026-01-02 03:04:05.006""", sent)
         End Using
     End Function
 
-    ''' <summary>An AI server that opens a search session and lists these face alarms for it.</summary>
-    Private Shared Function AlarmSearchServer(ParamArray alarms As String()) As LocalAIServer
-        Dim results = String.Join(",", alarms)
-        Return New LocalAIServer(Function(path) If(path.EndsWith("/ai-alarm/search"),
-                                                   "{""status_body"":{""status"":""true""},""result_body"":{""search_session_id"":""s1""}}",
-                                                   "{""status_body"":{""status"":""true""},""result_body"":{""search_session_id"":""s1"",""search_result"":[" & results & "]}}"))
-    End Function
-
-    Private Shared Function Alarm(time As String, cameraId As String, matchingListId As String) As String
-        Return $"{{""alarm_date_time"":""{time}"",""camera_id"":""{cameraId}"",""matching_list_id"":""{matchingListId}""}}"
-    End Function
-
-    ''' <summary>Writes one CSV grouping for 2026-01-01 to 2026-01-03 and returns the file's lines.</summary>
-    Private Shared Async Function WriteReport(reportType As Constants.ReportType, cameras As CameraSearchViewModel, faces As List(Of SectionFaceGetResponseItem)) As Task(Of String())
-        Dim reportPath = Path.Combine(Path.GetTempPath(), $"Report_{Guid.NewGuid():N}.csv")
-        Dim engine As New ReportEngine With {.ReportPath = reportPath, .CameraSearchModel = cameras, .FaceRegistedItems = faces,
-            .SearchTimePastEventModel = New DateTimeViewModel With {.IsQuickSearchDate = False, .DateFrom = New Date(2026, 1, 1), .DateTo = New Date(2026, 1, 3)}}
-        ' ExtractCsvData's steps for these groupings; its body also builds the common report from
-        ' AlarmItemViewModel, which Mono cannot load.
-        Await engine.SearchFaceAlarmRequest(reportType)
-        engine.SaveCsvCameraTime(reportType)
-        Dim lines = File.ReadAllLines(reportPath)
-        File.Delete(reportPath)
-        Return lines
-    End Function
-
-    ''' <summary>24 hourly counts, zero except the given (hour, count) pairs.</summary>
-    Private Shared Function Hours(ParamArray hourCounts As Integer()) As String
-        Dim row = Enumerable.Repeat("0", 24).ToArray()
-        For i = 0 To hourCounts.Length - 1 Step 2
-            row(hourCounts(i)) = hourCounts(i + 1).ToString()
-        Next
-        Return String.Join(",", row)
-    End Function
-
     <Fact>
-    Public Async Function CameraReportCountsEachCamerasAlarmsPerHourWithAGuardedName() As Task
-        Using server = AlarmSearchServer(Alarm("2026-01-02 03:10:00", "7", "m1"), Alarm("2026-01-02 03:50:00", "7", "m2"), Alarm("2026-01-02 17:00:00", "7", "m1"))
+    Public Async Function AuxOpenActionIsPostedToTheServersAlarmCheck() As Task
+        Using server As New LocalAIServer(Function(path) "{""status_body"":{""status"":""true""}}")
             Await PointServerSettingAt(server)
-            Dim cameras As New CameraSearchViewModel()
-            cameras.CameraInfoList.Add(New CameraViewModel With {.CameraId = "7", .CameraName = "=Gate"})
+            ' As AlarmParam.SendActionAlarmRequest builds it for the camera's output (ActionAlarmSendCGIOpen).
+            Dim request As New AlarmActionRequest With {.CameraID = "7", .AlarmDateTime = "2026-01-02 03:04:05.006", .Command = "aux-open"}
 
-            Dim lines = Await WriteReport(Constants.ReportType.CameraTime, cameras, Nothing)
+            Dim response = Await RequestAPI.SendAlarmActionAsync(request)
 
-            Assert.Equal(2, lines.Length)
-            Assert.StartsWith("Camera,Total,0:00,", lines(0))
-            Assert.Equal("""'=Gate"",3," & Hours(3, 2, 17, 1), lines(1))
-        End Using
-    End Function
-
-    <Fact>
-    Public Async Function PersonReportsCountOnlyRegisteredPeopleByDayAndByHour() As Task
-        Dim faces As New List(Of SectionFaceGetResponseItem) From {New SectionFaceGetResponseItem With {.matching_list_id = "m1", .FirstName = "Ann", .LastName = "Lee"}}
-        Using server = AlarmSearchServer(Alarm("2026-01-01 08:00:00", "7", "m1"), Alarm("2026-01-03 09:00:00", "7", "m1"),
-                                         Alarm("2026-01-03 09:30:00", "7", "m1"), Alarm("2026-01-02 10:00:00", "7", "m2"))
-            Await PointServerSettingAt(server)
-
-            Dim byDate = Await WriteReport(Constants.ReportType.PersonDate, New CameraSearchViewModel(), faces)
-            Dim byTime = Await WriteReport(Constants.ReportType.PersonTime, New CameraSearchViewModel(), faces)
-
-            Assert.Equal({"Name,Total,2026/01/01,2026/01/02,2026/01/03", """Ann Lee"",3,1,0,2"}, byDate)
-            Assert.Equal(2, byTime.Length)
-            Assert.Equal("""Ann Lee "",3," & Hours(8, 1, 9, 2), byTime(1))
+            Assert.Equal("true", response.StatusBody.Status)
+            Dim sent = server.Received.Single()
+            Assert.Contains("/v1.1/alarm/check ", sent)
+            Assert.Contains("""command"":""aux-open""", sent)
         End Using
     End Function
 End Class
