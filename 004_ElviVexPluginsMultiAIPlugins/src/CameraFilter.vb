@@ -67,9 +67,6 @@ Public Class CameraViewModel
             End If
         End Set
     End Property
-    Private _CameraName As String
-    Private _Camera As AICameraInfo
-    Private _CapabilityName As String
     Public Property CameraName As String
         Set
             _CameraName = Value
