@@ -1,0 +1,126 @@
+Imports System.IO
+Imports System.Net
+Imports System.Reflection
+Imports System.Runtime.Serialization
+Imports System.Text
+
+''' <summary>
+''' Event monitor: the alarm message of the ASM300 listener, and an alarm's status change and
+''' action sent to an AI server on this machine. The report groupings, the common CSV and HTML
+''' reports and the past-search request are not run here: ReportEngine, AlarmItemViewModel,
+''' SupportedCameraItem and EventMonitorViewModel hold WPF images in their fields or method
+''' bodies, which Mono cannot load.
+''' </summary>
+<Collection("RequestAPI.ClientAPI")>
+Public Class EventMonitorTests
+
+    ''' <summary>An AI server on 127.0.0.1: answers each request by its path and keeps what was sent.</summary>
+    Private NotInheritable Class LocalAIServer
+        Implements IDisposable
+        Private ReadOnly _Listener As New HttpListener()
+        Public ReadOnly Port As Integer
+        Public ReadOnly Received As New List(Of String)
+        Private ReadOnly _Answer As Func(Of String, String)
+
+        Public Sub New(answer As Func(Of String, String))
+            _Answer = answer
+            Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+            probe.Start()
+            Port = CType(probe.LocalEndpoint, IPEndPoint).Port
+            probe.Stop()
+            _Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
+            _Listener.Start()
+            Task.Run(AddressOf Serve)
+        End Sub
+
+        Private Sub Serve()
+            While _Listener.IsListening
+                Dim context As HttpListenerContext
+                Try
+                    context = _Listener.GetContext()
+                Catch ex As Exception
+                    Return
+                End Try
+                Using reader As New StreamReader(context.Request.InputStream)
+                    SyncLock Received
+                        Received.Add($"{context.Request.HttpMethod} {context.Request.Url.PathAndQuery} {reader.ReadToEnd()}")
+                    End SyncLock
+                End Using
+                Dim body = Encoding.UTF8.GetBytes(_Answer(context.Request.Url.AbsolutePath))
+                context.Response.ContentType = "application/json"
+                context.Response.OutputStream.Write(body, 0, body.Length)
+                context.Response.Close()
+            End While
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            _Listener.Close()
+        End Sub
+    End Class
+
+    ''' <summary>The plug-in's AI server setting, pointed at the local server.</summary>
+    Private Shared Async Function PointServerSettingAt(server As LocalAIServer) As Task
+        Dim setting As New AIConnectionSetting With {.IPAddress = "127.0.0.1", .HttpPort = server.Port.ToString(), .HttpCheck = True,
+            .Username = String.Empty, .Password = String.Empty, .Version = "v1"}
+        Assert.True(Await RequestAPI.InitialDefaultClientAPI(setting))
+    End Function
+
+    <Fact>
+    Public Sub AiVmdMessageReadsItsChannelBeforeTheLikelihoodAtTheEnd()
+        ElviVex.Plugins.MultiAIPlugins.Plugin.IsPluginAlreadyLoaded = True
+        Dim received As New TaskCompletionSource(Of AlarmEvent)
+        Dim handler As EventHandler(Of EventInfoArgs) = Sub(sender, e) received.TrySetResult(e.EventInfo)
+        AddHandler EventMonitorAgent.GetInstance.EventNotification, handler
+        Try
+            Dim listenerType = GetType(ElviVex.Plugins.MultiAIPlugins.Plugin).Assembly.GetType("ElviVex.Plugins.MultiAIPlugins.ASM300EventListenner")
+            Dim listener = FormatterServices.GetUninitializedObject(listenerType)
+            listenerType.GetMethod("SendLiveAlarm", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(listener, New Object() {"3", "127.0.0.1",
+                "EVENTTIME=2026-01-02T03:04:05.000Z GUID=cam-9 ALERTNAME=Intrusion IP=127.0.0.9 IMG1NAME=v.jpg DCTPATH=/tmp/v.jpg OBJECT=person AREA=2 CH=3 LIKELIHOOD=0.8"})
+            Assert.True(received.Task.Wait(5000))
+        Finally
+            RemoveHandler EventMonitorAgent.GetInstance.EventNotification, handler
+        End Try
+
+        Dim alarm = received.Task.Result
+        Assert.Equal("person", alarm.Other1)
+        Assert.Equal("2", alarm.Area)
+        Assert.Equal("3", alarm.ChNumber)
+        Assert.Equal("0.8", alarm.Likelihood)
+    End Sub
+
+    <Fact>
+    Public Async Function StatusChangeIsPostedWithItsCommentToTheServersAlarmCheck() As Task
+        Using server As New LocalAIServer(Function(path) "{""status_body"":{""status"":""true""}}")
+            Await PointServerSettingAt(server)
+            ' As AlarmItemViewModel.UpdateAlarm("viewed") builds it for a commented alarm.
+            Dim request As New AlarmActionRequest With {.CameraID = "7", .AlarmDateTime = "2026-01-02 03:04:05.006", .Comment = "guard sent", .Command = "viewed"}
+
+            Dim response = RequestAPI.GetInstance().AlarmCheck(request)
+
+            Assert.Equal("true", response.StatusBody.Status)
+            Dim sent = server.Received.Single()
+            Assert.StartsWith("POST /", sent)
+            Assert.Contains("/v1.1/alarm/check ", sent)
+            Assert.Contains("""command"":""viewed""", sent)
+            Assert.Contains("""comment"":""guard sent""", sent)
+            Assert.Contains("""camera_id"":""7""", sent)
+            Assert.Contains("""alarm_date_time"":""2026-01-02 03:04:05.006""", sent)
+        End Using
+    End Function
+
+    <Fact>
+    Public Async Function AuxOpenActionIsPostedToTheServersAlarmCheck() As Task
+        Using server As New LocalAIServer(Function(path) "{""status_body"":{""status"":""true""}}")
+            Await PointServerSettingAt(server)
+            ' As AlarmParam.SendActionAlarmRequest builds it for the camera's output (ActionAlarmSendCGIOpen).
+            Dim request As New AlarmActionRequest With {.CameraID = "7", .AlarmDateTime = "2026-01-02 03:04:05.006", .Command = "aux-open"}
+
+            Dim response = Await RequestAPI.SendAlarmActionAsync(request)
+
+            Assert.Equal("true", response.StatusBody.Status)
+            Dim sent = server.Received.Single()
+            Assert.Contains("/v1.1/alarm/check ", sent)
+            Assert.Contains("""command"":""aux-open""", sent)
+        End Using
+    End Function
+End Class
