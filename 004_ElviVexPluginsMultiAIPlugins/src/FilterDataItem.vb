@@ -62,9 +62,6 @@ Public Class FilterDataItem
         End Set
     End Property
 
-    ''' <summary>The camera model and event name of a VCA filter entry (VCAEventSearchViewModel).</summary>
-    Property CameraModel() As String
-    Property EventItemName() As String
 
     Private _EventItemValue As String
     Property EventItemValue() As String
