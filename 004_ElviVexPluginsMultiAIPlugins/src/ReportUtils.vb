@@ -673,7 +673,7 @@ Public Class ReportUtils
                 streamWriter.WriteLine(_EndDiv)
 
                 ' write html td genration for plate number (licence-plate thumbnails carry one)
-                Dim plateNumber = TryCast(thumbnail, LPRThumbnail)?.LicensePlate
+                Dim plateNumber = TryCast(thumbnail, LPRThumbnail)?.PlateNumber
                 If Not String.IsNullOrEmpty(plateNumber) Then
                     streamWriter.WriteLine(_DevItem)
                     streamWriter.WriteLine(String.Format("{0} {1}:&nbsp;{2}", _DevItemLabel, My.Resources.Resources.PlateLabel, _EndDiv))
