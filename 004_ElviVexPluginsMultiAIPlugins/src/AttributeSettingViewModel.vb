@@ -433,10 +433,10 @@ Public Class AttributeSettingViewModel
                     For Each item As SectionPeopleGetResponseItem In client.Value.ResultBody.MatchingList
                         ' Entries without an identifier are skipped and counted as neither
                         ' success nor failure.
-                        If Not String.IsNullOrEmpty(item.MatchingListID) Then
+                        If Not String.IsNullOrEmpty(item.matching_list_id) Then
                             ' The system type is the enum member name in lowercase; for
                             ' example, People gives "people".
-                            Dim response As DeleteMatchingResponse = RequestAPI.GetInstance().DeleteMatchingList(Constants.SystemType.People.ToString.ToLower(), item.MatchingListID, client.Key)
+                            Dim response As DeleteMatchingResponse = RequestAPI.GetInstance().DeleteMatchingList(Constants.SystemType.People.ToString.ToLower(), item.matching_list_id, client.Key)
                             ' Only an exact, case-sensitive "true" status counts as success. A
                             ' missing response or status counts as failure.
                             If response IsNot Nothing AndAlso response.StatusBody IsNot Nothing AndAlso "true".Equals(response.StatusBody.Status) Then
@@ -466,8 +466,8 @@ Public Class AttributeSettingViewModel
             If VehicleWatchlistItems IsNot Nothing Then
                 For Each client In VehicleWatchlistItems
                     For Each item As SectionVehicleGetResponseItem In client.Value.ResultBody.MatchingList
-                        If Not String.IsNullOrEmpty(item.MatchingListID) Then
-                            Dim response As DeleteMatchingResponse = RequestAPI.GetInstance().DeleteMatchingList(Constants.SystemType.Vehicle.ToString.ToLower(), item.MatchingListID, client.Key)
+                        If Not String.IsNullOrEmpty(item.matching_list_id) Then
+                            Dim response As DeleteMatchingResponse = RequestAPI.GetInstance().DeleteMatchingList(Constants.SystemType.Vehicle.ToString.ToLower(), item.matching_list_id, client.Key)
                             If response IsNot Nothing AndAlso response.StatusBody IsNot Nothing AndAlso "true".Equals(response.StatusBody.Status) Then
                                 deleteSuccess += 1
                             Else
@@ -491,8 +491,8 @@ Public Class AttributeSettingViewModel
             If LPRWatchlistItems IsNot Nothing Then
                 For Each client In LPRWatchlistItems
                     For Each item As SectionLPRGetResponseItem In client.Value.ResultBody.MatchingList
-                        If Not String.IsNullOrEmpty(item.MatchingListID) Then
-                            Dim response As DeleteMatchingResponse = RequestAPI.GetInstance().DeleteMatchingList(Constants.SystemType.LPR.ToString.ToLower(), item.MatchingListID, client.Key)
+                        If Not String.IsNullOrEmpty(item.matching_list_id) Then
+                            Dim response As DeleteMatchingResponse = RequestAPI.GetInstance().DeleteMatchingList(Constants.SystemType.LPR.ToString.ToLower(), item.matching_list_id, client.Key)
                             If response IsNot Nothing AndAlso response.StatusBody IsNot Nothing AndAlso "true".Equals(response.StatusBody.Status) Then
                                 deleteSuccess += 1
                             Else

@@ -433,7 +433,7 @@ Public Class LPRWatchlistViewModel
                 LPRParam.VehicleModels = New ObservableCollection(Of DataItem)()
                 IsShowVehicleModel = False
             End If
-            Dim featureItems As List(Of AttributeSettingItem) = AIPluginViewModel.AttributeSettings.Where(Function(x) x.Type = SmartSearchFeatureType.LPR).ToList()
+            Dim featureItems As List(Of AttributeSettingItem) = AIPluginViewModel.AttributeSettings.Where(Function(x) x.Type = AttributeType.LPR).ToList()
             ' When the "brandmodel" attribute setting is unchecked, the model picker stays
             ' hidden even if the brand has models.
             If featureItems.Any(Function(x) "brandmodel".Equals(x.Name) AndAlso Not x.IsChecked) Then
@@ -1688,7 +1688,7 @@ Public Class LPRWatchlistViewModel
             If AIPluginViewModel.AttributeSettings Is Nothing OrElse (AIPluginViewModel.AttributeSettings IsNot Nothing AndAlso AIPluginViewModel.AttributeSettings.Count = 0) Then
                 Return
             End If
-            Dim listItems = AIPluginViewModel.AttributeSettings.Where(Function(x) x.Type = SmartSearchFeatureType.LPR).ToList()
+            Dim listItems = AIPluginViewModel.AttributeSettings.Where(Function(x) x.Type = AttributeType.LPR).ToList()
             IsVisibleCountry = listItems.Any(Function(x) x.IsChecked AndAlso "countrystate".Equals(x.Name))
             IsVisibleDirection = listItems.Any(Function(x) x.IsChecked AndAlso "direction".Equals(x.Name))
             IsVisibleSpeed = listItems.Any(Function(x) x.IsChecked AndAlso "vehiclespeed".Equals(x.Name))

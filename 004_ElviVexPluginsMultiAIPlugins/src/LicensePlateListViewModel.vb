@@ -755,10 +755,10 @@ Public Class LicensePlateListViewModel
         Me.States = New ObservableCollection(Of DataItem)
 
         If AIPluginViewModel.AttributeSettings IsNot Nothing Then
-            ' A column is shown only when its STRING attribute is checked and named exactly
+            ' A column is shown only when its LPR attribute is checked and named exactly
             ' "owner" or "countrystate".
-            Me.IsVisibleOwner = AIPluginViewModel.AttributeSettings.Any(Function(x) x.Type = AttributeType.STRING AndAlso x.IsChecked AndAlso "owner".Equals(x.Name))
-            Me.IsVisibleCountry = AIPluginViewModel.AttributeSettings.Any(Function(x) x.Type = AttributeType.STRING AndAlso x.IsChecked AndAlso "countrystate".Equals(x.Name))
+            Me.IsVisibleOwner = AIPluginViewModel.AttributeSettings.Any(Function(x) x.Type = AttributeType.LPR AndAlso x.IsChecked AndAlso "owner".Equals(x.Name))
+            Me.IsVisibleCountry = AIPluginViewModel.AttributeSettings.Any(Function(x) x.Type = AttributeType.LPR AndAlso x.IsChecked AndAlso "countrystate".Equals(x.Name))
         End If
     End Sub
 

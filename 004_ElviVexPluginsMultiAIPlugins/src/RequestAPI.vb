@@ -497,15 +497,18 @@ Public Class RequestAPI
 		Return Nothing
 	End Function
 
-	Public Function GetPeopleWatchlist(itemRequest As GetMatchingRequest) As SectionPeopleGetResponse
+	Public Function GetPeopleWatchlist(itemRequest As GetMatchingRequest, Optional client As DefaultClientApi = Nothing) As SectionPeopleGetResponse
 		Try
+			If client Is Nothing Then
+				client = ClientAPI
+			End If
 			' This replaces any SectionPeople the caller set, and SrvId below is overwritten too.
 			' The caller's request object is changed by this call.
 			itemRequest.SectionPeople = New SectionPeopleGetRequest()
 
-			Dim url As String = ClientAPI.GetInterfaceUrl("matchinglist/list", True, False, "")
+			Dim url As String = client.GetInterfaceUrl("matchinglist/list", True, False, "")
 			itemRequest.SrvId = "9999"
-			Dim responseContent As String = ClientAPI.PostMethodWithBodyRequest(url, itemRequest.ToJson())
+			Dim responseContent As String = client.PostMethodWithBodyRequest(url, itemRequest.ToJson())
 			Utilities.HasInternalServerError = False
 			If responseContent.Contains("S0001") Then
 				Utilities.HasInternalServerError = True
@@ -524,14 +527,17 @@ Public Class RequestAPI
 		Return Nothing
 	End Function
 
-	Public Function GetVehicleWatchlist(itemRequest As GetMatchingRequest) As SectionVehicleGetResponse
+	Public Function GetVehicleWatchlist(itemRequest As GetMatchingRequest, Optional client As DefaultClientApi = Nothing) As SectionVehicleGetResponse
 		Try
+			If client Is Nothing Then
+				client = ClientAPI
+			End If
 			' This replaces any SectionVehicle the caller set, and SrvId below is overwritten. The
 			' caller's request object is changed.
 			itemRequest.SectionVehicle = New SectionVehicleGetRequest()
-			Dim url As String = ClientAPI.GetInterfaceUrl("matchinglist/list", True, False, "")
+			Dim url As String = client.GetInterfaceUrl("matchinglist/list", True, False, "")
 			itemRequest.SrvId = "9999"
-			Dim responseContent As String = ClientAPI.PostMethodWithBodyRequest(url, itemRequest.ToJson())
+			Dim responseContent As String = client.PostMethodWithBodyRequest(url, itemRequest.ToJson())
 			Utilities.HasInternalServerError = False
 			If responseContent.Contains("S0001") Then
 				Utilities.HasInternalServerError = True
