@@ -434,6 +434,10 @@ Public Class BaseThumbnail
             OnPropertyChanged("ItemIndex")
         End Set
     End Property
+    ''' <summary>
+    ''' The VI graphics object of the thumbnail, handed to the VI playback (0 when none is known).
+    ''' </summary>
+    Public Property GraphicsObjectID As Integer
 
 
     Private _IsOpened As Boolean

@@ -5,7 +5,7 @@ Imports System.ComponentModel
 ''' the chosen one.
 ''' </summary>
 Public Class FaceMatchingGenderItem
-    Implements INotifyPropertyChanged
+    Implements INotifyPropertyChanged, IDisposable
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
     Public Property GenderName As String
@@ -19,6 +19,10 @@ Public Class FaceMatchingGenderItem
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("IsChecked"))
         End Set
     End Property
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        GenderName = Nothing
+    End Sub
 End Class
 
 ''' <summary>

@@ -72,6 +72,26 @@ Public Class FilterDataItem
         End Set
     End Property
 
+    Private _CameraModel As String
+    Property CameraModel() As String
+        Get
+            Return _CameraModel
+        End Get
+        Set(ByVal value As String)
+            _CameraModel = value
+        End Set
+    End Property
+
+    Private _EventItemName As String
+    Property EventItemName() As String
+        Get
+            Return _EventItemName
+        End Get
+        Set(ByVal value As String)
+            _EventItemName = value
+        End Set
+    End Property
+
     Private _ValueText As String
     Property ValueText() As String
         Get

@@ -397,7 +397,7 @@ Public Class SearchVehicleControl
                                     SpWaitLoadingBody.Visibility = System.Windows.Visibility.Visible
                                     OnSelectImage(UploadImageViewModel.DetectItemSelected)
                                 End Sub)
-                                Threading.Thread.Sleep(1000)
+                                System.Threading.Thread.Sleep(1000)
                             End Sub, cts.Token, TaskCreationOptions.None, TaskScheduler.Current).
                         ContinueWith(New Action(Of Task)(Sub(t)
                                                              Dispatcher.Invoke(
