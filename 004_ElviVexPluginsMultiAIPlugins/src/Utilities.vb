@@ -728,4 +728,16 @@ Partial Public Module Utilities
     End Sub
 #End Region
 
+#Region "VI host"
+    ''' <summary>
+    ''' The VI client's camera with this ID, from the host's data store; Nothing when the host
+    ''' knows no such camera.
+    ''' </summary>
+    Public Function GetCameraByID(cameraId As Integer) As Elvivex.LIB.LibCamera
+        Dim dataStore = ElviVex.PluginSDK.ClientPlugin.GetDataStore()
+        If dataStore Is Nothing Then Return Nothing
+        Return dataStore.GetLibCameras().FirstOrDefault(Function(c) c.CameraId = cameraId)
+    End Function
+#End Region
+
 End Module
