@@ -738,6 +738,16 @@ Partial Public Module Utilities
         If dataStore Is Nothing Then Return Nothing
         Return dataStore.GetLibCameras().FirstOrDefault(Function(c) c.CameraId = cameraId)
     End Function
+
+    ''' <summary>
+    ''' The VI host's stored plate read of the server with this event ID (frames, owner, vehicle),
+    ''' or Nothing when the host has none.
+    ''' </summary>
+    Public Function GetLPREventDetail(serverId As Integer, eventId As Integer) As Elvivex.LIB.LPREvent
+        Dim dataStore = ElviVex.PluginSDK.ClientPlugin.GetDataStore()
+        If dataStore Is Nothing Then Return Nothing
+        Return dataStore.GetLPREvent(serverId, eventId)
+    End Function
 #End Region
 
 End Module
