@@ -395,33 +395,5 @@ Public Class Constants
         AccessEntry
     End Enum
 
-    ''' <summary>
-    ''' The search an attribute setting belongs to; AttributeSettingItem.Type holds its value.
-    ''' </summary>
-    Public Enum AttributeType As Integer
-        People
-        Face
-        Vehicle
-        LPR
-    End Enum
-
-    ''' <summary>
-    ''' The gender choices of the face watchlist filter (RadioIscheckedToGenderConverter).
-    ''' </summary>
-    Public Enum Gender
-        All
-        Male
-        Female
-        Arbitrary
-    End Enum
-
-    ''' <summary>
-    ''' Number formats of the alarm result counts.
-    ''' </summary>
-    Public Class AlarmTypeConst
-        ''' <summary>Whole number with its digits grouped in threes.</summary>
-        Public Const ThreeDecimal As String = "N0"
-    End Class
-
 #End Region
 End Class

@@ -438,15 +438,6 @@ Public Class BaseThumbnail
     ''' The VI graphics object of the thumbnail, handed to the VI playback (0 when none is known).
     ''' </summary>
     Public Property GraphicsObjectID As Integer
-    ''' <summary>
-    ''' The plate read in the thumbnail's detection info (LPR results), or Nothing; the reports show it.
-    ''' </summary>
-    Public ReadOnly Property PlateNumber As String
-        Get
-            If ThumbnailResponseData Is Nothing OrElse ThumbnailResponseData.ResultBody Is Nothing OrElse ThumbnailResponseData.ResultBody.LicensePlateNumber Is Nothing Then Return Nothing
-            Return ThumbnailResponseData.ResultBody.LicensePlateNumber.PlateNumber
-        End Get
-    End Property
 
 
     Private _IsOpened As Boolean
@@ -491,6 +482,11 @@ Public Class BaseThumbnail
             _SystemType = Value
         End Set
     End Property
+
+    ''' <summary>
+    ''' The licence plate of an LPR thumbnail (LPRThumbnail); Nothing for other kinds.
+    ''' </summary>
+    Public Property PlateNumber As String
 
     Private _SourceType As String
     Public Property SourceType As String

@@ -72,26 +72,6 @@ Public Class FilterDataItem
         End Set
     End Property
 
-    Private _CameraModel As String
-    Property CameraModel() As String
-        Get
-            Return _CameraModel
-        End Get
-        Set(ByVal value As String)
-            _CameraModel = value
-        End Set
-    End Property
-
-    Private _EventItemName As String
-    Property EventItemName() As String
-        Get
-            Return _EventItemName
-        End Get
-        Set(ByVal value As String)
-            _EventItemName = value
-        End Set
-    End Property
-
     Private _ValueText As String
     Property ValueText() As String
         Get
@@ -142,6 +122,20 @@ Public Class FilterDataItem
             OnPropertyChanged("IncludeSimilarColor")
         End Set
     End Property
+
+    ''' <summary>
+    ''' An LPR event filter entry: one plate (PlateId, with ValueText the plate text) or a named
+    ''' group/owner entry (PlateList and PlateIDList, index-aligned, with ValueText empty).
+    ''' </summary>
+    Property PlateId As Integer
+    Property PlateList As New List(Of String)
+    Property PlateIDList As New List(Of Integer)
+
+    ''' <summary>
+    ''' A VCA event filter entry: the camera model and VCA name its DisplayText joins.
+    ''' </summary>
+    Property CameraModel As String
+    Property EventItemName As String
 
 #Region "IDisposable Support"
     ''' <summary>

@@ -853,6 +853,28 @@ Public Class RequestAPI
 		Return Nothing
 	End Function
 #End Region
+#Region "AI app data"
+	''' <summary>
+	''' Reads the AI server's LPR app data (country codes, vehicle brands with their models): POST
+	''' aiapp/data with the section_lpr body. The result is returned only when its status is "true".
+	''' </summary>
+	Public Function GetAIAppData(itemRequest As AIAppRequest) As AIAppResponse
+		Try
+			Dim url As String = ClientAPI.GetInterfaceUrl("aiapp/data", True, False, "")
+			Dim responseContent As String = ClientAPI.PostMethodWithBodyRequest(url, itemRequest.ToJson())
+			If Not String.IsNullOrEmpty(responseContent) Then
+				Dim result As AIAppResponse = JsonConvert.DeserializeObject(Of AIAppResponse)(responseContent)
+				If result IsNot Nothing AndAlso result.StatusBody IsNot Nothing AndAlso "true".Equals(result.StatusBody.Status) Then
+					Return result
+				End If
+			End If
+		Catch ex As Exception
+			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+		End Try
+
+		Return Nothing
+	End Function
+#End Region
 #Region "Multi Thread"
 	''' <summary>
 	''' This shared overload works without the instance and uses only the given client.

@@ -730,23 +730,17 @@ Partial Public Module Utilities
 
 #Region "VI host"
     ''' <summary>
-    ''' The VI client's camera with this ID, from the host's data store; Nothing when the host
-    ''' knows no such camera.
+    ''' The VI client's camera of that ID, or Nothing.
     ''' </summary>
     Public Function GetCameraByID(cameraId As Integer) As Elvivex.LIB.LibCamera
-        Dim dataStore = ElviVex.PluginSDK.ClientPlugin.GetDataStore()
-        If dataStore Is Nothing Then Return Nothing
-        Return dataStore.GetLibCameras().FirstOrDefault(Function(c) c.CameraId = cameraId)
+        Return ElviVex.PluginSDK.ClientPlugin.GetDataStore().GetLibCameras().FirstOrDefault(Function(c) c.Id = cameraId)
     End Function
 
     ''' <summary>
-    ''' The VI host's stored plate read of the server with this event ID (frames, owner, vehicle),
-    ''' or Nothing when the host has none.
+    ''' The VI client's detail of the server's LPR event (frames, owner), or Nothing.
     ''' </summary>
     Public Function GetLPREventDetail(serverId As Integer, eventId As Integer) As Elvivex.LIB.LPREvent
-        Dim dataStore = ElviVex.PluginSDK.ClientPlugin.GetDataStore()
-        If dataStore Is Nothing Then Return Nothing
-        Return dataStore.GetLPREvent(serverId, eventId)
+        Return ElviVex.PluginSDK.ClientPlugin.GetDataStore().GetLPREvent(serverId, eventId)
     End Function
 #End Region
 

@@ -2,8 +2,8 @@
 ' host services it reaches. The VI client program and its SDK can't be had here. Written from the
 ' plug-in's call sites only (VI_MultiAIPlugins, PluginEventMonitorWorkspace, PluginRecordingWorkspace,
 ' VIPlayBackWindow, VICameraLiveWindow, AccessControlEventViewModel, LPREventSearchViewModel,
-' VCAEventSearchViewModel, and LPREventViewModel through Utilities). The host program (or a test)
-' hands its window controller and data store over with ClientPlugin.SetHost; nothing here is fixed.
+' VCAEventSearchViewModel, Utilities' VI lookups). The host program (or a test) hands its window controller and data store
+' over with ClientPlugin.SetHost; nothing here is fixed.
 Imports System.Windows.Media
 Imports Elvivex.LIB
 
@@ -78,8 +78,6 @@ Namespace ElviVex.PluginSDK
         ''' <summary>Customer photos by access-control camera ID and customer ID.</summary>
         Public ReadOnly Property CustomerPhotos As New Dictionary(Of Tuple(Of Integer, Integer), Byte())
         Public ReadOnly Property LibCameras As New List(Of LibCamera)
-        ''' <summary>The plate reads the host has stored, with their frames and owner data.</summary>
-        Public ReadOnly Property LPREvents As New List(Of LPREvent)
 
         Public Function GetLPRPlates(serverId As Integer) As List(Of LPRPlate)
             Dim plates As List(Of LPRPlate) = Nothing
@@ -108,7 +106,10 @@ Namespace ElviVex.PluginSDK
             Return LibCameras
         End Function
 
-        ''' <summary>The stored plate read of the server with this event ID, or Nothing.</summary>
+        ''' <summary>The LPR events the host raised, each with the detail it keeps (frames, owner).</summary>
+        Public ReadOnly Property LPREvents As New List(Of LPREvent)
+
+        ''' <summary>The host's detail of the server's LPR event, or Nothing.</summary>
         Public Function GetLPREvent(serverId As Integer, eventId As Integer) As LPREvent
             Return LPREvents.FirstOrDefault(Function(e) e.ServerId = serverId AndAlso e.Id = eventId)
         End Function

@@ -155,7 +155,7 @@ Namespace Elvivex.LIB
 
     ''' <summary>A camera of the VI library, as far as the plug-in reads it.</summary>
     Public Class LibCamera
-        Public Property CameraId As Integer
+        Public Property Id As Integer
         Public Property CameraName As String
         Public Property CameraInfo As New LibCameraInfo
         Public Property IPCType As New IPCType
