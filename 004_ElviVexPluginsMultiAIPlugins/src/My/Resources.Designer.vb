@@ -3470,6 +3470,15 @@ Namespace My.Resources
         End Property
 
         '''<summary>
+        '''  Looks up a localized string similar to Fewer missed results.
+        '''</summary>
+        Public ReadOnly Property [LessMissingResult]() As String
+            Get
+                Return ResourceManager.GetString("LessMissingResult", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
         '''  Looks up a localized string similar to Left.
         '''</summary>
         Public ReadOnly Property [LeftDirectionValue]() As String
