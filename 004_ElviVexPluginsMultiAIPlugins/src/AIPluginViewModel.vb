@@ -63,6 +63,12 @@ Public Class AIPluginViewModel
     ''' Nothing until then.
     ''' </summary>
     Public Shared Property AttributeSettings As List(Of AttributeSettingItem)
+    ''' <summary>
+    ''' The licence-plate watchlists of the AI server as the event monitor's LPR filter last loaded
+    ''' them (SectionLPRAlarmViewModel.CreateLPRAlarmEvent); LPR alarm items take their list name and
+    ''' plate group from here. Nothing until the filter is first opened.
+    ''' </summary>
+    Public Shared Property LPRAlarmEventItems As ObservableCollection(Of AlarmEventItem)
 
     ''' <summary>
     ''' The setter raises StaticPropertyChanged even when the value is unchanged.

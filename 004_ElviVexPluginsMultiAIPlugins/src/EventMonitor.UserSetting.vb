@@ -111,6 +111,7 @@ Public Class PastEventUserPresetData
     Public Property SoundPreset As PastEventSoundItemPreset
     Public Property OccupancyPreset As PastEventOccupancyItemPreset
     Public Property AnomalyPreset As PastEventAnomalyItemPreset
+    Public Property LPRAlarmPreset As LPRAlarmItemPreset
     ''' <summary>
     ''' Every sub-preset starts as an empty instance. A fresh preset never holds Nothing, so
     ''' callers can fill fields without creating them first.
@@ -133,6 +134,7 @@ Public Class PastEventUserPresetData
         SoundPreset = New PastEventSoundItemPreset
         OccupancyPreset = New PastEventOccupancyItemPreset
         AnomalyPreset = New PastEventAnomalyItemPreset
+        LPRAlarmPreset = New LPRAlarmItemPreset
     End Sub
 
     Private disposedValue As Boolean
@@ -212,6 +214,10 @@ Public Class PastEventUserPresetData
                 If AnomalyPreset IsNot Nothing Then
                     AnomalyPreset.Dispose()
                     AnomalyPreset = Nothing
+                End If
+                If LPRAlarmPreset IsNot Nothing Then
+                    LPRAlarmPreset.Dispose()
+                    LPRAlarmPreset = Nothing
                 End If
 
                 ' These are plain strings, so they are only dropped.

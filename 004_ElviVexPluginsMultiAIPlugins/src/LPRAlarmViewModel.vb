@@ -47,6 +47,16 @@ Public Class LPRAlarmViewModel
     End Sub
     Private _States As List(Of DataItem)
     ''' <summary>
+    ''' Set once while the alarm item is built, so they raise no change notification: the plate
+    ''' read, the plate owner's name (or the matching list's name), the titles of the detected and
+    ''' registered images, and whether the alarm has no detail lines to show.
+    ''' </summary>
+    Public Property PlateNumber As String
+    Public Property SourceName As String
+    Public Property InfoTitle1 As String
+    Public Property InfoTitle2 As String
+    Public Property IsDetailEmpty As Boolean
+    ''' <summary>
     ''' The live path has no exception handling, so lookup or decode failures reach the caller.
     ''' </summary>
     Public Shared Function CreateAlarmLiveEventTab(eventType As SystemType, alarmEvent As AlarmEvent,
@@ -69,7 +79,7 @@ Public Class LPRAlarmViewModel
         ' only when a bitmap was produced.
         If Not String.IsNullOrEmpty(alarmEvent.Image1Data) Then
             Dim image1 = ResponseWrapper.GetThumbnailImageToBase64(alarmEvent.Image1Data, client)
-            currentAlarmItem.BitmapDetection = Base64ToImage(image1)
+            currentAlarmItem.BitmapDetection = BaseViewModel.Base64ToImage(image1)
             currentAlarmItem.Base64Detection = image1
             If currentAlarmItem.BitmapDetection IsNot Nothing Then
                 currentAlarmItem.HasDetectionImage = True
@@ -135,7 +145,7 @@ Public Class LPRAlarmViewModel
                     ' A registered image replaces the default display mode, so exactly one of the
                     ' three display flags stays true.
                     If Not String.IsNullOrEmpty(alarmEvent.Image2Data) Then
-                        currentAlarmItem.BitmapRegistered = Base64ToImage(alarmEvent.Image2Data)
+                        currentAlarmItem.BitmapRegistered = BaseViewModel.Base64ToImage(alarmEvent.Image2Data)
                         currentAlarmItem.Base64Registered = alarmEvent.Image2Data
                         currentAlarmItem.IsRegisteredImage = True
                         currentAlarmItem.IsRegisteredFeature = False
@@ -292,7 +302,7 @@ Public Class LPRAlarmViewModel
                         Dim registeredThumbResponse = RequestAPI.GetInstance().GetThumbnailBase64(registeredThumbRequest)
                         If (registeredThumbResponse IsNot Nothing) AndAlso (registeredThumbResponse.ResultBody IsNot Nothing) AndAlso
                             (Not String.IsNullOrEmpty(registeredThumbResponse.ResultBody.ThumbnailImage)) Then
-                            currentAlarmItem.BitmapRegistered = Base64ToImage(registeredThumbResponse.ResultBody.ThumbnailImage)
+                            currentAlarmItem.BitmapRegistered = BaseViewModel.Base64ToImage(registeredThumbResponse.ResultBody.ThumbnailImage)
                             currentAlarmItem.Base64Registered = registeredThumbResponse.ResultBody.ThumbnailImage
                             currentAlarmItem.IsRegisteredImage = True
                             currentAlarmItem.IsAIVMDOrSoundItem = False

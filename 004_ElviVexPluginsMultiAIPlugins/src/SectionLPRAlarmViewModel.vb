@@ -15,6 +15,11 @@ Public Class SectionLPRAlarmViewModel
     ''' </summary>
     Private _LPRAlarmByServer As ConcurrentDictionary(Of String, List(Of AlarmEventItem)) = New ConcurrentDictionary(Of String, List(Of AlarmEventItem))()
 
+    ''' <summary>
+    ''' True while the mouse is over the LPR filter (SectionLPRAlarmControl sets it).
+    ''' </summary>
+    Public Property IsMouseEnter As Boolean
+
     Public Sub New()
         MyBase.New()
         SectionEventType = Constants.SystemType.LPR
@@ -42,7 +47,7 @@ Public Class SectionLPRAlarmViewModel
                 Dim item As SectionLPRGetResponseItem
                 Dim request As New GetMatchingRequest()
                 Dim response As SectionLPRGetResponse = RequestAPI.GetInstance().GetLPRWatchlist(request, Nothing)
-                Dim lprAlarmEventItem As AlarmEventItem
+                Dim lprAlarmEventItem As LPRAlarmEventItem
 
                 ' The status is compared to the lowercase text "true" exactly. Any other value
                 ' leaves the list empty but still publishes it below.
@@ -259,6 +264,64 @@ Public Class SectionLPRAlarmViewModel
         End Try
 
         Return tooltips
+    End Function
+
+    ''' <summary>
+    ''' The watchlist's direction as the LPR filter names it (LPRParam's direction items); any other
+    ''' value is shown as it is.
+    ''' </summary>
+    Private Function GetTranslationWord(direction As String) As String
+        Select Case direction
+            Case "towards"
+                Return My.Resources.Resources.LPRTowardsIn
+            Case "away"
+                Return My.Resources.Resources.LPRAwayOut
+            Case "stopped"
+                Return My.Resources.Resources.LPRStopped
+        End Select
+        Return direction
+    End Function
+
+    ''' <summary>
+    ''' The name of an LPR vehicle type (LPRParam's vehicle types); an unknown type gives an empty
+    ''' string, as SectionVehicleAlarmViewModel.ConvertLanguageForVehicleType does.
+    ''' </summary>
+    Private Function GetVehicleTypeName(vehicleType As String) As String
+        Select Case vehicleType
+            Case "car"
+                Return My.Resources.Resources.VehicleCarName
+            Case "van"
+                Return My.Resources.Resources.VanVehicleName
+            Case "truck"
+                Return My.Resources.Resources.VehicleTruckName
+            Case "bus"
+                Return My.Resources.Resources.VehicleBusName
+            Case "motorcycle"
+                Return My.Resources.Resources.MotorcycleVehicleName
+        End Select
+        Return String.Empty
+    End Function
+
+    ''' <summary>
+    ''' The swatch colour of an LPR vehicle colour, from the LPR filter's palette (LPRParam's colour
+    ''' list); any other value is passed on as it is, as the vehicle section does.
+    ''' </summary>
+    Private Function GetLPRColorText(vehicleColor As String) As String
+        Select Case vehicleColor
+            Case "black" : Return "#000000"
+            Case "gray" : Return "#808080"
+            Case "white" : Return "#FEFEFE"
+            Case "beige" : Return "#C7A167"
+            Case "brown" : Return "#81481F"
+            Case "orange" : Return "#EA5428"
+            Case "golden" : Return "#E18C0B"
+            Case "yellow" : Return "#FEFE54"
+            Case "green" : Return "#377E22"
+            Case "blue" : Return "#0000F4"
+            Case "violet" : Return "#8719CA"
+            Case "red" : Return "#D00404"
+        End Select
+        Return vehicleColor
     End Function
 
     Public Sub InitLPRAlarmEventPastEventTab()
