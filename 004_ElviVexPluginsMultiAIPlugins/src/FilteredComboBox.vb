@@ -18,6 +18,40 @@ Public Class FilteredComboBox
     Private _IsShowAll As Boolean = False
 
     ''' <summary>
+    ''' Set by the LPR views' markup; the filtering here does not read them.
+    ''' </summary>
+    Public Shared ReadOnly IsFullRowItemProperty As DependencyProperty = DependencyProperty.Register("IsFullRowItem", GetType(Boolean), GetType(FilteredComboBox), New PropertyMetadata(False))
+    Public Shared ReadOnly DelayTimeoutProperty As DependencyProperty = DependencyProperty.Register("DelayTimeout", GetType(Integer), GetType(FilteredComboBox), New PropertyMetadata(0))
+    Public Shared ReadOnly IsNotBlankItemProperty As DependencyProperty = DependencyProperty.Register("IsNotBlankItem", GetType(Boolean), GetType(FilteredComboBox), New PropertyMetadata(False))
+
+    Public Property IsFullRowItem As Boolean
+        Get
+            Return CBool(GetValue(IsFullRowItemProperty))
+        End Get
+        Set(value As Boolean)
+            SetValue(IsFullRowItemProperty, value)
+        End Set
+    End Property
+
+    Public Property DelayTimeout As Integer
+        Get
+            Return CInt(GetValue(DelayTimeoutProperty))
+        End Get
+        Set(value As Integer)
+            SetValue(DelayTimeoutProperty, value)
+        End Set
+    End Property
+
+    Public Property IsNotBlankItem As Boolean
+        Get
+            Return CBool(GetValue(IsNotBlankItemProperty))
+        End Get
+        Set(value As Boolean)
+            SetValue(IsNotBlankItemProperty, value)
+        End Set
+    End Property
+
+    ''' <summary>
     ''' Returns Nothing when the template has no PART_EditableTextBox. The key and focus handlers
     ''' use it unchecked, so the template must provide it.
     ''' </summary>
