@@ -6,6 +6,7 @@ Imports System.Runtime.Serialization
 ''' stubs/, filled here as the host would be), and the alarm listener's parsing of the KEY=value alarm
 ''' messages the native MediaControl library hands it.
 ''' </summary>
+<Collection("Process-wide state")>
 Public Class ASM300HostTests
 
     Public Sub New()

@@ -3,7 +3,7 @@ Imports Microsoft.Win32
 ''' <summary>The rules of the Utilities module that the update check, searches, the licence-plate
 ''' import, the setting files and the preferences rest on. Shares the registry values with
 ''' SetupTests' preferences, so the two do not run side by side.</summary>
-<Collection("RequestAPI.ClientAPI")>
+<Collection("Process-wide state")>
 Public Class CoreModulesTests
 
     <Fact>

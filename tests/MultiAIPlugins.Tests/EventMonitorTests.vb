@@ -11,7 +11,7 @@ Imports System.Text
 ''' SupportedCameraItem and EventMonitorViewModel hold WPF images in their fields or method
 ''' bodies, which Mono cannot load.
 ''' </summary>
-<Collection("RequestAPI.ClientAPI")>
+<Collection("Process-wide state")>
 Public Class EventMonitorTests
 
     ''' <summary>An AI server on 127.0.0.1: answers each request by its path and keeps what was sent.</summary>

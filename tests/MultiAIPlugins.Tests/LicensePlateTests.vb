@@ -10,7 +10,7 @@ Imports Newtonsoft.Json.Linq
 ''' on this machine: a listener on 127.0.0.1 that keeps the plates it is sent. RequestAPI's client
 ''' is shared, so tests that point it at a server of their own run in one collection, not side by side.
 ''' </summary>
-<Collection("RequestAPI.ClientAPI")>
+<Collection("Process-wide state")>
 Public Class LicensePlateTests
     Implements IAsyncLifetime
 

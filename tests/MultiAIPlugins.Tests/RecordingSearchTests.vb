@@ -7,20 +7,19 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 ''' <summary>
-''' The recording search as RecordingSearchControl drives it (SearchThumbnailRequest,
-''' SearchResultThumbnailRequest, the load-more paging, the result pane's HTML export), against an
-''' AI server on this machine: a listener on 127.0.0.1 that opens one search session over a fixed
-''' set of thumbnails. RequestAPI's client is shared, so these run in the RequestAPI collection.
+''' The recording search as RecordingSearchControl opens it (SearchThumbnailRequest), against an AI
+''' server on this machine: a listener on 127.0.0.1 that opens one search session. Reading the
+''' session's results (a GET with a body through private .NET Framework members) and the result
+''' pane's HTML export (PluginResultViewModel holds WPF controls) cannot run under Mono.
+''' RequestAPI's client is shared, so these run in the collection of process-wide state.
 ''' </summary>
-<Collection("RequestAPI.ClientAPI")>
+<Collection("Process-wide state")>
 Public Class RecordingSearchTests
     Implements IAsyncLifetime
 
-    Private ReadOnly _Server As New ThumbnailSearchServer(250)
-    Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), "rec-tests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _Server As New ThumbnailSearchServer()
 
     Public Async Function InitializeAsync() As Task Implements IAsyncLifetime.InitializeAsync
-        Directory.CreateDirectory(_Folder)
         Dim connected = Await RequestAPI.InitialDefaultClientAPI(New AIConnectionSetting With {
             .IPAddress = "127.0.0.1", .HttpPort = _Server.Port.ToString(), .HttpCheck = True,
             .Username = String.Empty, .Password = String.Empty, .Version = "v1.0"})
@@ -29,7 +28,6 @@ Public Class RecordingSearchTests
 
     Public Function DisposeAsync() As Task Implements IAsyncLifetime.DisposeAsync
         _Server.Dispose()
-        Directory.Delete(_Folder, True)
         Return Task.CompletedTask
     End Function
 
@@ -57,67 +55,19 @@ Public Class RecordingSearchTests
         Assert.Equal("ABC123", CStr(sent("section_lpr")("license_plate")))
         Assert.Equal("car", CStr(sent("section_lpr")("vehicle_type")(0)))
     End Sub
-
-    ' Load more: each next page asks from the first result not yet read, until the total is read.
-    <Fact>
-    Public Sub ResultsAreReadPageByPageUntilTheTotal()
-        Dim sessionId = RequestAPI.GetInstance().GetThumbnailSearchSession(New ThumbnailSearchRequest With {.SectionFace = New Section_Face With {.Cameras = Camera("1")}}).ResultBody.SessionId
-        Dim page As New SearchThumbnailResultRequest()
-        Dim keys As New List(Of String)
-        Dim total As Integer
-        Do
-            Dim result = RequestAPI.GetInstance().GetThumbnailSearchResult(page, sessionId)
-            Assert.Equal("true", result.StatusBody.Status)
-            total = Integer.Parse(result.ResultBody.ResultCount)
-            keys.AddRange(result.ResultBody.SearchResult.Select(Function(r) r.ThumbnailKey))
-            page.ResultFrom = (keys.Count + 1).ToString()
-        Loop While keys.Count < total
-
-        Assert.Equal(250, keys.Count)
-        Assert.Equal(250, keys.Distinct().Count())
-        Assert.Equal({"1", "101", "201"}, _Server.PagesAskedFrom)
-    End Sub
-
-    ' An unknown session is answered with status false, which the caller sees (no results).
-    <Fact>
-    Public Sub ResultsOfAnUnknownSessionComeBackAsFailed()
-        Dim result = RequestAPI.GetInstance().GetThumbnailSearchResult(New SearchThumbnailResultRequest(), "nope")
-        Assert.Equal("false", result.StatusBody.Status)
-        Assert.Null(result.ResultBody.SearchResult)
-    End Sub
-
-    ' The result pane's export: ReportManager.ReportRecording writes the HTML report at the chosen
-    ' path, with an Image folder beside it; no shown thumbnail gives a report with no tiles.
-    <Fact>
-    Public Async Function ExportWritesTheHtmlReport() As Task
-        Dim reportPath = Path.Combine(_Folder, "Recording.html")
-        Dim results As New PluginResultViewModel(String.Empty)
-
-        Await New ReportManager(reportPath).ReportRecording(results, Nothing)
-
-        Dim html = File.ReadAllText(reportPath)
-        Assert.StartsWith("<html>", html)
-        Assert.Contains("</html>", html)
-        Assert.DoesNotContain("<img", html)
-        Assert.True(Directory.Exists(Path.Combine(_Folder, "Image")))
-    End Function
 End Class
 
 ''' <summary>
-''' A local AI server for the recording search: thumbnail/search opens session "s1" over
-''' <c>count</c> face thumbnails; thumbnail/search/{id} returns the page asked for.
+''' A local AI server for the recording search: thumbnail/search opens session "s1".
 ''' </summary>
 Friend Class ThumbnailSearchServer
     Implements IDisposable
 
     Private ReadOnly _Listener As New HttpListener()
-    Private ReadOnly _Count As Integer
     Public ReadOnly Port As Integer
     Public LastSearch As JObject
-    Public ReadOnly PagesAskedFrom As New List(Of String)
 
-    Public Sub New(count As Integer)
-        _Count = count
+    Public Sub New()
         Dim probe As New TcpListener(IPAddress.Loopback, 0)
         probe.Start()
         Port = CType(probe.LocalEndpoint, IPEndPoint).Port
@@ -155,20 +105,6 @@ Friend Class ThumbnailSearchServer
         If method = "POST" AndAlso path.EndsWith("/thumbnail/search") Then
             LastSearch = JObject.Parse(body)
             Return "{""status_body"":{""status"":""true"",""details"":[]},""result_body"":{""search_session_id"":""s1""}}"
-        End If
-        If path.Contains("/thumbnail/search/") Then
-            If Not path.EndsWith("/s1") Then
-                Return "{""status_body"":{""status"":""false"",""details"":[{""code"":""E0001"",""message"":""unknown session""}]}}"
-            End If
-            Dim query = url.Query.TrimStart("?"c).Split("&"c).Select(Function(p) p.Split("="c)).ToDictionary(Function(p) p(0), Function(p) p(1))
-            Dim from = Integer.Parse(query("result-from"))
-            Dim size = Integer.Parse(query("result-count"))
-            PagesAskedFrom.Add(from.ToString())
-            Dim items = Enumerable.Range(from, Math.Max(0, Math.Min(size, _Count - from + 1))).Select(
-                Function(i) New JObject From {{"shot_date_time", "2024-01-01 10:00:00"}, {"camera_id", "1"}, {"srv_id", "1"},
-                                              {"source_type", "face"}, {"thumbnail_key", $"SearchThumbnail\multi-AI\1\{i}.jpg"}})
-            Dim result As New JObject From {{"search_session_id", "s1"}, {"result_count", _Count.ToString()}, {"search_result", New JArray(items)}}
-            Return New JObject From {{"status_body", New JObject From {{"status", "true"}, {"details", New JArray()}}}, {"result_body", result}}.ToString(Formatting.None)
         End If
         Return "{""status_body"":{""status"":""false"",""details"":[]}}"
     End Function

@@ -5,7 +5,7 @@ Imports Elvivex.LIB
 ''' Files brought into the build with issue 16: the VI VCA event search's filter, built from the
 ''' cameras the VI host knows (ClientPlugin's data store).
 ''' </summary>
-<Collection("VI host")>
+<Collection("Process-wide state")>
 Public Class RemainingFilesTests
 
     Private Shared Function Camera(model As String, ParamArray rules As String()) As LibCamera

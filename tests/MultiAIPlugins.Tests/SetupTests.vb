@@ -14,7 +14,7 @@ Imports Newtonsoft.Json
 ''' RequestAPI's GET carries a body through private .NET Framework members. PluginData sits in a
 ''' folder of the test (registry value PluginDataFolder).
 ''' </summary>
-<Collection("RequestAPI.ClientAPI")>
+<Collection("Process-wide state")>
 Public Class SetupTests
     Implements IDisposable
 

@@ -7,7 +7,7 @@ Imports Elvivex.LIB
 ''' The VI host's part: it creates the entry and passes it server events (HandleServerEvent), built
 ''' here from the stand-in's types. What reaches EventMonitorAgent's listeners is checked.
 ''' </summary>
-<Collection("VI host")>
+<Collection("Process-wide state")>
 Public Class VIHostTests
 
     Private Const CameraWithRights As Integer = 5

@@ -10,7 +10,7 @@ Imports Newtonsoft.Json.Linq
 ''' against an AI server on this machine: a listener on 127.0.0.1 that keeps the matching lists it
 ''' is sent. RequestAPI's client is shared, so this runs in the one collection of such tests.
 ''' </summary>
-<Collection("RequestAPI.ClientAPI")>
+<Collection("Process-wide state")>
 Public Class WatchlistTests
     Implements IAsyncLifetime
 
