@@ -1,8 +1,5 @@
-Imports System.IO
-Imports System.Net
 Imports System.Reflection
 Imports System.Runtime.Serialization
-Imports System.Text
 
 ''' <summary>
 ''' Event monitor: the alarm message of the ASM300 listener, and an alarm's status change and
@@ -14,49 +11,11 @@ Imports System.Text
 <Collection("Process-wide state")>
 Public Class EventMonitorTests
 
-    ''' <summary>An AI server on 127.0.0.1: answers each request by its path and keeps what was sent.</summary>
-    Private NotInheritable Class LocalAIServer
-        Implements IDisposable
-        Private ReadOnly _Listener As New HttpListener()
-        Public ReadOnly Port As Integer
-        Public ReadOnly Received As New List(Of String)
-        Private ReadOnly _Answer As Func(Of String, String)
-
-        Public Sub New(answer As Func(Of String, String))
-            _Answer = answer
-            Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
-            probe.Start()
-            Port = CType(probe.LocalEndpoint, IPEndPoint).Port
-            probe.Stop()
-            _Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
-            _Listener.Start()
-            Task.Run(AddressOf Serve)
-        End Sub
-
-        Private Sub Serve()
-            While _Listener.IsListening
-                Dim context As HttpListenerContext
-                Try
-                    context = _Listener.GetContext()
-                Catch ex As Exception
-                    Return
-                End Try
-                Using reader As New StreamReader(context.Request.InputStream)
-                    SyncLock Received
-                        Received.Add($"{context.Request.HttpMethod} {context.Request.Url.PathAndQuery} {reader.ReadToEnd()}")
-                    End SyncLock
-                End Using
-                Dim body = Encoding.UTF8.GetBytes(_Answer(context.Request.Url.AbsolutePath))
-                context.Response.ContentType = "application/json"
-                context.Response.OutputStream.Write(body, 0, body.Length)
-                context.Response.Close()
-            End While
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
-        End Sub
-    End Class
+    ''' <summary>The one request the server got, as "METHOD /path {json body}".</summary>
+    Private Shared Function TheOneRequestSent(server As LocalAIServer) As String
+        Dim request = server.Requests.Single()
+        Return $"{request.Key} {request.Value.ToString(Newtonsoft.Json.Formatting.None)}"
+    End Function
 
     ''' <summary>The plug-in's AI server setting, pointed at the local server.</summary>
     Private Shared Async Function PointServerSettingAt(server As LocalAIServer) As Task
@@ -90,7 +49,7 @@ Public Class EventMonitorTests
 
     <Fact>
     Public Async Function StatusChangeIsPostedWithItsCommentToTheServersAlarmCheck() As Task
-        Using server As New LocalAIServer(Function(path) "{""status_body"":{""status"":""true""}}")
+        Using server As New LocalAIServer(Function(route, body) "{""status_body"":{""status"":""true""}}")
             Await PointServerSettingAt(server)
             ' As AlarmItemViewModel.UpdateAlarm("viewed") builds it for a commented alarm.
             Dim request As New AlarmActionRequest With {.CameraID = "7", .AlarmDateTime = "2026-01-02 03:04:05.006", .Comment = "guard sent", .Command = "viewed"}
@@ -98,7 +57,7 @@ Public Class EventMonitorTests
             Dim response = RequestAPI.GetInstance().AlarmCheck(request)
 
             Assert.Equal("true", response.StatusBody.Status)
-            Dim sent = server.Received.Single()
+            Dim sent = TheOneRequestSent(server)
             Assert.StartsWith("POST /", sent)
             Assert.Contains("/v1.1/alarm/check ", sent)
             Assert.Contains("""command"":""viewed""", sent)
@@ -110,7 +69,7 @@ Public Class EventMonitorTests
 
     <Fact>
     Public Async Function AuxOpenActionIsPostedToTheServersAlarmCheck() As Task
-        Using server As New LocalAIServer(Function(path) "{""status_body"":{""status"":""true""}}")
+        Using server As New LocalAIServer(Function(route, body) "{""status_body"":{""status"":""true""}}")
             Await PointServerSettingAt(server)
             ' As AlarmParam.SendActionAlarmRequest builds it for the camera's output (ActionAlarmSendCGIOpen).
             Dim request As New AlarmActionRequest With {.CameraID = "7", .AlarmDateTime = "2026-01-02 03:04:05.006", .Command = "aux-open"}
@@ -118,7 +77,7 @@ Public Class EventMonitorTests
             Dim response = Await RequestAPI.SendAlarmActionAsync(request)
 
             Assert.Equal("true", response.StatusBody.Status)
-            Dim sent = server.Received.Single()
+            Dim sent = TheOneRequestSent(server)
             Assert.Contains("/v1.1/alarm/check ", sent)
             Assert.Contains("""command"":""aux-open""", sent)
         End Using

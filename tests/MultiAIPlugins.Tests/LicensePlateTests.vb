@@ -1,8 +1,5 @@
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Text
-Imports System.Threading
 Imports Newtonsoft.Json.Linq
 
 ''' <summary>
@@ -14,7 +11,10 @@ Imports Newtonsoft.Json.Linq
 Public Class LicensePlateTests
     Implements IAsyncLifetime
 
-    Private ReadOnly _Server As New FakeAIServer()
+    Private ReadOnly _Plates As New List(Of JObject)
+    Private ReadOnly _Watchlists As New List(Of JObject)
+    Private _SendsCsvFile As Boolean = True
+    Private ReadOnly _Server As New LocalAIServer(Function(route, json) AnswerPlatesAndMatchingLists(route, json).ToString())
     Private ReadOnly _Folder As String = Path.Combine(Path.GetTempPath(), "lpr-tests-" & Guid.NewGuid().ToString("N"))
 
     Public Async Function InitializeAsync() As Task Implements IAsyncLifetime.InitializeAsync
@@ -93,9 +93,9 @@ Public Class LicensePlateTests
     ' LPRWatchlistViewModel.SearchLPRWatchingListByServer: the LPR section of the matching lists.
     <Fact>
     Public Sub LprWatchlistsAreListed()
-        _Server.Watchlists.Add(New JObject From {{"matching_list_id", "w1"}, {"matching_list_name", "Staff cars"},
-                                                 {"matching_type", "platelist"}, {"matching_rule", "registered-plate"},
-                                                 {"target_group_list", New JArray("Staff")}})
+        _Watchlists.Add(New JObject From {{"matching_list_id", "w1"}, {"matching_list_name", "Staff cars"},
+                                         {"matching_type", "platelist"}, {"matching_rule", "registered-plate"},
+                                         {"target_group_list", New JArray("Staff")}})
 
         Dim response = RequestAPI.GetInstance().GetLPRWatchlist(New GetMatchingRequest(), Nothing)
 
@@ -133,7 +133,7 @@ Public Class LicensePlateTests
     ' A server that sends no CSV file leaves no export behind.
     <Fact>
     Public Sub CsvExportFailsWhenServerSendsNoFile()
-        _Server.SendsCsvFile = False
+        _SendsCsvFile = False
         Dim csv = Path.Combine(_Folder, "export.csv")
 
         Assert.False(LicensePlateExport.ExportCSV(New GetLicensePlateRequest(), csv))
@@ -141,125 +141,71 @@ Public Class LicensePlateTests
     End Sub
 
     ''' <summary>
-    ''' The AI server's plate-list, LPR matching-list paths, kept in memory. Every request is
-    ''' recorded with its path and JSON body.
+    ''' The AI server's plate-list, LPR matching-list paths, kept in memory.
     ''' </summary>
-    Private Class FakeAIServer
-        Implements IDisposable
-
-        Private ReadOnly _Listener As New HttpListener()
-        Private ReadOnly _Plates As New List(Of JObject)
-        Public ReadOnly Property Port As Integer
-        Public ReadOnly Property Requests As New List(Of KeyValuePair(Of String, JObject))
-        Public ReadOnly Property Watchlists As New List(Of JObject)
-        Public Property SendsCsvFile As Boolean = True
-
-        Public Sub New()
-            Dim probe As New TcpListener(IPAddress.Loopback, 0)
-            probe.Start()
-            Port = CType(probe.LocalEndpoint, IPEndPoint).Port
-            probe.Stop()
-            _Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
-            _Listener.Start()
-            Dim thread As New Thread(AddressOf Serve) With {.IsBackground = True}
-            thread.Start()
-        End Sub
-
-        Private Sub Serve()
-            While _Listener.IsListening
-                Dim context As HttpListenerContext
-                Try
-                    context = _Listener.GetContext()
-                Catch ex As HttpListenerException
-                    Return
-                Catch ex As ObjectDisposedException
-                    Return
-                End Try
-                Dim body As String
-                Using reader As New StreamReader(context.Request.InputStream)
-                    body = reader.ReadToEnd()
-                End Using
-                Dim json = If(String.IsNullOrWhiteSpace(body), New JObject(), JObject.Parse(body))
-                Dim route = context.Request.HttpMethod & " " & context.Request.Url.AbsolutePath
-                SyncLock Requests
-                    Requests.Add(New KeyValuePair(Of String, JObject)(route, json))
-                End SyncLock
-                Dim reply = Answer(route, json)
-                Dim bytes = Encoding.UTF8.GetBytes(reply.ToString())
-                context.Response.ContentType = "application/json"
-                context.Response.OutputStream.Write(bytes, 0, bytes.Length)
-                context.Response.Close()
-            End While
-        End Sub
-
-        Private Function Answer(route As String, json As JObject) As JObject
-            Dim parts = route.Split(" "c)
-            Dim segments = parts(1).Split({"/"c}, StringSplitOptions.RemoveEmptyEntries).Skip(2).ToArray()
-            Dim path = String.Join("/", segments)
-            SyncLock _Plates
-                If parts(0) = "POST" AndAlso path = "licenseplate" Then
-                    If json("license_plate_csvfile") IsNot Nothing Then
-                        Dim rows = Encoding.UTF8.GetString(Convert.FromBase64String(CStr(json("license_plate_csvfile")))).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
-                        For Each row In rows.Skip(1)
-                            Dim fields = CsvFields(row)
-                            AddPlate(New JObject From {{"license_plate_number", fields(0)}, {"country", fields(1)}, {"issuing_entity", fields(2)},
-                                                       {"owner_first_name", fields(3)}, {"owner_last_name", fields(4)}})
-                        Next
-                        Return Status(True)
-                    End If
-                    Dim id = AddPlate(json)
-                    Dim added = Status(True)
-                    added("result_body") = New JObject From {{"plate_list_id", id}}
-                    Return added
-                ElseIf parts(0) = "POST" AndAlso path = "licenseplate/list" Then
-                    Dim found = _Plates.Where(Function(p) json("plate_list_id") Is Nothing OrElse CStr(p("plate_list_id")) = CStr(json("plate_list_id"))).ToList()
-                    Dim result As New JObject From {{"license_plate_list", New JArray(found)}}
-                    If CStr(json("get_csvfile")) = "yes" AndAlso SendsCsvFile Then
-                        Dim csv = "license_plate_number,owner_last_name,expire_date" & vbCrLf &
-                                  String.Join(vbCrLf, found.Select(Function(p) $"{p("license_plate_number")},{p("owner_last_name")},{p("expire_date")}"))
-                        result("license_plate_csvfile") = Convert.ToBase64String(Encoding.UTF8.GetBytes(csv))
-                    End If
-                    Dim listed = Status(True)
-                    listed("result_body") = result
-                    Return listed
-                ElseIf segments.Length = 2 AndAlso segments(0) = "licenseplate" Then
-                    Dim plate = _Plates.FirstOrDefault(Function(p) CStr(p("plate_list_id")) = segments(1))
-                    If plate Is Nothing Then Return Status(False)
-                    If parts(0) = "DELETE" Then
-                        _Plates.Remove(plate)
-                    Else
-                        plate.Merge(json)
-                    End If
+    Private Function AnswerPlatesAndMatchingLists(route As String, json As JObject) As JObject
+        Dim parts = route.Split(" "c)
+        Dim segments = parts(1).Split({"/"c}, StringSplitOptions.RemoveEmptyEntries).Skip(2).ToArray()
+        Dim path = String.Join("/", segments)
+        SyncLock _Plates
+            If parts(0) = "POST" AndAlso path = "licenseplate" Then
+                If json("license_plate_csvfile") IsNot Nothing Then
+                    Dim rows = Encoding.UTF8.GetString(Convert.FromBase64String(CStr(json("license_plate_csvfile")))).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+                    For Each row In rows.Skip(1)
+                        Dim fields = CsvFields(row)
+                        AddPlate(New JObject From {{"license_plate_number", fields(0)}, {"country", fields(1)}, {"issuing_entity", fields(2)},
+                                                   {"owner_first_name", fields(3)}, {"owner_last_name", fields(4)}})
+                    Next
                     Return Status(True)
-                ElseIf parts(0) = "POST" AndAlso path = "matchinglist/list" AndAlso json("section_lpr") IsNot Nothing Then
-                    Dim listed = Status(True)
-                    listed("result_body") = New JObject From {{"result_count", Watchlists.Count}, {"matching_list", New JArray(Watchlists)}}
-                    Return listed
                 End If
-            End SyncLock
-            Return Status(False)
-        End Function
+                Dim id = AddPlate(json)
+                Dim added = Status(True)
+                added("result_body") = New JObject From {{"plate_list_id", id}}
+                Return added
+            ElseIf parts(0) = "POST" AndAlso path = "licenseplate/list" Then
+                Dim found = _Plates.Where(Function(p) json("plate_list_id") Is Nothing OrElse CStr(p("plate_list_id")) = CStr(json("plate_list_id"))).ToList()
+                Dim result As New JObject From {{"license_plate_list", New JArray(found)}}
+                If CStr(json("get_csvfile")) = "yes" AndAlso _SendsCsvFile Then
+                    Dim csv = "license_plate_number,owner_last_name,expire_date" & vbCrLf &
+                              String.Join(vbCrLf, found.Select(Function(p) $"{p("license_plate_number")},{p("owner_last_name")},{p("expire_date")}"))
+                    result("license_plate_csvfile") = Convert.ToBase64String(Encoding.UTF8.GetBytes(csv))
+                End If
+                Dim listed = Status(True)
+                listed("result_body") = result
+                Return listed
+            ElseIf segments.Length = 2 AndAlso segments(0) = "licenseplate" Then
+                Dim plate = _Plates.FirstOrDefault(Function(p) CStr(p("plate_list_id")) = segments(1))
+                If plate Is Nothing Then Return Status(False)
+                If parts(0) = "DELETE" Then
+                    _Plates.Remove(plate)
+                Else
+                    plate.Merge(json)
+                End If
+                Return Status(True)
+            ElseIf parts(0) = "POST" AndAlso path = "matchinglist/list" AndAlso json("section_lpr") IsNot Nothing Then
+                Dim listed = Status(True)
+                listed("result_body") = New JObject From {{"result_count", _Watchlists.Count}, {"matching_list", New JArray(_Watchlists)}}
+                Return listed
+            End If
+        End SyncLock
+        Return Status(False)
+    End Function
 
-        Private Shared Function CsvFields(row As String) As String()
-            Using parser As New Microsoft.VisualBasic.FileIO.TextFieldParser(New StringReader(row)) With {
-                .TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited, .Delimiters = {","}}
-                Return parser.ReadFields()
-            End Using
-        End Function
+    Private Shared Function CsvFields(row As String) As String()
+        Using parser As New Microsoft.VisualBasic.FileIO.TextFieldParser(New StringReader(row)) With {
+            .TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited, .Delimiters = {","}}
+            Return parser.ReadFields()
+        End Using
+    End Function
 
-        Private Function AddPlate(plate As JObject) As String
-            Dim id = Guid.NewGuid().ToString("N")
-            plate("plate_list_id") = id
-            _Plates.Add(plate)
-            Return id
-        End Function
+    Private Function AddPlate(plate As JObject) As String
+        Dim id = Guid.NewGuid().ToString("N")
+        plate("plate_list_id") = id
+        _Plates.Add(plate)
+        Return id
+    End Function
 
-        Private Shared Function Status(isSuccess As Boolean) As JObject
-            Return New JObject From {{"status_body", New JObject From {{"status", If(isSuccess, "true", "false")}}}}
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
-        End Sub
-    End Class
+    Private Shared Function Status(isSuccess As Boolean) As JObject
+        Return New JObject From {{"status_body", New JObject From {{"status", If(isSuccess, "true", "false")}}}}
+    End Function
 End Class

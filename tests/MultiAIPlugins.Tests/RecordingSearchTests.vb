@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
@@ -17,7 +12,15 @@ Imports Newtonsoft.Json.Linq
 Public Class RecordingSearchTests
     Implements IAsyncLifetime
 
-    Private ReadOnly _Server As New ThumbnailSearchServer()
+    Private ReadOnly _Server As New LocalAIServer(AddressOf AnswerThumbnailSearch)
+
+    ''' <summary>The AI server's thumbnail/search opens session "s1".</summary>
+    Private Shared Function AnswerThumbnailSearch(route As String, body As JObject) As String
+        If route.StartsWith("POST ") AndAlso route.EndsWith("/thumbnail/search") Then
+            Return "{""status_body"":{""status"":""true"",""details"":[]},""result_body"":{""search_session_id"":""s1""}}"
+        End If
+        Return "{""status_body"":{""status"":""false"",""details"":[]}}"
+    End Function
 
     Public Async Function InitializeAsync() As Task Implements IAsyncLifetime.InitializeAsync
         Dim connected = Await RequestAPI.InitialDefaultClientAPI(New AIConnectionSetting With {
@@ -48,69 +51,11 @@ Public Class RecordingSearchTests
         Dim session = RequestAPI.GetInstance().GetThumbnailSearchSession(request)
 
         Assert.Equal("s1", session.ResultBody.SessionId)
-        Dim sent = _Server.LastSearch
+        Dim sent = _Server.Requests.Last(Function(r) r.Key.StartsWith("POST ") AndAlso r.Key.EndsWith("/thumbnail/search")).Value
         Assert.Equal("77", CStr(sent("section_face")("matching_list_id")))
         Assert.Equal("2", CStr(sent("section_people")("cameras")(0)("camera_id")))
         Assert.Equal("3", CStr(sent("section_vehicle")("cameras")(0)("camera_id")))
         Assert.Equal("ABC123", CStr(sent("section_lpr")("license_plate")))
         Assert.Equal("car", CStr(sent("section_lpr")("vehicle_type")(0)))
-    End Sub
-End Class
-
-''' <summary>
-''' A local AI server for the recording search: thumbnail/search opens session "s1".
-''' </summary>
-Friend Class ThumbnailSearchServer
-    Implements IDisposable
-
-    Private ReadOnly _Listener As New HttpListener()
-    Public ReadOnly Port As Integer
-    Public LastSearch As JObject
-
-    Public Sub New()
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Port = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        _Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
-        _Listener.Start()
-        Dim worker As New Thread(AddressOf Serve) With {.IsBackground = True}
-        worker.Start()
-    End Sub
-
-    Private Sub Serve()
-        While _Listener.IsListening
-            Dim context As HttpListenerContext
-            Try
-                context = _Listener.GetContext()
-            Catch ex As HttpListenerException
-                Return
-            Catch ex As ObjectDisposedException
-                Return
-            End Try
-            Dim body As String
-            Using reader As New StreamReader(context.Request.InputStream)
-                body = reader.ReadToEnd()
-            End Using
-            Dim reply = Answer(context.Request.HttpMethod, context.Request.Url, body)
-            Dim bytes = Encoding.UTF8.GetBytes(reply)
-            context.Response.ContentType = "application/json"
-            context.Response.OutputStream.Write(bytes, 0, bytes.Length)
-            context.Response.Close()
-        End While
-    End Sub
-
-    Private Function Answer(method As String, url As Uri, body As String) As String
-        Dim path = url.AbsolutePath
-        If method = "POST" AndAlso path.EndsWith("/thumbnail/search") Then
-            LastSearch = JObject.Parse(body)
-            Return "{""status_body"":{""status"":""true"",""details"":[]},""result_body"":{""search_session_id"":""s1""}}"
-        End If
-        Return "{""status_body"":{""status"":""false"",""details"":[]}}"
-    End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _Listener.Stop()
-        _Listener.Close()
     End Sub
 End Class

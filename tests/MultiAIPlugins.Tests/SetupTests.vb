@@ -1,7 +1,6 @@
 Imports System.Collections.ObjectModel
 Imports System.IO
 Imports System.Net
-Imports System.Text
 Imports Microsoft.Win32
 Imports Newtonsoft.Json
 
@@ -165,8 +164,7 @@ Public Class SetupTests
     ' which cannot send under Mono, so that part is seen failing: no notice.
     <Fact>
     Public Sub UpdateCheckReadsTheVersionsServedFromThisMachine()
-        Using server As New LocalServer()
-            server.Routes("/LatestVersion.xml") = "<xml_data><ASM300plugin_global>1.7.0.0</ASM300plugin_global><ActiveGuardserver_ASM300>1.6.0.1</ActiveGuardserver_ASM300></xml_data>"
+        Using server As New LocalAIServer(Function(route, body) "<xml_data><ASM300plugin_global>1.7.0.0</ASM300plugin_global><ActiveGuardserver_ASM300>1.6.0.1</ActiveGuardserver_ASM300></xml_data>")
             Utilities.VISetRegistryValue(AppConstant.LatestVersionUrl, $"http://127.0.0.1:{server.Port}/LatestVersion.xml", "")
 
             Dim latest = AIPluginViewModel.ExtractLatestVersionItem(New HttpWebRequestV2().GetRequestWithQueryParameter(Utilities.VIGetRegistryValue(AppConstant.LatestVersionUrl)))
@@ -174,7 +172,7 @@ Public Class SetupTests
             Assert.Equal("1.6.0.1", latest.ActiveGuardserver_ASM300)
             Assert.Equal(String.Empty, latest.VIplugin)
             Assert.True(Utilities.CompareVersion("1.6.0.1", latest.ASM300plugin_global))
-            Assert.Equal({"GET /LatestVersion.xml"}, server.Requests)
+            Assert.Equal({"GET /LatestVersion.xml"}, server.Requests.Select(Function(r) r.Key))
         End Using
         ' Another root than xml_data gives no versions.
         Assert.Null(AIPluginViewModel.ExtractLatestVersionItem("<versions><VIplugin>2.0</VIplugin></versions>").VIplugin)
@@ -187,41 +185,4 @@ Public Class SetupTests
         Assert.False(AIPluginViewModel.HasNotificationNewerVersion)
         Assert.False(AIPluginViewModel.HasInternetConnection)
     End Sub
-
-    ''' <summary>An HTTP server on 127.0.0.1 that answers GETs from a table of paths.</summary>
-    Private NotInheritable Class LocalServer
-        Implements IDisposable
-
-        Public ReadOnly Port As Integer = ClosedPort()
-        Public ReadOnly Routes As New Concurrent.ConcurrentDictionary(Of String, String)
-        Public ReadOnly Requests As New Concurrent.ConcurrentQueue(Of String)
-        Private ReadOnly _Listener As New HttpListener()
-
-        Public Sub New()
-            _Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
-            _Listener.Start()
-            Task.Run(AddressOf Serve)
-        End Sub
-
-        Private Async Function Serve() As Task
-            While _Listener.IsListening
-                Dim context As HttpListenerContext
-                Try
-                    context = Await _Listener.GetContextAsync()
-                Catch
-                    Return
-                End Try
-                Requests.Enqueue($"{context.Request.HttpMethod} {context.Request.Url.AbsolutePath}")
-                Dim body As String = Nothing
-                context.Response.StatusCode = If(Routes.TryGetValue(context.Request.Url.AbsolutePath, body), 200, 404)
-                Dim bytes = Encoding.UTF8.GetBytes(If(body, String.Empty))
-                context.Response.OutputStream.Write(bytes, 0, bytes.Length)
-                context.Response.Close()
-            End While
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
-        End Sub
-    End Class
 End Class

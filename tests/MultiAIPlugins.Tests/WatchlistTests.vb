@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 Imports Newtonsoft.Json.Linq
 
 ''' <summary>
@@ -14,7 +9,8 @@ Imports Newtonsoft.Json.Linq
 Public Class WatchlistTests
     Implements IAsyncLifetime
 
-    Private ReadOnly _Server As New MatchingListServer()
+    Private ReadOnly _Lists As New List(Of JObject)
+    Private ReadOnly _Server As New LocalAIServer(Function(route, request) AnswerMatchingLists(route, request).ToString())
 
     Public Async Function InitializeAsync() As Task Implements IAsyncLifetime.InitializeAsync
         Dim connected = Await RequestAPI.InitialDefaultClientAPI(New AIConnectionSetting With {
@@ -95,7 +91,7 @@ Public Class WatchlistTests
 
         Assert.Equal("true", response.StatusBody.Status)
         Assert.True(RequestAPI.IsMatchingListIdExistAsync(RequestAPI.ClientAPI, section.MatchingListId))
-        Dim stored = _Server.Lists.Single()
+        Dim stored = _Lists.Single()
         Assert.Equal("Ann", CStr(stored("first_name")))
         Assert.Equal(face, CStr(stored("image_id_list")(0)("image")))
         Assert.Equal("yes", CStr(stored("image_id_list")(0)("image_representive")))
@@ -105,103 +101,49 @@ Public Class WatchlistTests
     ''' The matching-list part of an AI server: lists kept in memory with their section, created
     ''' under a new id or the id the request carries, replaced by id, listed by section and deleted.
     ''' </summary>
-    Private Class MatchingListServer
-        Implements IDisposable
+    Private Function AnswerMatchingLists(route As String, request As JObject) As JObject
+        Dim method = route.Split(" "c)(0)
+        Dim parts = route.Split(" "c)(1).Trim("/"c).Split("/"c) ' ai, v1.0, matchinglist, ...
+        If parts.Length < 3 OrElse parts(2) <> "matchinglist" Then
+            Return Status(True)
+        End If
+        If method = "POST" AndAlso parts.Length = 4 AndAlso parts(3) = "list" Then
+            Dim section = {"section_face", "section_people", "section_vehicle"}.First(Function(s) request(s) IsNot Nothing AndAlso request(s).Type <> JTokenType.Null)
+            Dim found = _Lists.Where(Function(l) CStr(l("section")) = section)
+            Dim cond = request.SelectToken("section_face.cond[0].value")
+            If cond IsNot Nothing Then found = found.Where(Function(l) CStr(l("matching_list_id")) = CStr(cond))
+            Dim items = New JArray(found.Select(Function(l) l.DeepClone()))
+            Dim answered = Status(True)
+            answered("result_body") = New JObject From {{"result_count", items.Count.ToString()}, {"matching_list", items}}
+            Return answered
+        End If
+        If method = "POST" AndAlso parts.Length = 3 Then
+            Dim section = {"section_face", "section_people", "section_vehicle"}.First(Function(s) request(s) IsNot Nothing AndAlso request(s).Type <> JTokenType.Null)
+            Dim list = CType(request(section), JObject)
+            If String.IsNullOrEmpty(CStr(list("matching_list_id"))) Then list("matching_list_id") = Guid.NewGuid().ToString()
+            list("section") = section
+            _Lists.Add(list)
+            Dim answered = Status(True)
+            answered("result_body") = New JObject From {{"matching_list_id", list("matching_list_id")}}
+            Return answered
+        End If
+        If method = "PUT" AndAlso parts.Length = 4 Then
+            Dim index = _Lists.FindIndex(Function(l) CStr(l("matching_list_id")) = parts(3))
+            If index < 0 Then Return Status(False)
+            Dim section = CStr(_Lists(index)("section"))
+            Dim list = CType(request(section), JObject)
+            list("matching_list_id") = parts(3)
+            list("section") = section
+            _Lists(index) = list
+            Return Status(True)
+        End If
+        If method = "DELETE" AndAlso parts.Length = 6 Then
+            Return Status(_Lists.RemoveAll(Function(l) CStr(l("matching_list_id")) = parts(5) AndAlso CStr(l("section")) = "section_" & parts(3)) > 0)
+        End If
+        Return Status(False)
+    End Function
 
-        Private ReadOnly _Listener As New HttpListener()
-        Public ReadOnly Property Port As Integer
-        Public ReadOnly Property Lists As New List(Of JObject)
-        Public ReadOnly Property Requests As New List(Of KeyValuePair(Of String, JObject))
-
-        Public Sub New()
-            Dim probe As New TcpListener(IPAddress.Loopback, 0)
-            probe.Start()
-            Port = CType(probe.LocalEndpoint, IPEndPoint).Port
-            probe.Stop()
-            _Listener.Prefixes.Add($"http://127.0.0.1:{Port}/")
-            _Listener.Start()
-            Dim worker As New Thread(AddressOf Serve) With {.IsBackground = True}
-            worker.Start()
-        End Sub
-
-        Private Sub Serve()
-            While _Listener.IsListening
-                Dim context As HttpListenerContext
-                Try
-                    context = _Listener.GetContext()
-                Catch ex As HttpListenerException
-                    Return
-                Catch ex As ObjectDisposedException
-                    Return
-                End Try
-                Dim body As String
-                Using reader As New StreamReader(context.Request.InputStream)
-                    body = reader.ReadToEnd()
-                End Using
-                Dim path = context.Request.Url.AbsolutePath
-                Dim request = If(String.IsNullOrEmpty(body), New JObject(), JObject.Parse(body))
-                SyncLock Lists
-                    Requests.Add(New KeyValuePair(Of String, JObject)($"{context.Request.HttpMethod} {path}", request))
-                    Reply(context, Answer(context.Request.HttpMethod, path, request))
-                End SyncLock
-            End While
-        End Sub
-
-        Private Function Answer(method As String, path As String, request As JObject) As JObject
-            Dim parts = path.Trim("/"c).Split("/"c) ' ai, v1.0, matchinglist, ...
-            If parts.Length < 3 OrElse parts(2) <> "matchinglist" Then
-                Return Status(True)
-            End If
-            If method = "POST" AndAlso parts.Length = 4 AndAlso parts(3) = "list" Then
-                Dim section = {"section_face", "section_people", "section_vehicle"}.First(Function(s) request(s) IsNot Nothing AndAlso request(s).Type <> JTokenType.Null)
-                Dim found = Lists.Where(Function(l) CStr(l("section")) = section)
-                Dim cond = request.SelectToken("section_face.cond[0].value")
-                If cond IsNot Nothing Then found = found.Where(Function(l) CStr(l("matching_list_id")) = CStr(cond))
-                Dim items = New JArray(found.Select(Function(l) l.DeepClone()))
-                Dim answered = Status(True)
-                answered("result_body") = New JObject From {{"result_count", items.Count.ToString()}, {"matching_list", items}}
-                Return answered
-            End If
-            If method = "POST" AndAlso parts.Length = 3 Then
-                Dim section = {"section_face", "section_people", "section_vehicle"}.First(Function(s) request(s) IsNot Nothing AndAlso request(s).Type <> JTokenType.Null)
-                Dim list = CType(request(section), JObject)
-                If String.IsNullOrEmpty(CStr(list("matching_list_id"))) Then list("matching_list_id") = Guid.NewGuid().ToString()
-                list("section") = section
-                Lists.Add(list)
-                Dim answered = Status(True)
-                answered("result_body") = New JObject From {{"matching_list_id", list("matching_list_id")}}
-                Return answered
-            End If
-            If method = "PUT" AndAlso parts.Length = 4 Then
-                Dim index = Lists.FindIndex(Function(l) CStr(l("matching_list_id")) = parts(3))
-                If index < 0 Then Return Status(False)
-                Dim section = CStr(Lists(index)("section"))
-                Dim list = CType(request(section), JObject)
-                list("matching_list_id") = parts(3)
-                list("section") = section
-                Lists(index) = list
-                Return Status(True)
-            End If
-            If method = "DELETE" AndAlso parts.Length = 6 Then
-                Return Status(Lists.RemoveAll(Function(l) CStr(l("matching_list_id")) = parts(5) AndAlso CStr(l("section")) = "section_" & parts(3)) > 0)
-            End If
-            Return Status(False)
-        End Function
-
-        Private Shared Function Status(ok As Boolean) As JObject
-            Return New JObject From {{"status_body", New JObject From {{"status", If(ok, "true", "false")}, {"details", New JArray()}}}}
-        End Function
-
-        Private Shared Sub Reply(context As HttpListenerContext, answer As JObject)
-            Dim bytes = Encoding.UTF8.GetBytes(answer.ToString())
-            context.Response.ContentType = "application/json"
-            context.Response.ContentLength64 = bytes.Length
-            context.Response.OutputStream.Write(bytes, 0, bytes.Length)
-            context.Response.Close()
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            _Listener.Close()
-        End Sub
-    End Class
+    Private Shared Function Status(ok As Boolean) As JObject
+        Return New JObject From {{"status_body", New JObject From {{"status", If(ok, "true", "false")}, {"details", New JArray()}}}}
+    End Function
 End Class
