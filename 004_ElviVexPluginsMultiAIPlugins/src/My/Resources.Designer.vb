@@ -53,6 +53,17 @@ Namespace My.Resources
         End Property
 
         '''<summary>
+        '''  The images are PNG files embedded beside the strings' resources (My\Resources\*.png), so the
+        '''  strings keep the framework's own resource reader.
+        '''</summary>
+        Private Function GetBitmap(name As String) As System.Drawing.Bitmap
+            Using stream = GetType(Resources).Assembly.GetManifestResourceStream("ElviVex.Plugins.MultiAIPlugins.My.Resources." & name & ".png"),
+                  image = System.Drawing.Image.FromStream(stream)
+                Return New System.Drawing.Bitmap(image)
+            End Using
+        End Function
+
+        '''<summary>
         '''  Looks up a localized string similar to Access Alarm.
         '''</summary>
         Public ReadOnly Property [AccessAlarm]() As String
@@ -237,8 +248,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [AIVMDIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("AIVMDIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("AIVMDIcon")
             End Get
         End Property
 
@@ -301,8 +311,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [AnomalyIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("AnomalyIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("AnomalyIcon")
             End Get
         End Property
 
@@ -374,8 +383,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [AudioIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("AudioIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("AudioIcon")
             End Get
         End Property
 
@@ -429,8 +437,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [bottoms_long_type_disable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("bottoms_long_type_disable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("bottoms_long_type_disable")
             End Get
         End Property
 
@@ -439,8 +446,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [bottoms_long_type_enable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("bottoms_long_type_enable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("bottoms_long_type_enable")
             End Get
         End Property
 
@@ -449,8 +455,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [bottoms_short_type_disable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("bottoms_short_type_disable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("bottoms_short_type_disable")
             End Get
         End Property
 
@@ -459,8 +464,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [bottoms_short_type_enable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("bottoms_short_type_enable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("bottoms_short_type_enable")
             End Get
         End Property
 
@@ -640,8 +644,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_bus]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_bus", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_bus")
             End Get
         End Property
 
@@ -650,8 +653,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_bus_rev]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_bus_rev", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_bus_rev")
             End Get
         End Property
 
@@ -660,8 +662,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_bus_selected]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_bus_selected", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_bus_selected")
             End Get
         End Property
 
@@ -670,8 +671,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_pickup]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_pickup", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_pickup")
             End Get
         End Property
 
@@ -680,8 +680,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_pickup_rev]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_pickup_rev", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_pickup_rev")
             End Get
         End Property
 
@@ -690,8 +689,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_pickup_selected]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_pickup_selected", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_pickup_selected")
             End Get
         End Property
 
@@ -700,8 +698,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_sedan]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_sedan", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_sedan")
             End Get
         End Property
 
@@ -710,8 +707,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_sedan_rev]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_sedan_rev", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_sedan_rev")
             End Get
         End Property
 
@@ -720,8 +716,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_sedan_selected]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_sedan_selected", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_sedan_selected")
             End Get
         End Property
 
@@ -730,8 +725,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_suv]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_suv", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_suv")
             End Get
         End Property
 
@@ -740,8 +734,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_suv_rev]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_suv_rev", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_suv_rev")
             End Get
         End Property
 
@@ -750,8 +743,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_suv_selected]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_suv_selected", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_suv_selected")
             End Get
         End Property
 
@@ -760,8 +752,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_truck1]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_truck1", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_truck1")
             End Get
         End Property
 
@@ -770,8 +761,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_truck1_rev]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_truck1_rev", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_truck1_rev")
             End Get
         End Property
 
@@ -780,8 +770,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_truck_selected]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_truck_selected", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_truck_selected")
             End Get
         End Property
 
@@ -790,8 +779,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_twoWheels]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_twoWheels", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_twoWheels")
             End Get
         End Property
 
@@ -800,8 +788,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_twoWheels_rev]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_twoWheels_rev", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_twoWheels_rev")
             End Get
         End Property
 
@@ -810,8 +797,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_twoWheels_selected]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_twoWheels_selected", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_twoWheels_selected")
             End Get
         End Property
 
@@ -820,8 +806,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_van]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_van", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_van")
             End Get
         End Property
 
@@ -830,8 +815,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_van_rev]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_van_rev", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_van_rev")
             End Get
         End Property
 
@@ -840,8 +824,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [car_van_selected]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("car_van_selected", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("car_van_selected")
             End Get
         End Property
 
@@ -985,8 +968,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [CrossLineIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("CrossLineIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("CrossLineIcon")
             End Get
         End Property
 
@@ -1139,8 +1121,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [DirectionIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("DirectionIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("DirectionIcon")
             End Get
         End Property
 
@@ -3057,8 +3038,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [FaceIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("FaceIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("FaceIcon")
             End Get
         End Property
 
@@ -3202,8 +3182,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [ge_multiAI_recording_search]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("ge_multiAI_recording_search", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("ge_multiAI_recording_search")
             End Get
         End Property
 
@@ -3212,8 +3191,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [gender_unknown_2]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("gender_unknown_2", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("gender_unknown_2")
             End Get
         End Property
 
@@ -3222,8 +3200,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [GlassBreakIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("GlassBreakIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("GlassBreakIcon")
             End Get
         End Property
 
@@ -3277,8 +3254,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [GunShotIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("GunShotIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("GunShotIcon")
             End Get
         End Property
 
@@ -3287,8 +3263,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [hair_hat_type_disable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("hair_hat_type_disable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("hair_hat_type_disable")
             End Get
         End Property
 
@@ -3297,8 +3272,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [hair_hat_type_enable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("hair_hat_type_enable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("hair_hat_type_enable")
             End Get
         End Property
 
@@ -3307,8 +3281,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [hair_long_type_disable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("hair_long_type_disable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("hair_long_type_disable")
             End Get
         End Property
 
@@ -3317,8 +3290,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [hair_long_type_enable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("hair_long_type_enable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("hair_long_type_enable")
             End Get
         End Property
 
@@ -3327,8 +3299,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [hair_short_type_disable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("hair_short_type_disable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("hair_short_type_disable")
             End Get
         End Property
 
@@ -3337,8 +3308,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [hair_short_type_enable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("hair_short_type_enable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("hair_short_type_enable")
             End Get
         End Property
 
@@ -3401,8 +3371,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [IntruderIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("IntruderIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("IntruderIcon")
             End Get
         End Property
 
@@ -3636,8 +3605,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [LoiteringIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("LoiteringIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("LoiteringIcon")
             End Get
         End Property
 
@@ -3871,8 +3839,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [mask_disable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("mask_disable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("mask_disable")
             End Get
         End Property
 
@@ -3881,8 +3848,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [mask_enable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("mask_enable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("mask_enable")
             End Get
         End Property
 
@@ -4053,8 +4019,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [multiAI_event_monitor]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("multiAI_event_monitor", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("multiAI_event_monitor")
             End Get
         End Property
 
@@ -4063,8 +4028,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [multiAI_recording_search]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("multiAI_recording_search", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("multiAI_recording_search")
             End Get
         End Property
 
@@ -4154,8 +4118,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [NewTab]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("NewTab", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("NewTab")
             End Get
         End Property
 
@@ -4164,8 +4127,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [no_mask_disable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("no_mask_disable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("no_mask_disable")
             End Get
         End Property
 
@@ -4174,8 +4136,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [no_mask_enable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("no_mask_enable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("no_mask_enable")
             End Get
         End Property
 
@@ -4265,8 +4226,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [noimage_light_60x60_transparent]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("noimage_light_60x60_transparent", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("noimage_light_60x60_transparent")
             End Get
         End Property
 
@@ -4509,8 +4469,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [peopleCount500]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("peopleCount500", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("peopleCount500")
             End Get
         End Property
 
@@ -4528,8 +4487,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [PeopleIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("PeopleIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("PeopleIcon")
             End Get
         End Property
 
@@ -4547,8 +4505,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [PeopleRegister]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("PeopleRegister", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("PeopleRegister")
             End Get
         End Property
 
@@ -4557,8 +4514,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [PeopleRegisterRev]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("PeopleRegisterRev", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("PeopleRegisterRev")
             End Get
         End Property
 
@@ -4567,8 +4523,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [PeopleSearch]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("PeopleSearch", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("PeopleSearch")
             End Get
         End Property
 
@@ -4712,8 +4667,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [PlusIconFaceRegistered]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("PlusIconFaceRegistered", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("PlusIconFaceRegistered")
             End Get
         End Property
 
@@ -5001,8 +4955,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [RepresentiveIconDefault]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("RepresentiveIconDefault", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("RepresentiveIconDefault")
             End Get
         End Property
 
@@ -5362,8 +5315,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [SoundIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("SoundIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("SoundIcon")
             End Get
         End Property
 
@@ -5606,8 +5558,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [tops_long_type_disable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("tops_long_type_disable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("tops_long_type_disable")
             End Get
         End Property
 
@@ -5616,8 +5567,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [tops_long_type_enable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("tops_long_type_enable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("tops_long_type_enable")
             End Get
         End Property
 
@@ -5626,8 +5576,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [tops_short_type_disable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("tops_short_type_disable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("tops_short_type_disable")
             End Get
         End Property
 
@@ -5636,8 +5585,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [tops_short_type_enable]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("tops_short_type_enable", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("tops_short_type_enable")
             End Get
         End Property
 
@@ -5646,8 +5594,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [Tree_Server]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("Tree_Server", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("Tree_Server")
             End Get
         End Property
 
@@ -5899,8 +5846,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [VehicleHornIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("VehicleHornIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("VehicleHornIcon")
             End Get
         End Property
 
@@ -5909,8 +5855,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [VehicleIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("VehicleIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("VehicleIcon")
             End Get
         End Property
 
@@ -5946,8 +5891,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [VehicleRegister]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("VehicleRegister", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("VehicleRegister")
             End Get
         End Property
 
@@ -5956,8 +5900,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [VehicleRegisterRev]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("VehicleRegisterRev", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("VehicleRegisterRev")
             End Get
         End Property
 
@@ -6101,8 +6044,7 @@ Namespace My.Resources
         '''</summary>
         Public ReadOnly Property [YellIcon]() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("YellIcon", resourceCulture)
-                Return CType(obj,System.Drawing.Bitmap)
+                Return GetBitmap("YellIcon")
             End Get
         End Property
 
