@@ -63,7 +63,7 @@ Public Class ASM300HostTests
     Private Shared ReadOnly ListenerType As Type = GetType(ElviVex.Plugins.MultiAIPlugins.Plugin).Assembly.GetType("ElviVex.Plugins.MultiAIPlugins.ASM300EventListenner")
 
     ''' <summary>Calls a private method of a listener built without its constructor, which would start the native library.</summary>
-    Private Shared Sub CallListener(methodName As String, ParamArray args As Object())
+    Friend Shared Sub CallListener(methodName As String, ParamArray args As Object())
         Dim listener = FormatterServices.GetUninitializedObject(ListenerType)
         ListenerType.GetMethod(methodName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(listener, args)
     End Sub

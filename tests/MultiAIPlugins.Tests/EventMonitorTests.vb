@@ -1,6 +1,3 @@
-Imports System.Reflection
-Imports System.Runtime.Serialization
-
 ''' <summary>
 ''' Event monitor: the alarm message of the ASM300 listener, and an alarm's status change and
 ''' action sent to an AI server on this machine. The report groupings, the common CSV and HTML
@@ -31,10 +28,8 @@ Public Class EventMonitorTests
         Dim handler As EventHandler(Of EventInfoArgs) = Sub(sender, e) received.TrySetResult(e.EventInfo)
         AddHandler EventMonitorAgent.GetInstance.EventNotification, handler
         Try
-            Dim listenerType = GetType(ElviVex.Plugins.MultiAIPlugins.Plugin).Assembly.GetType("ElviVex.Plugins.MultiAIPlugins.ASM300EventListenner")
-            Dim listener = FormatterServices.GetUninitializedObject(listenerType)
-            listenerType.GetMethod("SendLiveAlarm", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(listener, New Object() {"3", "127.0.0.1",
-                "EVENTTIME=2026-01-02T03:04:05.000Z GUID=cam-9 ALERTNAME=Intrusion IP=127.0.0.9 IMG1NAME=v.jpg DCTPATH=/tmp/v.jpg OBJECT=person AREA=2 CH=3 LIKELIHOOD=0.8"})
+            ASM300HostTests.CallListener("SendLiveAlarm", "3", "127.0.0.1",
+                "EVENTTIME=2026-01-02T03:04:05.000Z GUID=cam-9 ALERTNAME=Intrusion IP=127.0.0.9 IMG1NAME=v.jpg DCTPATH=/tmp/v.jpg OBJECT=person AREA=2 CH=3 LIKELIHOOD=0.8")
             Assert.True(received.Task.Wait(5000))
         Finally
             RemoveHandler EventMonitorAgent.GetInstance.EventNotification, handler
