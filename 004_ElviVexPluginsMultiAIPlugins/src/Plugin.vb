@@ -17,10 +17,13 @@ Public Class Plugin
     Implements ASM300PluginSDK.IASM300Plugin2
 
     ''' <summary>
-    ''' PluginName is RecordingSearchPlugin for Recording plugin running in i-Pro Active Guard
-    ''' PluginName is EventMonitorPlugin for EventMonitor plugin running in i-Pro Active Guard
+    ''' The role follows the folder the plug-in's DLL is installed in, read once when the host first
+    ''' touches the entry: "...\SubPlugins\RecordingSearchPlugin" gives RecordingSearchPlugin,
+    ''' "...\SubPlugins\EventMonitorPlugin" gives EventMonitorPlugin, any other folder MultiAIPlugin
+    ''' (the launcher, whose SubPlugins lists the two). The separator is read as "\" on any system.
     ''' </summary>
-    Public Shared PluginName As String = "EventMonitorPlugin"
+    Private Shared ReadOnly InstallFolder As String = IO.Path.GetDirectoryName(GetType(Plugin).Assembly.Location).Replace(IO.Path.DirectorySeparatorChar, "\"c)
+    Public Shared PluginName As String = If(InstallFolder.EndsWith(AppConstant.PluginRecordingSearchPath), AppConstant.PluginRecordingSearch, If(InstallFolder.EndsWith(AppConstant.PluginEventMonitorPath), AppConstant.PluginEventMonitor, AppConstant.PluginMultiAI))
     Public Shared Property CultureLanguge As String
     Public Shared Property PluginSDK As PluginSDKAPI
     Public Shared IsPluginAlreadyLoaded As Boolean = False

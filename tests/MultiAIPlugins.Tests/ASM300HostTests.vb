@@ -1,8 +1,9 @@
+Imports System.IO
 Imports System.Reflection
 Imports System.Runtime.Serialization
 
 ''' <summary>
-''' The ASM300 host's side as the plug-in reads it: ASM300Service over the host SDK (the stand-in in
+''' The ASM300 host's side as the plug-in reads it: the entry's role by its install folder, ASM300Service over the host SDK (the stand-in in
 ''' stubs/, filled here as the host would be), and the alarm listener's parsing of the KEY=value alarm
 ''' messages the native MediaControl library hands it.
 ''' </summary>
@@ -59,6 +60,46 @@ Public Class ASM300HostTests
     Public Sub NoUserKnownToTheHostGivesAnEmptyUserName()
         Assert.Equal(String.Empty, ASM300Service.CurrentUser())
     End Sub
+
+    ''' <summary>
+    ''' The built plug-in placed in each install folder and created there in a domain of its own, as
+    ''' the host creates the entry (a MarshalByRefObject); the host reads its role from the properties.
+    ''' </summary>
+    <Fact>
+    Public Sub InstallFolderDecidesTheRoleTheHostReads()
+        Dim root = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Try
+            For Each subPlugin In {"EventMonitorPlugin", "RecordingSearchPlugin"}
+                Dim entry = EntryInstalledIn(Path.Combine(root, "SubPlugins", subPlugin))
+                Assert.Equal(subPlugin, entry.Name)
+                Assert.Equal(subPlugin, entry.ProductName)
+                Assert.Equal({String.Empty}, entry.SubPlugins)
+            Next
+
+            Dim launcher = EntryInstalledIn(Path.Combine(root, "Plugins", "MultiAI"))
+            Assert.Equal({"EventMonitorPlugin", "RecordingSearchPlugin"}, launcher.SubPlugins)
+            Assert.DoesNotContain(launcher.Name, launcher.SubPlugins)
+            Assert.DoesNotContain(launcher.ProductName, launcher.SubPlugins)
+        Finally
+            For Each domain In Domains
+                AppDomain.Unload(domain)
+            Next
+            Directory.Delete(root, True)
+        End Try
+    End Sub
+
+    Private ReadOnly Domains As New List(Of AppDomain)
+
+    Private Function EntryInstalledIn(folder As String) As IASM300Plugin2
+        Directory.CreateDirectory(folder)
+        For Each dll In {GetType(ElviVex.Plugins.MultiAIPlugins.Plugin).Assembly.Location, GetType(IASM300Plugin2).Assembly.Location}
+            File.Copy(dll, Path.Combine(folder, Path.GetFileName(dll)))
+        Next
+        Dim domain = AppDomain.CreateDomain(folder, Nothing, New AppDomainSetup With {.ApplicationBase = folder})
+        Domains.Add(domain)
+        Return CType(domain.CreateInstanceFromAndUnwrap(Path.Combine(folder, Path.GetFileName(GetType(ElviVex.Plugins.MultiAIPlugins.Plugin).Assembly.Location)),
+                                                        GetType(ElviVex.Plugins.MultiAIPlugins.Plugin).FullName), IASM300Plugin2)
+    End Function
 
     Private Shared ReadOnly ListenerType As Type = GetType(ElviVex.Plugins.MultiAIPlugins.Plugin).Assembly.GetType("ElviVex.Plugins.MultiAIPlugins.ASM300EventListenner")
 

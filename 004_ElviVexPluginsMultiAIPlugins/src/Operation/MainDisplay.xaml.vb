@@ -105,6 +105,10 @@ Partial Public Class MainDisplay
                 AddHandler recordingSearchPlugin.OnHandleGetIntPtr, AddressOf GetIntPtr
                 PluginGrid.Children.Add(recordingSearchPlugin)
             End If
+            ' The launcher role shows the tile that runs either sub-plug-in through the host.
+            If Plugin.PluginName = AppConstant.PluginMultiAI Then
+                PluginGrid.Children.Add(New MultiAIPlugin())
+            End If
             DataContext = _ViewModel
         Catch ex As Exception
             Logger.WriteException(ex, Reflection.MethodBase.GetCurrentMethod().Name)
