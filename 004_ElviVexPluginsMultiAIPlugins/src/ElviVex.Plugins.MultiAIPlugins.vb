@@ -103,9 +103,7 @@ Public Class BaseDetectItem
 
     Private _IsRepresentiveImage As Boolean
     ''' <summary>
-    ''' This setter raises no PropertyChanged, so a bound view only picks up a new value when
-    ''' the binding is re-evaluated for some other reason. The same applies to every property
-    ''' below it in this class.
+    ''' Notifies, so the registration dialog's star follows "set as representative".
     ''' </summary>
     Public Property IsRepresentiveImage As Boolean
         Get
@@ -113,10 +111,16 @@ Public Class BaseDetectItem
         End Get
         Set(Value As Boolean)
             _IsRepresentiveImage = Value
+            OnPropertyChanged("IsRepresentiveImage")
         End Set
     End Property
 
     Private _IsRegisteredItem As Boolean
+    ''' <summary>
+    ''' This setter raises no PropertyChanged, so a bound view only picks up a new value when
+    ''' the binding is re-evaluated for some other reason. The same applies to every property
+    ''' below it in this class.
+    ''' </summary>
     Public Property IsRegisteredItem As Boolean
         Get
             Return _IsRegisteredItem
@@ -198,6 +202,15 @@ Public Class BaseDetectItem
         Set(Value As String)
             _Score = Value
         End Set
+    End Property
+
+    ''' <summary>
+    ''' True when the item carries a score, so a face tile shows it as its similarity.
+    ''' </summary>
+    Public ReadOnly Property IsVisibleSimilarity As Boolean
+        Get
+            Return Not String.IsNullOrEmpty(_Score)
+        End Get
     End Property
 
     Private _UpshotScore As String

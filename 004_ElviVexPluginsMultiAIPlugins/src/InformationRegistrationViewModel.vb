@@ -396,6 +396,33 @@ Public Class InformationRegistrationViewModel
             _CurrentServerIPAddress = value
         End Set
     End Property
+    ''' <summary>
+    ''' The id of the entry being edited, shown in the File Id field; empty for a new registration.
+    ''' </summary>
+    Public ReadOnly Property MatchingListId() As String
+        Get
+            Return Me._MatchingListId
+        End Get
+    End Property
+    Private _NotUseNameFlag As Boolean
+    ''' <summary>
+    ''' The "no Japanese" check box: while it is on, the second name field is disabled.
+    ''' </summary>
+    Public Property NotUseNameFlag() As Boolean
+        Get
+            Return Me._NotUseNameFlag
+        End Get
+        Set(ByVal value As Boolean)
+            Me._NotUseNameFlag = value
+            OnPropertyChanged("NotUseNameFlag")
+            OnPropertyChanged("IsNotCheckedNoUseName")
+        End Set
+    End Property
+    Public ReadOnly Property IsNotCheckedNoUseName() As Boolean
+        Get
+            Return Not Me._NotUseNameFlag
+        End Get
+    End Property
 
 #End Region
 #Region "Contructor"
