@@ -79,5 +79,6 @@ Public Class CheckableObservableCollection(Of T)
     End Property
     Friend Sub Refresh()
         _IsSelected.Refresh()
+        OnPropertyChanged(New PropertyChangedEventArgs("TotalItemSelected"))
     End Sub
 End Class
