@@ -24,60 +24,52 @@ Public Class WatchlistTests
         Return Task.CompletedTask
     End Function
 
-    ' PeoplewatchlistViewModel.SaveDataChanged: a list without id is created, a saved one updated
-    ' by its id; GetPeopleMatchingFromServer lists them; DeleteItemPeopleWatchlist deletes by id.
+    ' The people and vehicle watchlist view models' SaveDataChanged: a list without id is created, a
+    ' saved one updated by its id; each section lists only its own lists; deleting goes by section and id.
+    ' The requests are built as their CreateBodyContentRequest does: both view models hold WPF types in their fields, which Mono cannot load.
     <Fact>
-    Public Sub PeopleWatchlistCreatedUpdatedListedAndDeleted()
-        Dim request As New SetMatchingRequest With {.SectionPeople = New SectionPeopleSetRequest With {
+    Public Sub PeopleAndVehicleWatchlistsCreatedUpdatedListedAndDeleted()
+        Dim people As New SetMatchingRequest With {.SectionPeople = New SectionPeopleSetRequest With {
             .MatchingListName = "Suspicious People 01", .Gender = "male", .UpperColor = "red",
             .Cameras = New List(Of CameraSectionItem) From {New CameraSectionItem With {.SrvId = "1", .CameraID = "c1"}},
             .DeleteType = "stop-matching", .MatchingStatus = "enable", .Similarity = "middle"}}
-        Dim created = RequestAPI.GetInstance().SetMatchingList(request)
-        Assert.Equal("true", created.StatusBody.Status)
-        Dim id = created.ResultBody.MatchingListID
-
-        request.SectionPeople.MatchingListName = "Staff entrance"
-        Dim updated As SetMatchingResponse = RequestAPI.GetInstance().UpdateMatchingList(request, id)
-        Assert.Equal("true", updated.StatusBody.Status)
-
-        Dim listed = RequestAPI.GetInstance().GetPeopleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList.Single()
-        Assert.Equal(id, listed.matching_list_id)
-        Assert.Equal("Staff entrance", listed.MatchingListName)
-        Assert.Equal("red", listed.UpperColor)
-        Assert.Equal("c1", listed.Cameras.Single().CameraID)
-
-        Assert.NotNull(RequestAPI.GetInstance().DeleteMatchingList(ElviVex.Plugins.MultiAIPlugins.Constants.SystemType.People.ToString.ToLower, id))
-        Assert.Empty(RequestAPI.GetInstance().GetPeopleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
-        ' Deleting it again is refused by the server and comes back as Nothing.
-        Assert.Null(RequestAPI.GetInstance().DeleteMatchingList("people", id))
-    End Sub
-
-    ' VehiclewatchlistViewModel: the same save, list and delete with the vehicle section; the
-    ' people lists are not listed among the vehicle ones.
-    <Fact>
-    Public Sub VehicleWatchlistCreatedUpdatedListedAndDeleted()
-        RequestAPI.GetInstance().SetMatchingList(New SetMatchingRequest With {.SectionPeople = New SectionPeopleSetRequest With {.MatchingListName = "People"}})
-        Dim request As New SetMatchingRequest With {.SectionVehicle = New SectionVehicleSetRequest With {
+        Dim vehicle As New SetMatchingRequest With {.SectionVehicle = New SectionVehicleSetRequest With {
             .MatchingListName = "Suspicious Vehicle 01", .VehicleType = "sedan", .VehicleColor = "white"}}
-        Dim id = RequestAPI.GetInstance().SetMatchingList(request).ResultBody.MatchingListID
+        Dim created = RequestAPI.GetInstance().SetMatchingList(people)
+        Assert.Equal("true", created.StatusBody.Status)
+        Dim peopleId = created.ResultBody.MatchingListID
+        Dim vehicleId = RequestAPI.GetInstance().SetMatchingList(vehicle).ResultBody.MatchingListID
 
-        request.SectionVehicle.VehicleColor = "black"
-        Dim updated As SetMatchingResponse = RequestAPI.GetInstance().UpdateMatchingList(request, id)
+        people.SectionPeople.MatchingListName = "Staff entrance"
+        vehicle.SectionVehicle.VehicleColor = "black"
+        Dim updated As SetMatchingResponse = RequestAPI.GetInstance().UpdateMatchingList(people, peopleId)
         Assert.Equal("true", updated.StatusBody.Status)
-
-        Dim listed = RequestAPI.GetInstance().GetVehicleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList.Single()
-        Assert.Equal("black", listed.VehicleColor)
-        Assert.Equal("sedan", listed.VehicleType)
-        Dim sent = _Server.Requests.Last(Function(r) r.Key = "PUT /ai/v1.0/matchinglist/" & id)
+        updated = RequestAPI.GetInstance().UpdateMatchingList(vehicle, vehicleId)
+        Assert.Equal("true", updated.StatusBody.Status)
+        Dim sent = _Server.Requests.Last(Function(r) r.Key = "PUT /ai/v1.0/matchinglist/" & vehicleId)
         Assert.Equal("9999", CStr(sent.Value("srv_id")))
 
-        Assert.NotNull(RequestAPI.GetInstance().DeleteMatchingList(ElviVex.Plugins.MultiAIPlugins.Constants.SystemType.Vehicle.ToString.ToLower, id))
+        Dim listedPeople = RequestAPI.GetInstance().GetPeopleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList.Single()
+        Assert.Equal(peopleId, listedPeople.matching_list_id)
+        Assert.Equal("Staff entrance", listedPeople.MatchingListName)
+        Assert.Equal("red", listedPeople.UpperColor)
+        Assert.Equal("c1", listedPeople.Cameras.Single().CameraID)
+        Dim listedVehicle = RequestAPI.GetInstance().GetVehicleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList.Single()
+        Assert.Equal("black", listedVehicle.VehicleColor)
+        Assert.Equal("sedan", listedVehicle.VehicleType)
+
+        Assert.NotNull(RequestAPI.GetInstance().DeleteMatchingList(ElviVex.Plugins.MultiAIPlugins.Constants.SystemType.People.ToString.ToLower, peopleId))
+        Assert.Empty(RequestAPI.GetInstance().GetPeopleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
+        Assert.Single(RequestAPI.GetInstance().GetVehicleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
+        ' Deleting it again is refused by the server and comes back as Nothing.
+        Assert.Null(RequestAPI.GetInstance().DeleteMatchingList("people", peopleId))
+        Assert.NotNull(RequestAPI.GetInstance().DeleteMatchingList(ElviVex.Plugins.MultiAIPlugins.Constants.SystemType.Vehicle.ToString.ToLower, vehicleId))
         Assert.Empty(RequestAPI.GetInstance().GetVehicleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
-        Assert.Single(RequestAPI.GetInstance().GetPeopleWatchlist(New GetMatchingRequest()).ResultBody.MatchingList)
     End Sub
 
     ' InformationRegistrationViewModel.SaveData: one face section with a shared new id, the
     ' detected face as representative image; on another server the id is looked up first.
+    ' The section is built as its CreateFaceRegisteredItemRequest does: the view model and its face tiles hold WPF images in their fields, which Mono cannot load.
     <Fact>
     Public Async Function PersonRegisteredWithFaceImage() As Task
         Dim face = Convert.ToBase64String(New Byte() {&HFF, &HD8, &HFF, &HE0, 1, 2, 3})
