@@ -54,9 +54,9 @@ Public Class PluginMenuControl
 
         ' A new dialog is built on every click and replaces the previous reference.
         UpdateSoftwareControl = New UpdateSoftware()
-        Dim ActiveGuardserver = AIPluginViewModel.VersionSettingItem.ActiveGuardserver
-        Dim ActiveGuardPlugin = AIPluginViewModel.VersionSettingItem.ActiveGuardPlugin
-        ' These Split calls throw if any VersionSettingItem version string is Nothing.
+        ' Versions not known (user not an administrator; no item while no AI server is connected) show empty.
+        Dim ActiveGuardserver = If(AIPluginViewModel.VersionSettingItem?.ActiveGuardserver, String.Empty)
+        Dim ActiveGuardPlugin = If(AIPluginViewModel.VersionSettingItem?.ActiveGuardPlugin, String.Empty)
         Dim ActiveGuardserverSplit = ActiveGuardserver.Split("."c)
         Dim ActiveGuardPluginSplit = ActiveGuardPlugin.Split("."c)
         If ActiveGuardserverSplit.Length > 3 Then
@@ -66,8 +66,8 @@ Public Class PluginMenuControl
             ActiveGuardPlugin = String.Join(".", ActiveGuardPluginSplit.Take(ActiveGuardPluginSplit.Length - 1).ToArray())
         End If
 
-        Dim ActiveGuardPluginLatest = AIPluginViewModel.VersionSettingItem.ActiveGuardPluginLatest
-        Dim ActiveGuardserverLatest = AIPluginViewModel.VersionSettingItem.ActiveGuardserverLatest
+        Dim ActiveGuardPluginLatest = If(AIPluginViewModel.VersionSettingItem?.ActiveGuardPluginLatest, String.Empty)
+        Dim ActiveGuardserverLatest = If(AIPluginViewModel.VersionSettingItem?.ActiveGuardserverLatest, String.Empty)
 
         Dim ActiveGuardserverLatestSplit = ActiveGuardserverLatest.Split("."c)
         Dim ActiveGuardPluginLatestSplit = ActiveGuardPluginLatest.Split("."c)
@@ -80,11 +80,11 @@ Public Class PluginMenuControl
 
         Dim PluginNewest = False
         ' CompareVersion gets the untrimmed values straight from VersionSettingItem.
-        If (Utilities.CompareVersion(AIPluginViewModel.VersionSettingItem.ActiveGuardPlugin, AIPluginViewModel.VersionSettingItem.ActiveGuardPluginLatest)) = True Then
+        If (Utilities.CompareVersion(AIPluginViewModel.VersionSettingItem?.ActiveGuardPlugin, AIPluginViewModel.VersionSettingItem?.ActiveGuardPluginLatest)) = True Then
             PluginNewest = True
         End If
         Dim ServerNewest = False
-        If (Utilities.CompareVersion(AIPluginViewModel.VersionSettingItem.ActiveGuardserver, AIPluginViewModel.VersionSettingItem.ActiveGuardserverLatest)) = True Then
+        If (Utilities.CompareVersion(AIPluginViewModel.VersionSettingItem?.ActiveGuardserver, AIPluginViewModel.VersionSettingItem?.ActiveGuardserverLatest)) = True Then
             ServerNewest = True
         End If
         ' When at least one flag is True, only the sides whose flag is True show their versions,

@@ -606,13 +606,13 @@ Public Module Utilities
 #Region "Passwords"
     ' The setting files keep each password encrypted with AES-256 and a salt stored beside it:
     ' the key is the SHA-256 of the salt, and the text is base64 of a random IV followed by the
-    ' CBC/PKCS7 cipher text of the UTF-8 password.
+    ' CBC/PKCS7 cipher text of the UTF-8 password. Nothing (a new server has no salt yet) counts as "".
 
     Public Function AES256Encrypt(plainText As String, salt As String) As String
         Using aes As Aes = Aes.Create(), sha As SHA256 = SHA256.Create()
-            aes.Key = sha.ComputeHash(Encoding.UTF8.GetBytes(salt))
+            aes.Key = sha.ComputeHash(Encoding.UTF8.GetBytes(If(salt, String.Empty)))
             aes.GenerateIV()
-            Dim plainBytes = Encoding.UTF8.GetBytes(plainText)
+            Dim plainBytes = Encoding.UTF8.GetBytes(If(plainText, String.Empty))
             Using encryptor = aes.CreateEncryptor()
                 Dim cipherBytes = encryptor.TransformFinalBlock(plainBytes, 0, plainBytes.Length)
                 Return Convert.ToBase64String(aes.IV.Concat(cipherBytes).ToArray())
@@ -627,7 +627,7 @@ Public Module Utilities
         Try
             Dim data = Convert.FromBase64String(cipherText)
             Using aes As Aes = Aes.Create(), sha As SHA256 = SHA256.Create()
-                aes.Key = sha.ComputeHash(Encoding.UTF8.GetBytes(salt))
+                aes.Key = sha.ComputeHash(Encoding.UTF8.GetBytes(If(salt, String.Empty)))
                 aes.IV = data.Take(16).ToArray()
                 Using decryptor = aes.CreateDecryptor()
                     Return Encoding.UTF8.GetString(decryptor.TransformFinalBlock(data, 16, data.Length - 16))

@@ -70,6 +70,10 @@ Public Class SetupTests
         Assert.Empty(Await ASMPluginSetting.GetSettingsAttributeAsync())
         Assert.True(Await PluginConfigUtils.LoadAuthenticate())
         Assert.Empty(PluginConfigUtils.AIServerConnections)
+        ' A server just added (AddNewAIServerConnection → OnServerConnectionChanged) has no salt yet,
+        ' the recorder's item no password either: both are encrypted as they are.
+        Assert.NotEmpty(Utilities.AES256Encrypt(String.Empty, Nothing))
+        Assert.NotEmpty(Utilities.AES256Encrypt(Nothing, Nothing))
 
         ' The PluginData folder does not exist yet: the first save makes it.
         Assert.True(Await ASMPluginSetting.SaveAttributeSettingsAsync(New List(Of SettingInfo) From {
