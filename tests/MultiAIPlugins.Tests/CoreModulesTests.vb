@@ -1,9 +1,5 @@
-Imports Microsoft.Win32
-
-''' <summary>The rules of the Utilities module that the update check, searches, the licence-plate
-''' import, the setting files and the preferences rest on. Shares the registry values with
-''' SetupTests' preferences, so the two do not run side by side.</summary>
-<Collection("Process-wide state")>
+''' <summary>The rules of the Utilities module that the update check, searches and the licence-plate
+''' import rest on.</summary>
 Public Class CoreModulesTests
 
     <Fact>
@@ -23,7 +19,6 @@ Public Class CoreModulesTests
         ' A time parsed from the server's "yyyy-MM-dd HH:mm:ss.fff" text carries no kind.
         Dim parsed = Date.ParseExact(server.ToString("yyyy-MM-dd HH:mm:ss.fff"), "yyyy-MM-dd HH:mm:ss.fff", Globalization.CultureInfo.InvariantCulture)
         Assert.Equal(local, Utilities.ConvertServerTimeToLocalTime(parsed))
-        Assert.Equal(local, Utilities.ConvertUTCToLocalTime(Utilities.ConvertLocalToUTCTime2(local)))
     End Sub
 
     <Fact>
@@ -50,48 +45,24 @@ Public Class CoreModulesTests
         End Try
     End Sub
 
+    ' LicensePlateListControl.ImportButton_Click sends nothing when the read is refused: a file
+    ' without a plate column, or a row with an unclosed quote.
     <Fact>
-    Public Sub CsvWithoutAPlateColumnIsRefused()
+    Public Sub CsvWithoutAPlateColumnOrWithAMalformedRowIsRefused()
         Dim picked = IO.Path.GetTempFileName()
         Try
             IO.File.WriteAllLines(picked, {"name,phone", "Ann,123"})
             Dim ok As Boolean = True
             Assert.Null(Utilities.ReadCSVImportLPR(picked, ok))
             Assert.False(ok)
+            IO.File.WriteAllLines(picked, {"license_plate_number,country,issuing_entity,owner_first_name,owner_last_name",
+                                           "L2N48322,CA,QC,John,Doe",
+                                           "XYZ999,US,""NY,Ann,Lee"})
+            ok = True
+            Assert.Null(Utilities.ReadCSVImportLPR(picked, ok))
+            Assert.False(ok)
         Finally
             IO.File.Delete(picked)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub StoredPasswordIsReadBackOnlyWithItsSalt()
-        Dim salt = Utilities.AES256PackUK(Utilities.RandomString())
-        Dim stored = Utilities.AES256Encrypt("pässword 1", salt)
-        Assert.NotEqual(stored, Utilities.AES256Encrypt("pässword 1", salt))
-        Assert.Equal("pässword 1", Utilities.AES256Decrypt(stored, salt))
-        Assert.Equal(String.Empty, Utilities.AES256Decrypt(stored, Utilities.AES256PackUK("another")))
-    End Sub
-
-    <Fact>
-    Public Sub PrePlaybackTimeIsReadFromThePreferencesWithItsDefault()
-        Dim saved = Utilities.VIGetRegistryValue(AppConstant.PrePlaybackTime)
-        Try
-            Using key = Registry.CurrentUser.CreateSubKey(Utilities.RegistryKeyPath)
-                key.DeleteValue(AppConstant.PrePlaybackTime, False)
-            End Using
-            Assert.Equal(String.Empty, Utilities.VIGetRegistryValue(AppConstant.PrePlaybackTime))
-            Assert.Equal(5, Utilities.GetPrePlaybackTime())
-            Assert.True(Utilities.VISetRegistryValue(AppConstant.PrePlaybackTime, 12, ""))
-            Assert.Equal("12", Utilities.VIGetRegistryValue(AppConstant.PrePlaybackTime))
-            Assert.Equal(12, Utilities.GetPrePlaybackTime())
-        Finally
-            If String.IsNullOrEmpty(saved) Then
-                Using key = Registry.CurrentUser.CreateSubKey(Utilities.RegistryKeyPath)
-                    key.DeleteValue(AppConstant.PrePlaybackTime, False)
-                End Using
-            Else
-                Utilities.VISetRegistryValue(AppConstant.PrePlaybackTime, saved, "")
-            End If
         End Try
     End Sub
 

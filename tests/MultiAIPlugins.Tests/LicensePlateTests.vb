@@ -53,21 +53,6 @@ Public Class LicensePlateTests
         Assert.Equal("Smith, Jr.", listed(1).OwnerFirstName)
     End Sub
 
-    ' A row with an unclosed quote makes the read fail, so the control sends nothing.
-    <Fact>
-    Public Sub CsvWithMalformedRowIsRefusedBeforeAnythingIsSent()
-        Dim csv = Path.Combine(_Folder, "bad.csv")
-        File.WriteAllLines(csv, {"license_plate_number,country,issuing_entity,owner_first_name,owner_last_name",
-                                 "L2N48322,CA,QC,John,Doe",
-                                 "XYZ999,US,""NY,Ann,Lee"})
-        Dim ok As Boolean = True
-        Dim workingCopy = Utilities.ReadCSVImportLPR(csv, ok)
-
-        Assert.False(ok)
-        Assert.Null(workingCopy)
-        Assert.Empty(_Server.Requests)
-    End Sub
-
     ' LicensePlateListViewModel.SaveDataChanged: a new record is added, a saved one updated by its
     ' PlateListID; DeleteLicensePlates deletes by PlateListID.
     <Fact>

@@ -92,13 +92,17 @@ Public Class SetupTests
         Dim selected = PluginConfigUtils.AIConnectionSetting
         Assert.Equal("Server B", selected.ServerName)
         Assert.Equal("pässword 1", Utilities.AES256Decrypt(selected.Password, selected.Salt))
+        ' Each save encrypts anew, and only the stored salt reads the password back.
+        Assert.NotEqual(selected.Password, Utilities.AES256Encrypt("pässword 1", selected.Salt))
+        Assert.Equal(String.Empty, Utilities.AES256Decrypt(selected.Password, Utilities.AES256PackUK("another")))
         ' Saving the setup page did not take the attribute settings with it.
         Assert.Contains("owner", Assert.Single(Await ASMPluginSetting.GetSettingsAttributeAsync()).CharData)
     End Function
 
     ' PreferenceControl.SaveButton_Click → PreferenceViewModel.SaveConfig; the window reads them with
-    ' LoadConfig when it opens. (The time and port setters show WPF messages on bad input, so those
-    ' values are checked as written by the first LoadConfig.)
+    ' LoadConfig when it opens, the players the pre-playback time with Utilities.GetPrePlaybackTime.
+    ' (The time and port setters can show a WPF message, so Mono can't run them: the time is stored
+    ' in the registry as they store it.)
     <Fact>
     Public Sub PreferencesAreSavedAndReadBack()
         Using key = Registry.CurrentUser.CreateSubKey(Utilities.RegistryKeyPath)
@@ -106,6 +110,7 @@ Public Class SetupTests
                 key.DeleteValue(name, False)
             Next
         End Using
+        Assert.Equal(5, Utilities.GetPrePlaybackTime())
         Dim preferences = PreferenceViewModel.GetInstance()
         preferences.LoadConfig()
         Assert.Equal("5", preferences.StartPlaybackTime)
@@ -119,6 +124,7 @@ Public Class SetupTests
         preferences.IsPopupDisplayReceiveAlarm = False
         preferences.ShowLatestAlarm = True
         Assert.True(preferences.SaveConfig())
+        Assert.True(Utilities.VISetRegistryValue(AppConstant.PrePlaybackTime, 12, ""))
 
         preferences.SelectedOption = 0
         preferences.IsMultiServerLiveAlarm = False
@@ -129,8 +135,8 @@ Public Class SetupTests
         Assert.True(preferences.IsMultiServerLiveAlarm)
         Assert.False(preferences.IsPopupDisplayReceiveAlarm)
         Assert.True(preferences.ShowLatestAlarm)
-        Assert.Equal("5", preferences.StartPlaybackTime)
-        Assert.Equal(5, Utilities.GetPrePlaybackTime())
+        Assert.Equal("12", preferences.StartPlaybackTime)
+        Assert.Equal(12, Utilities.GetPrePlaybackTime())
     End Sub
 
     ' The setup page's user and module levels, as UserManagementViewModel.CreateSettings writes them
@@ -171,6 +177,7 @@ Public Class SetupTests
         Using server As New LocalAIServer(Function(route, body) "<xml_data><ASM300plugin_global>1.7.0.0</ASM300plugin_global><ActiveGuardserver_ASM300>1.6.0.1</ActiveGuardserver_ASM300></xml_data>")
             Utilities.VISetRegistryValue(AppConstant.LatestVersionUrl, $"http://127.0.0.1:{server.Port}/LatestVersion.xml", "")
 
+            ' Built by hand: SettingNotificationUpgradeVersion fetches after RequestAPI.GetSystemInfo, which Mono can't send.
             Dim latest = AIPluginViewModel.ExtractLatestVersionItem(New HttpWebRequestV2().GetRequestWithQueryParameter(Utilities.VIGetRegistryValue(AppConstant.LatestVersionUrl)))
             Assert.Equal("1.7.0.0", latest.ASM300plugin_global)
             Assert.Equal("1.6.0.1", latest.ActiveGuardserver_ASM300)

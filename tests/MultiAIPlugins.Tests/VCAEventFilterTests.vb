@@ -2,11 +2,11 @@ Imports ElviVex.PluginSDK
 Imports Elvivex.LIB
 
 ''' <summary>
-''' Files brought into the build with issue 16: the VI VCA event search's filter, built from the
-''' cameras the VI host knows (ClientPlugin's data store).
+''' The VI VCA event search's filter, built from the cameras the VI host knows (ClientPlugin's data
+''' store).
 ''' </summary>
 <Collection("Process-wide state")>
-Public Class RemainingFilesTests
+Public Class VCAEventFilterTests
 
     Private Shared Function Camera(model As String, ParamArray rules As String()) As LibCamera
         Dim cam As New LibCamera With {.IPCType = New IPCType With {.Model = model}}
