@@ -73,6 +73,7 @@ Public Class EventMonitorControl
     ''' VI playback tab: plays the first camera's recorder from startTime in the container.
     ''' </summary>
     Public Sub EventMonitor_GetVIPlaybackVideoPlayer(cameras As List(Of Integer), container As Panel, startTime As DateTime, endTime As DateTime, ByRef videoController As ElviVex.PluginSDK.IRecordedVideoController, ByRef videoStatus As ElviVex.PluginSDK.IRecordedVideoStatus, graphicsObjectID As Integer, isNewTab As Boolean)
+        VI_MultiAIPlugins.IsPlaybackFromPlugin = True
         container.Children.Add(VIPlayBackWindow.CreateRecorderPlayer(_ViewModel.ConvertToCameraInfo(CStr(cameras(0)), False), startTime))
     End Sub
 
@@ -88,7 +89,8 @@ Public Class EventMonitorControl
         Try
             ' Plugin.IsPluginAlreadyLoaded is shared state. Once it is set, later instances skip
             ' every subscription below, including the Loaded handler that starts
-            ' _InitializeScreen, so only the first instance builds its screen this way.
+            ' _InitializeScreen, so only the first instance builds its screen this way (the VI
+            ' workspace clears the flag before it builds its control).
             If Not Plugin.IsPluginAlreadyLoaded Then
                 Application.Current.Dispatcher.Invoke(New Action(Sub()
 

@@ -101,6 +101,8 @@ Public Class PluginEventMonitorWorkspace
                 Dim currentLoginUser = ResponseWrapper.GetCurrentLoginUser()
                 Dim allCameraPermission = UserPermissionUtils.GetAllCameraPermission()
                 Dim allResourcePermission = UserPermissionUtils.GetAllResourcesPermission()
+                ' Each workspace builds its own screen (in ASM300 only the first control does).
+                Plugin.IsPluginAlreadyLoaded = False
                 _EventMonitor = New EventMonitorControl(currentLoginUser)
                 AddHandler _EventMonitor.ReleaseMemoryPlugin, AddressOf ReleaseMemoryPluginWorkspace
                 AddHandler Me.OnFaceWatchlistDataChanged, AddressOf _EventMonitor.FaceWatchlistDataChanged

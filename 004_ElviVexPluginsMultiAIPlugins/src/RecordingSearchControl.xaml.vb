@@ -93,10 +93,11 @@ Public Class RecordingSearchControl
 
     ''' <summary>
     ''' Genetec page's view. The page has already set the shared Genetec fields (workspace, engine);
-    ''' the view model is built by UserControl_Loaded.
+    ''' the view model is built by UserControl_Loaded, for each page opened.
     ''' </summary>
     Sub New(ByVal workspace As Genetec.Sdk.Workspace.Workspace)
         InitializeComponent()
+        Plugin.IsPluginAlreadyLoaded = False
         SploadingModel.Visibility = Visibility.Visible
         PopupMessage.Placement = Primitives.PlacementMode.Top
         PopupMessage.PlacementTarget = GridMain
@@ -108,6 +109,7 @@ Public Class RecordingSearchControl
     ''' </summary>
     Sub New(ByVal attributes As List(Of HighScoreAttribute), currentLoginUser As String, isSetSimilarityToLow As Boolean)
         InitializeComponent()
+        Plugin.IsPluginAlreadyLoaded = False
         Using source As CancellationTokenSource = New CancellationTokenSource()
             Task.Factory.StartNew(Sub()
                                       Me.Dispatcher.Invoke(Sub()
@@ -158,6 +160,7 @@ Public Class RecordingSearchControl
     ''' </summary>
     Sub New(currentLoginUser As String)
         Me.New()
+        Plugin.IsPluginAlreadyLoaded = False
     End Sub
 
     ''' <summary>
@@ -169,6 +172,7 @@ Public Class RecordingSearchControl
     ''' VI playback tab: plays the first camera's recorder from startTime in the container.
     ''' </summary>
     Public Sub GetVIPlaybackVideoPlayer(cameras As List(Of Integer), container As Panel, startTime As DateTime, endTime As DateTime, ByRef videoController As ElviVex.PluginSDK.IRecordedVideoController, ByRef videoStatus As ElviVex.PluginSDK.IRecordedVideoStatus, graphicsObjectID As Integer, isNewTab As Boolean)
+        VI_MultiAIPlugins.IsPlaybackFromPlugin = True
         container.Children.Add(VIPlayBackWindow.CreateRecorderPlayer(_ViewModel.ConvertToCameraInfo(CStr(cameras(0)), False), startTime))
     End Sub
 
@@ -178,9 +182,10 @@ Public Class RecordingSearchControl
 
 #Region "Initialize screen"
     ''' <summary>
-    ''' Only the first control loaded in the process builds the view model through the background
-    ''' worker. The handler is removed after the first run, so re-adding the control to the tree
-    ''' does not rebuild it.
+    ''' In ASM300 only the first control loaded in the process builds the view model through the
+    ''' background worker; the VI and Genetec constructors clear the flag, so each of their controls
+    ''' builds its own. The handler is removed after the first run, so re-adding the control to the
+    ''' tree does not rebuild it.
     ''' </summary>
     Private Sub UserControl_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         Try

@@ -4,8 +4,10 @@ Imports ElviVex.PluginSDK
 Imports Elvivex.LIB
 
 ''' <summary>
-''' The VI host's part: it creates the entry and passes it server events (HandleServerEvent), built
-''' here from the stand-in's types. What reaches EventMonitorAgent's listeners is checked.
+''' The VI host's part: it creates the entry, starts a workspace and passes the entry server events
+''' (HandleServerEvent), built here from the stand-in's types. What reaches EventMonitorAgent's
+''' listeners and the user and rights the shared screens get are checked. The recorded-video actions
+''' can't be read under Mono: their getter builds PlaybackFullScreenAction, which holds a WPF control.
 ''' </summary>
 <Collection("Process-wide state")>
 Public Class VIHostTests
@@ -42,6 +44,37 @@ Public Class VIHostTests
         End Try
     End Function
 
+    ''' <summary>
+    ''' A workspace's Invoke, up to its WPF control: the login user and the camera rights, which the
+    ''' plug-in reads through ASM300Service from the users and commands the host SDK holds.
+    ''' </summary>
+    <Fact>
+    Public Sub VIStartGivesTheScreensTheHostsUserAndRights()
+        PluginCacheProvider.Clear()
+        PluginSDKHost.Users.Clear()
+        PluginSDKHost.Commands.Clear()
+        PluginSDKHost.Equipments.Clear()
+        PluginSDKHost.AvailableCameras.Clear()
+        PluginSDKHost.Users.Add(New PluginSDKUserModel With {.UserId = "operator"})
+        PluginSDKHost.Commands.Add("play")
+        Dim recorder As New PluginSDKEquipmentModel With {.EquipmentType = ELVIVEXPLUGIN.EquipmentType.Camera, .EquipmentId = 1, .IPAddress = "127.0.0.1"}
+        recorder.CameraList.Add(CameraWithRights, New PluginSDKCameraModel With {.CameraId = CameraWithRights, .CameraName = "Gate"})
+        recorder.CameraList.Add(CameraWithoutRights, New PluginSDKCameraModel With {.CameraId = CameraWithoutRights, .CameraName = "Yard"})
+        PluginSDKHost.Equipments.Add(recorder)
+        PluginSDKHost.AvailableCameras.Add(CameraWithRights)
+
+        Dim entry As New VI_MultiAIPlugins()            ' then the host invokes a shortcut
+        Dim user = ResponseWrapper.GetCurrentLoginUser()
+        UserPermissionUtils.GetAllCameraPermission()
+        UserPermissionUtils.GetAllResourcesPermission()
+
+        Assert.Equal("operator", user)
+        Assert.True(Utilities.HasPlaybackPermission(CameraWithRights))
+        Assert.True(Utilities.HasLivePermission(CameraWithRights))
+        Assert.False(Utilities.HasLivePermission(CameraWithoutRights))
+        Assert.Equal({CameraWithRights}, UserPermissionUtils.AllResourcesPermission.Keys)
+    End Sub
+
     <Fact>
     Public Sub AlarmReachesListenersAsAlarmEvent()
         Dim item As New ServerEventItem(ServerEventItem.EventType.AlarmReceived) With {
@@ -67,7 +100,7 @@ Public Class VIHostTests
     Public Sub LPREventOfKnownPlateTakesThePlateStoreDetails()
         Dim item As New ServerEventItem(ServerEventItem.EventType.LPREvent) With {
             .EventID = 900, .iData1 = Server, .iData2 = CameraWithRights, .iData3 = 87,
-            .strData1 = "ab-\u0031\u00323|NV", .strData2 = "2|Passenger", .strData3 = "White"}
+            .strData1 = "ab-123|NV", .strData2 = "2|Passenger", .strData3 = "White"}
 
         Dim lpr = DirectCast(PassServerEvent(item).ServerEventInfo, LPREvent)
 
