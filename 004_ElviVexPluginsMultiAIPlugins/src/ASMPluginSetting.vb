@@ -101,9 +101,12 @@ Public Class ASMPluginSetting
 
     ''' <summary>
     ''' Returns an empty list, never Nothing, when the file is missing or unreadable, so a missing
-    ''' file looks the same as having no settings.
+    ''' file looks the same as having no settings. In Genetec (RequestAPI.GenetecPluginSetting set)
+    ''' the settings are those of the plug-in role; the presets stay in their file.
     ''' </summary>
     Public Shared Async Function GetSettingsAsync(Optional presetSetting As Boolean = False) As Task(Of List(Of SettingInfo))
+        Dim genetecSetting = RequestAPI.GetInstance().GenetecPluginSetting
+        If genetecSetting IsNot Nothing AndAlso Not presetSetting Then Return (Await genetecSetting.GetGenetecSettingsAsync()).Select(Function(s) New SettingInfo With {.SettingID = s.SettingID, .PluginID = s.PluginID, .CharData = s.CharData}).ToList()
         'Add backward compatability
         ASMPluginSetting.PluginSettingFilePath()
         Return Await Task.Factory.StartNew(Function()

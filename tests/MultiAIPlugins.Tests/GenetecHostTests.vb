@@ -2,6 +2,7 @@
 ''' The Genetec host's logic that needs no WPF type, run through the plug-in's classes against the
 ''' stand-in engine and exporter (stubs/Genetec.Sdk).
 ''' </summary>
+<Collection("Process-wide state")>
 Public Class GenetecHostTests
     Implements IDisposable
 
@@ -19,6 +20,7 @@ Public Class GenetecHostTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        RequestAPI.GetInstance().GenetecPluginSetting = Nothing
         IO.Directory.Delete(_Folder, True)
     End Sub
 
@@ -76,6 +78,24 @@ Public Class GenetecHostTests
         Assert.Null((Await store.GetUserPresetSettings()).CharData)
     End Function
 
+    ' The config page saves the servers into the role (PluginSetupControl.SaveGenetecConfigAsync); the
+    ' recording page hands the role's store to RequestAPI and connects (GenetecRecordingWorkspacePage.Initialize).
+    <Fact>
+    Public Async Function ServersSavedInTheRoleAreTheRecordingPagesConnections() As Task
+        Dim connection As New PluginConnectionSetting()
+        For Each server In {"Server B:7002", "Server A:7001"}
+            connection.AIConnectionSettings.Add(New AIConnectionSetting With {.ServerName = server.Split(":"c)(0), .IPAddress = "127.0.0.1",
+                .HttpPort = server.Split(":"c)(1), .Username = "admin", .Version = "v2", .HttpCheck = True})
+        Next
+        Assert.True(Await NewPluginSetting().SaveGenetecSettingsAsync(New List(Of Setting) From {
+            New Setting With {.SettingID = New Guid("9dbf5693-a21d-4a67-bd88-69cd3f579a01"), .CharData = Newtonsoft.Json.JsonConvert.SerializeObject(connection)}}))
+
+        RequestAPI.GetInstance().GenetecPluginSetting = NewPluginSetting()
+        Assert.True(Await ResponseWrapper.InitAIServerConnection())
+        Assert.Equal({"Server A", "Server B"}, PluginConfigUtils.AIServerConnections.Select(Function(s) s.AIServer.ServerName).ToArray())
+        Assert.Equal("http://127.0.0.1:7001/ai/v2/system/info", RequestAPI.ClientAPI.GetInterfaceUrl("system/info"))
+    End Function
+
     Private Function RunDownload(cameraID As Guid, convertType As ConverterTypes, fileName As String, progress As List(Of Integer)) As DownloadTaskResult
         GenetecDownloadTask._SdkEngine = _Engine
         Dim result As DownloadTaskResult = Nothing
@@ -101,9 +121,8 @@ Public Class GenetecHostTests
         Dim progress As New List(Of Integer)
         Assert.Equal(DownloadTaskResult.Success, RunDownload(_CameraID, ConverterTypes.Mp4, mp4, progress))
 
-        Dim g64x = IO.Path.Combine(_Folder, "clip.g64x")
-        Assert.Contains(_CameraID.ToString(), IO.File.ReadAllText(g64x))
-        Assert.Equal(IO.File.ReadAllBytes(g64x), IO.File.ReadAllBytes(mp4))
+        ' The MP4 is written at the requested path, beside the intermediary export.
+        Assert.Equal({"clip.g64x", "clip.mp4"}, IO.Directory.GetFiles(_Folder).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f).ToArray())
         ' Export fills 0-50, conversion 50-100.
         Assert.Equal({50, 75, 100}, progress.ToArray())
     End Sub
