@@ -107,6 +107,10 @@ Public Class GenetecConfigPage
         ' culture is set to match it.
         System.Globalization.CultureInfo.DefaultThreadCurrentCulture = Thread.CurrentThread.CurrentCulture
         System.Globalization.CultureInfo.CurrentUICulture = Thread.CurrentThread.CurrentCulture
+        ' Save keeps the logged-on user's Administrators membership as IsAdministrator says; it
+        ' starts as the user's own.
+        _User = Workspace.Sdk.LoggedUser
+        _IsAdministrator = _User.IsAdministrator
         _PluginView = New PluginSetupControl(Workspace.Sdk)
         View = _PluginView
     End Sub
