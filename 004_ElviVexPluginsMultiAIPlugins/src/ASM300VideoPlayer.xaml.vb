@@ -370,8 +370,8 @@ Public Class ASM300VideoPlayer
                 Dim warningMessage = New MessageBoxUI(My.Resources.ExportPermissionMessage, String.Empty, Constants.MessageLayoutType.OKLayout)
                 Utilities.OpenSubWindowDialog(warningMessage)
             Else
-                Me._ExportClip = New ASM300ExportClip(Me._Recorder)
-                Utilities.OpenSubWindowDialog(Me._ExportClip)
+                ' The export window, or in Genetec the archive export (see Utilities.ExportClip).
+                Utilities.ExportClip(Me._Recorder)
             End If
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodInfo.GetCurrentMethod().Name)

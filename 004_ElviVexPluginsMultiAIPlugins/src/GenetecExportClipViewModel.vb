@@ -250,6 +250,15 @@ Public Class GenetecExportClipViewModel
         Me._Length = TimeChanged()
     End Sub
 
+    ''' <summary>
+    ''' The download of this clip to ClipPath: its camera from StartTime to EndTime (times of the
+    ''' camera's zone), converted to MP4 unless G64X is chosen.
+    ''' </summary>
+    Public Function CreateDownloadTask() As GenetecDownloadTask
+        Dim range As New Genetec.Sdk.DateTimeRange(TimeZoneInfo.ConvertTimeToUtc(_StartTime, _TimeZone), TimeZoneInfo.ConvertTimeToUtc(_EndTime, _TimeZone))
+        Return New GenetecDownloadTask(_CameraID, If(_ExportDestination = ExportDestinationTypes.G64X, ConverterTypes.G64X, ConverterTypes.Mp4), range, _ClipPath, _DeleteIntermediaryG64x, _IncludeAudio, _ShowTimestamp)
+    End Function
+
 #Region "Tools"
 
     Private Function GetDefaultFileName(ByVal ExportDestination As ExportDestinationTypes, ByVal firedTime As DateTime) As String

@@ -763,9 +763,16 @@ Public Module Utilities
     End Function
 
     ''' <summary>
-    ''' Opens the export window for the recorder's camera at its play date.
+    ''' Opens the export window for the recorder's camera at its play date. In Genetec (its recording
+    ''' page sets the engine) the camera, whose ID is its Genetec entity's, is exported from the
+    ''' archive instead: the download is queued and the download tray's list opens.
     ''' </summary>
     Public Sub ExportClip(recorder As RecoderInfo)
+        If GenetecExportClipViewModel._SdkEngine IsNot Nothing Then
+            GenetecDownloadProcess.AddGenetecDownloadTask(New GenetecExportClipViewModel(New Guid(recorder.CameraID), recorder.PlayDate).CreateDownloadTask())
+            GenetecVideoPlayer._Workspace.Components.Items.OfType(Of DownloadTrayView)().FirstOrDefault()?.ShowPopup()
+            Return
+        End If
         Using exportClipDialog = New ASM300ExportClip(recorder)
             OpenSubWindowDialog(exportClipDialog)
         End Using
