@@ -289,7 +289,7 @@ Public Class GenetecExportClipViewModel
 
             ' A destination matching neither case keeps the file name unchanged.
             Select Case ExportDestination
-                Case 0
+                Case ExportDestinationTypes.G64X
                     ' Remove old extension and add g64x extension for G64 exports
                     fileName = New System.Text.StringBuilder(baseName).Append(".g64x").ToString()
                     Exit Select
