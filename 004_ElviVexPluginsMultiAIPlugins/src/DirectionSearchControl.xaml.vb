@@ -6,19 +6,6 @@ Public Class DirectionSearchControl
 	Private _DisposedValue As Boolean
 #End Region
 
-	''' <summary>
-	''' Whether a direction is chosen; the people search binds it two-way to its own selection state.
-	''' </summary>
-	Public Shared ReadOnly DirectionSelectedProperty As DependencyProperty = DependencyProperty.Register("DirectionSelected", GetType(Boolean), GetType(DirectionSearchControl))
-	Public Property DirectionSelected As Boolean
-		Get
-			Return CBool(GetValue(DirectionSelectedProperty))
-		End Get
-		Set(value As Boolean)
-			SetValue(DirectionSelectedProperty, value)
-		End Set
-	End Property
-
 #Region "Constructor"
 	Public Sub New()
 		' Add any initialization after the InitializeComponent() call.
