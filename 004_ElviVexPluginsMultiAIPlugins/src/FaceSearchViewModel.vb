@@ -25,8 +25,42 @@ Public Class FaceSearchViewModel
         Set(value As FaceParam)
             _FaceParam = value
             OnPropertyChanged("FaceParam")
+            WatchFaces(value)
+            OnPropertyChanged("SelectedItemsCount")
         End Set
     End Property
+
+    ''' <summary>
+    ''' How many faces the search goes out with (each by picture or by watchlist person): the count
+    ''' the Refine button shows. FacesChanged keeps it current.
+    ''' </summary>
+    Public ReadOnly Property SelectedItemsCount As Integer
+        Get
+            If _FaceParam Is Nothing Then Return 0
+            Return {_FaceParam.FaceMatchingItem1, _FaceParam.FaceMatchingItem2}.Count(Function(face) face IsNot Nothing AndAlso (face.IsSearchByImage OrElse face.IsSearchByMachingListId))
+        End Get
+    End Property
+
+    Private Sub WatchFaces(param As FaceParam)
+        If param Is Nothing Then Return
+        AddHandler param.PropertyChanged, AddressOf FacesChanged
+        For Each face In {param.FaceMatchingItem1, param.FaceMatchingItem2}
+            If face IsNot Nothing Then AddHandler face.PropertyChanged, AddressOf FacesChanged
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A change of either face, or a face put in FaceParam's place (watched from then on), changes
+    ''' the count.
+    ''' </summary>
+    Private Sub FacesChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
+        Dim param = TryCast(sender, FaceParam)
+        If param IsNot Nothing Then
+            Dim face = If(e.PropertyName = "FaceMatchingItem1", param.FaceMatchingItem1, If(e.PropertyName = "FaceMatchingItem2", param.FaceMatchingItem2, Nothing))
+            If face IsNot Nothing Then AddHandler face.PropertyChanged, AddressOf FacesChanged
+        End If
+        OnPropertyChanged("SelectedItemsCount")
+    End Sub
     Private _IsChangeBorderLayout As Boolean = False
     Public Property IsChangeBorderLayout() As Boolean
         Get
@@ -161,6 +195,7 @@ Public Class FaceSearchViewModel
 
     Public Sub New()
         MyBase.New()
+        WatchFaces(_FaceParam)
         ' The condition search panel starts at a similarity of 50, matching ClearConditionSearch.
         _ConditionSearchModel.Similarity = CStr(50)
         AddHandler _ConditionSearchModel.OnHandleSetWatchlistItem, AddressOf SetFaceWatchingImage
