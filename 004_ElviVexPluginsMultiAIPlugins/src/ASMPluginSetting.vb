@@ -59,12 +59,15 @@ Public Class ASMPluginSetting
     ''' <summary>
     ''' Serializes on a thread-pool task. A missing PluginData folder is made; any failure, such as
     ''' denied access, is logged and returns False instead of throwing. File.Create overwrites, so
-    ''' the list replaces all earlier settings.
+    ''' the list replaces all earlier settings, except on a preset save: both sub-plug-ins keep their
+    ''' presets in PresetSetting.xml, each saving its own record, so the file's records of other IDs
+    ''' are kept.
     ''' </summary>
     Public Shared Async Function SaveSettingsAsync(settings As List(Of SettingInfo), Optional presetSetting As Boolean = False) As Task(Of Boolean)
 
         'Add backward compatability
         ASMPluginSetting.PluginSettingFilePath()
+        If presetSetting Then settings = (Await GetSettingsAsync(True)).Where(Function(kept) Not settings.Any(Function(saved) saved.SettingID = kept.SettingID)).Concat(settings).ToList()
         ' Paths are resolved on the calling thread before the task starts.
         Return Await Task.Factory.StartNew(Function()
 

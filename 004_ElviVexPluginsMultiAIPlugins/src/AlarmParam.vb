@@ -825,7 +825,7 @@ Public Class AlarmParam
     ''' </summary>
     Public Sub FilterAlarmByStatus()
         ListAlarmItemResult = ListAlarmItemResultToFilter
-        ListAlarmItemResult = New ObservableCollection(Of AlarmItemViewModel)(From x In ListAlarmItemResultToFilter Where GetStatusFilterConditions().Contains(x.ConfirmedStatus))
+        ListAlarmItemResult = New ObservableCollection(Of AlarmItemViewModel)(From x In ListAlarmItemResultToFilter Where GetStatusFilterConditions().Contains(x.ConfirmedStatus) OrElse EventMonitorAgent.IsServerEventType(x.EventType))
     End Sub
 
     ''' <summary>

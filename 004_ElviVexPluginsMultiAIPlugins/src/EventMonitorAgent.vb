@@ -33,4 +33,12 @@ Public Class EventMonitorAgent
     Public Sub NotifyVCAEvent(ByVal [event] As VCAEvent)
         RaiseEvent ServerEventNotification(Me, New EventInfoArgs([event]))
     End Sub
+    ''' <summary>
+    ''' The live tab's rows of these events (types AccessControl, LPR, VCA) have no AI camera, alarm
+    ''' condition or confirmation status, so its filters (LiveAlarms_Filter, the status filter
+    ''' AlarmParam.FilterAlarmByStatus) list them always.
+    ''' </summary>
+    Public Shared Function IsServerEventType(eventType As Constants.SystemType) As Boolean
+        Return eventType = Constants.SystemType.AccessControl OrElse eventType = Constants.SystemType.LPR OrElse eventType = Constants.SystemType.VCA
+    End Function
 End Class

@@ -142,8 +142,8 @@ Public Class LiveEventResultControl
 
     ''' <summary>
     ''' An alarm is shown only when the camera test and the event condition test pass and its
-    ''' ConfirmedStatus is in the status filter list. FilterEventArgs.Accepted starts True, so every
-    ''' early return leaves the item visible.
+    ''' ConfirmedStatus is in the status filter list; VI access-control, LPR and VCA rows always pass.
+    ''' FilterEventArgs.Accepted starts True, so every early return leaves the item visible.
     ''' </summary>
     Private Sub LiveAlarms_Filter(sender As Object, e As FilterEventArgs)
         Try
@@ -161,6 +161,9 @@ Public Class LiveEventResultControl
 
                 Dim alarm = TryCast(e.Item, AlarmItemViewModel)
                 If (alarm Is Nothing) Then
+                    Return
+                End If
+                If EventMonitorAgent.IsServerEventType(alarm.EventType) Then
                     Return
                 End If
                 If (Me.FlagApplyByFilter) Then

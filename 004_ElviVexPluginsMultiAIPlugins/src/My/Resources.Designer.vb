@@ -1297,11 +1297,29 @@ Namespace My.Resources
         End Property
 
         '''<summary>
+        '''  Looks up a localized string similar to Actions Taken.
+        '''</summary>
+        Public ReadOnly Property [DisplayTextAlarmActionsTaken]() As String
+            Get
+                Return ResourceManager.GetString("DisplayTextAlarmActionsTaken", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
         '''  Looks up a localized string similar to Camera.
         '''</summary>
         Public ReadOnly Property [DisplayTextAlarmCamera]() As String
             Get
                 Return ResourceManager.GetString("DisplayTextAlarmCamera", resourceCulture)
+            End Get
+        End Property
+
+        '''<summary>
+        '''  Looks up a localized string similar to Comment.
+        '''</summary>
+        Public ReadOnly Property [DisplayTextAlarmComment]() As String
+            Get
+                Return ResourceManager.GetString("DisplayTextAlarmComment", resourceCulture)
             End Get
         End Property
 
