@@ -109,22 +109,27 @@ Public Class ASM300HostTests
         ListenerType.GetMethod(methodName, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(listener, args)
     End Sub
 
-    <Fact>
-    Public Sub FaceAlarmMessageBecomesAnAlarmEvent()
-        ElviVex.Plugins.MultiAIPlugins.Plugin.IsPluginAlreadyLoaded = True
+    ''' <summary>The alarm EventMonitorAgent passes on when the listener gets a live alarm of this AI type and message.</summary>
+    Friend Shared Function ReceivedLiveAlarm(aiType As String, message As String) As AlarmEvent
         Dim received As New TaskCompletionSource(Of AlarmEvent)
         Dim handler As EventHandler(Of EventInfoArgs) = Sub(sender, e) received.TrySetResult(e.EventInfo)
         AddHandler EventMonitorAgent.GetInstance.EventNotification, handler
         Try
-            CallListener("SendLiveAlarm", "1", "127.0.0.1",
-                         "EVENTTIME=2026-01-02T03:04:05.678Z GUID=cam-7 ALERTNAME=Front\sdoor IP=127.0.0.7 MAC=00:11:22:33:44:55 " &
-                         "IMG1NAME=d.jpg DCTPATH=/tmp/d.jpg IMG2NAME=r.jpg REGPATH=/tmp/r.jpg CATEGORY=VIP REGID=42 SCORE=0.91 VIA_DEVICE=NX400 CH=3")
+            CallListener("SendLiveAlarm", aiType, "127.0.0.1", message)
             Assert.True(received.Task.Wait(5000))
         Finally
             RemoveHandler EventMonitorAgent.GetInstance.EventNotification, handler
         End Try
+        Return received.Task.Result
+    End Function
 
-        Dim alarm = received.Task.Result
+    <Fact>
+    Public Sub FaceAlarmMessageBecomesAnAlarmEvent()
+        ElviVex.Plugins.MultiAIPlugins.Plugin.IsPluginAlreadyLoaded = True
+        Dim alarm = ReceivedLiveAlarm("1",
+            "EVENTTIME=2026-01-02T03:04:05.678Z GUID=cam-7 ALERTNAME=Front\sdoor IP=127.0.0.7 MAC=00:11:22:33:44:55 " &
+            "IMG1NAME=d.jpg DCTPATH=/tmp/d.jpg IMG2NAME=r.jpg REGPATH=/tmp/r.jpg CATEGORY=VIP REGID=42 SCORE=0.91 VIA_DEVICE=NX400 CH=3")
+
         Assert.Equal("cam-7", alarm.CameraID)
         Assert.Equal("Front door", alarm.AlertName)
         Assert.Equal("127.0.0.7", alarm.DeviceIp)

@@ -23,18 +23,9 @@ Public Class EventMonitorTests
     <Fact>
     Public Sub AiVmdMessageReadsItsChannelBeforeTheLikelihoodAtTheEnd()
         ElviVex.Plugins.MultiAIPlugins.Plugin.IsPluginAlreadyLoaded = True
-        Dim received As New TaskCompletionSource(Of AlarmEvent)
-        Dim handler As EventHandler(Of EventInfoArgs) = Sub(sender, e) received.TrySetResult(e.EventInfo)
-        AddHandler EventMonitorAgent.GetInstance.EventNotification, handler
-        Try
-            ASM300HostTests.CallListener("SendLiveAlarm", "3", "127.0.0.1",
-                "EVENTTIME=2026-01-02T03:04:05.000Z GUID=cam-9 ALERTNAME=Intrusion IP=127.0.0.9 IMG1NAME=v.jpg DCTPATH=/tmp/v.jpg OBJECT=person AREA=2 CH=3 LIKELIHOOD=0.8")
-            Assert.True(received.Task.Wait(5000))
-        Finally
-            RemoveHandler EventMonitorAgent.GetInstance.EventNotification, handler
-        End Try
+        Dim alarm = ASM300HostTests.ReceivedLiveAlarm("3",
+            "EVENTTIME=2026-01-02T03:04:05.000Z GUID=cam-9 ALERTNAME=Intrusion IP=127.0.0.9 IMG1NAME=v.jpg DCTPATH=/tmp/v.jpg OBJECT=person AREA=2 CH=3 LIKELIHOOD=0.8")
 
-        Dim alarm = received.Task.Result
         Assert.Equal("person", alarm.Other1)
         Assert.Equal("2", alarm.Area)
         Assert.Equal("3", alarm.ChNumber)
