@@ -67,7 +67,11 @@ Public Class ASMPluginSetting
 
         'Add backward compatability
         ASMPluginSetting.PluginSettingFilePath()
-        If presetSetting Then settings = (Await GetSettingsAsync(True)).Where(Function(kept) Not settings.Any(Function(saved) saved.SettingID = kept.SettingID)).Concat(settings).ToList()
+        If presetSetting Then
+            settings = (Await GetSettingsAsync(True)) _
+                .Where(Function(kept) Not settings.Any(Function(saved) saved.SettingID = kept.SettingID)) _
+                .Concat(settings).ToList()
+        End If
         ' Paths are resolved on the calling thread before the task starts.
         Return Await Task.Factory.StartNew(Function()
 
@@ -109,7 +113,11 @@ Public Class ASMPluginSetting
     ''' </summary>
     Public Shared Async Function GetSettingsAsync(Optional presetSetting As Boolean = False) As Task(Of List(Of SettingInfo))
         Dim genetecSetting = RequestAPI.GetInstance().GenetecPluginSetting
-        If genetecSetting IsNot Nothing AndAlso Not presetSetting Then Return (Await genetecSetting.GetGenetecSettingsAsync()).Select(Function(s) New SettingInfo With {.SettingID = s.SettingID, .PluginID = s.PluginID, .CharData = s.CharData}).ToList()
+        If genetecSetting IsNot Nothing AndAlso Not presetSetting Then
+            Return (Await genetecSetting.GetGenetecSettingsAsync()) _
+                .Select(Function(s) New SettingInfo With {.SettingID = s.SettingID, .PluginID = s.PluginID, .CharData = s.CharData}) _
+                .ToList()
+        End If
         'Add backward compatability
         ASMPluginSetting.PluginSettingFilePath()
         Return Await Task.Factory.StartNew(Function()

@@ -23,7 +23,18 @@ Public Class Plugin
     ''' (the launcher, whose SubPlugins lists the two). The separator is read as "\" on any system.
     ''' </summary>
     Private Shared ReadOnly InstallFolder As String = IO.Path.GetDirectoryName(GetType(Plugin).Assembly.Location).Replace(IO.Path.DirectorySeparatorChar, "\"c)
-    Public Shared PluginName As String = If(InstallFolder.EndsWith(AppConstant.PluginRecordingSearchPath), AppConstant.PluginRecordingSearch, If(InstallFolder.EndsWith(AppConstant.PluginEventMonitorPath), AppConstant.PluginEventMonitor, AppConstant.PluginMultiAI))
+    Public Shared PluginName As String
+
+    Shared Sub New()
+        If InstallFolder.EndsWith(AppConstant.PluginRecordingSearchPath) Then
+            PluginName = AppConstant.PluginRecordingSearch
+        ElseIf InstallFolder.EndsWith(AppConstant.PluginEventMonitorPath) Then
+            PluginName = AppConstant.PluginEventMonitor
+        Else
+            PluginName = AppConstant.PluginMultiAI
+        End If
+    End Sub
+
     Public Shared Property CultureLanguge As String
     Public Shared Property PluginSDK As PluginSDKAPI
     Public Shared IsPluginAlreadyLoaded As Boolean = False

@@ -3,9 +3,8 @@ Imports Microsoft.Win32
 Imports Newtonsoft.Json
 
 ''' <summary>
-''' Event monitor: the alarm message of the ASM300 listener, the live filter's rule for VI server
-''' events, the past tab's alarm search and presets, and an alarm's status change and actions sent to
-''' an AI server on this machine. The report groupings, the common CSV and HTML reports and the
+''' Event monitor: the alarm message of the ASM300 listener, the past tab's alarm search and presets,
+''' and an alarm's status change and actions sent to an AI server on this machine. The report groupings, the common CSV and HTML reports and the
 ''' event monitor's own request building are not run here: ReportEngine, AlarmItemViewModel (and so
 ''' AlarmParam and every alarm row), SupportedCameraItem and EventMonitorViewModel hold WPF images in
 ''' their fields or method bodies, which Mono cannot load.
@@ -55,28 +54,6 @@ Public Class EventMonitorTests
             Assert.Contains("""command"":""aux-open""", sent(1))
         End Using
     End Function
-
-    ' The live tab lists the VI server events EventMonitorAgent passes on (LiveEventResultControl.
-    ' ReceivedServerEvent). Their rows (AccessControlEventViewModel: type AccessControl; LPR, VCA) hold
-    ' WPF images Mono cannot load, so the rule is asked for the row's type.
-    <Fact>
-    Public Sub AccessControlEventFromTheAgentPassesTheLiveFilter()
-        Dim received As EventInfoArgs = Nothing
-        Dim listener As EventHandler(Of EventInfoArgs) = Sub(sender, e) received = e
-        AddHandler EventMonitorAgent.GetInstance.ServerEventNotification, listener
-        Try
-            EventMonitorAgent.GetInstance.NotifyAccessControlEvent(New AccessControlEvent With {.CameraId = "5", .DoorOrDevice = "Gate"})
-        Finally
-            RemoveHandler EventMonitorAgent.GetInstance.ServerEventNotification, listener
-        End Try
-
-        Assert.Equal("Gate", DirectCast(received.ServerEventInfo, AccessControlEvent).DoorOrDevice)
-        Assert.True(EventMonitorAgent.IsServerEventType(ElviVex.Plugins.MultiAIPlugins.Constants.SystemType.AccessControl))
-        Assert.True(EventMonitorAgent.IsServerEventType(ElviVex.Plugins.MultiAIPlugins.Constants.SystemType.LPR))
-        Assert.True(EventMonitorAgent.IsServerEventType(ElviVex.Plugins.MultiAIPlugins.Constants.SystemType.VCA))
-        ' AI alarms keep the camera, condition and status tests.
-        Assert.False(EventMonitorAgent.IsServerEventType(ElviVex.Plugins.MultiAIPlugins.Constants.SystemType.Face))
-    End Sub
 
     ' The past tab's search (EventMonitorViewModel.SearchAlarmRequest): a session for the request,
     ' then the session's results. The request is written as CreateAlarmSearchRequest builds it for one

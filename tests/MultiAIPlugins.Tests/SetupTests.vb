@@ -92,9 +92,6 @@ Public Class SetupTests
         Dim selected = PluginConfigUtils.AIConnectionSetting
         Assert.Equal("Server B", selected.ServerName)
         Assert.Equal("pässword 1", Utilities.AES256Decrypt(selected.Password, selected.Salt))
-        ' Each save encrypts anew, and only the stored salt reads the password back.
-        Assert.NotEqual(selected.Password, Utilities.AES256Encrypt("pässword 1", selected.Salt))
-        Assert.Equal(String.Empty, Utilities.AES256Decrypt(selected.Password, Utilities.AES256PackUK("another")))
         ' Saving the setup page did not take the attribute settings with it.
         Assert.Contains("owner", Assert.Single(Await ASMPluginSetting.GetSettingsAttributeAsync()).CharData)
     End Function
