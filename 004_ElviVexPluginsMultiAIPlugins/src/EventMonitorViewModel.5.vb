@@ -114,7 +114,7 @@ Partial Public Class EventMonitorViewModel
             If scrollFlag = True Then
                 ' ResultFrom is 1-based, so it is one past the number of items already listed.
                 ' With 50 items loaded, the next page starts at 51.
-                request.ResultFrom = PastEventResultModel.ListAlarmItemResult.Count + 1
+                request.ResultFrom = PastEventResultModel.ListAlarmItemResultToFilter.Count + 1
                 ' The page size is cut down to what is left. With a total of 120, 100 loaded and a
                 ' page size of 50, only 20 are requested.
                 If PastEventResultModel.TotalResultCount - PastEventResultModel.ResultCount < request.ResultCount Then

@@ -174,10 +174,10 @@ Partial Public Class EventMonitorViewModel
     Private Function ValidSearchAlarmItem() As Boolean
         Try
             If IsLoadingDataPastEventTab OrElse IsCancelRequestSearch OrElse
-                PastEventResultModel.ListAlarmItemResult.Count >= PastEventResultModel.TotalResultCount OrElse SearchTimePastEventModel.DateFrom > SearchTimePastEventModel.DateTo OrElse (SearchTimePastEventModel.DateTo - SearchTimePastEventModel.DateFrom).TotalDays > 30 Then Return False
+                PastEventResultModel.ListAlarmItemResultToFilter.Count >= PastEventResultModel.TotalResultCount OrElse SearchTimePastEventModel.DateFrom > SearchTimePastEventModel.DateTo OrElse (SearchTimePastEventModel.DateTo - SearchTimePastEventModel.DateFrom).TotalDays > 30 Then Return False
             Dim maxResultSearch As Integer = Utilities.GetMaxResultSearchConfig()
             ' The configured result cap stops further searches and tells the user the limit.
-            If PastEventResultModel.ListAlarmItemResult.Count >= maxResultSearch Then
+            If PastEventResultModel.ListAlarmItemResultToFilter.Count >= maxResultSearch Then
                 Utilities.ShowMessageBox(New MessageBoxUI(String.Format(My.Resources.Resources.MaximumSearchResult, maxResultSearch), String.Empty, MessageLayoutType.OKLayout, Nothing, True), False, True, 1.0)
                 Return False
             End If

@@ -70,7 +70,9 @@ Partial Public Class EventMonitorViewModel
                 New Action(Sub()
                                For Each alarm As AlarmItemViewModel In _TempResult
                                    PastEventResultModel.ListAlarmItemResult.Add(alarm)
+                                   PastEventResultModel.ListAlarmItemResultToFilter.Add(alarm)
                                Next
+                               If PastEventResultModel.IsFilterByStatus() Then PastEventResultModel.FilterAlarmByStatus()
                            End Sub))
             _TempResult = New List(Of AlarmItemViewModel)()
             _IsPastEventThreadRunning = False
@@ -121,7 +123,9 @@ Partial Public Class EventMonitorViewModel
                New Action(Sub()
                               For Each alarm As AlarmItemViewModel In _TempResult
                                   PastEventResultModel.ListAlarmItemResult.Add(alarm)
+                                  PastEventResultModel.ListAlarmItemResultToFilter.Add(alarm)
                               Next
+                              If PastEventResultModel.IsFilterByStatus() Then PastEventResultModel.FilterAlarmByStatus()
                           End Sub))
             _TempResult = New List(Of AlarmItemViewModel)()
         Catch ex As Exception
@@ -156,8 +160,8 @@ Partial Public Class EventMonitorViewModel
             ' Another batch is fetched only while the list holds fewer items than TotalResultCount
             ' and the search is not cancelled.
             If Not Me.PastEventResultModel Is Nothing AndAlso
-                    Not Me.PastEventResultModel.ListAlarmItemResult Is Nothing AndAlso
-                    Me.PastEventResultModel.ListAlarmItemResult.Count < Me.PastEventResultModel.TotalResultCount AndAlso
+                    Not Me.PastEventResultModel.ListAlarmItemResultToFilter Is Nothing AndAlso
+                    Me.PastEventResultModel.ListAlarmItemResultToFilter.Count < Me.PastEventResultModel.TotalResultCount AndAlso
                     Not IsCancelRequestSearch Then
                 StartThreadGetAlarmBackground(token)
             Else

@@ -41,11 +41,11 @@ Partial Public Class EventMonitorViewModel
                     Exit For
                 End If
 
-                ' The cap is checked against PastEventResultModel.ListAlarmItemResult, while
+                ' The cap is checked against PastEventResultModel.ListAlarmItemResultToFilter, while
                 ' this loop adds to _TempResult. With a configured maximum of 0 or less the
                 ' test is true at once, so no item is added and _ExceedSearchResultConfig is
                 ' set.
-                If PastEventResultModel.ListAlarmItemResult.Count >= _NumberMaxResultConfig Then
+                If PastEventResultModel.ListAlarmItemResultToFilter.Count >= _NumberMaxResultConfig Then
                     ' Stop loading when reach NumberMaxResultConfig
                     _ExceedSearchResultConfig = True
                     _IsPastEventThreadRunning = False
