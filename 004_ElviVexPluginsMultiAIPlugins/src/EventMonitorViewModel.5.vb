@@ -85,6 +85,8 @@ Partial Public Class EventMonitorViewModel
                 FillAlarmFromCache(token)
 
             End If
+            ' In timeline mode the camera-by-time grid is built again from all the results listed.
+            If PastEventResultModel.ModeDisplayItemSelected.ModeDisplayType = Constants.ModeDisplayType.TimeLine Then Application.Current.Dispatcher.Invoke(Sub() GetPastEventTimelineAlarm())
             ' Load more stays visible only while fewer results are shown than the server total and
             ' the search was not cancelled.
             PastEventResultModel.IsDisplayLoadMoreButton = IIf(PastEventResultModel.ResultCount < PastEventResultModel.TotalResultCount AndAlso IsCancelRequestSearch = False, True, False)

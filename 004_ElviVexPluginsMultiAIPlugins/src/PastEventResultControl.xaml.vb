@@ -518,10 +518,10 @@ Partial Public Class PastEventResultControl
                 Dim alarmItem As AlarmItemViewModel = Nothing
                 Dim buttonSender As Button = sender
                 If buttonSender IsNot Nothing Then
-                    ' Picks the row whose IndexDisplay equals the button's Tag, which the XAML
-                    ' binds to IndexDisplay. First() throws when nothing matches, and the empty
-                    ' Catch means no window opens.
-                    alarmItem = searchData.ListAlarmItemResult.Where(Function(x) x.IndexDisplay = buttonSender.Tag).First()
+                    ' The alarm of the button's own row or timeline cell, not the first alarm whose
+                    ' IndexDisplay equals the Tag: alarms of other cameras at the same time, or
+                    ' without a detection image, fall in the same timeline slot and share its Id.
+                    alarmItem = TryCast(buttonSender.DataContext, AlarmItemViewModel)
                     If alarmItem IsNot Nothing Then
                         alarmItem.IsSelect = True
                         searchData.OpenDetailAlarmItem(alarmItem, Constants.EventMonitorTabSelected.PastEventTab, gridAlarmResult)
