@@ -86,7 +86,9 @@ Partial Public Class EventMonitorViewModel
 
             End If
             ' In timeline mode the camera-by-time grid is built again from all the results listed.
-            If PastEventResultModel.ModeDisplayItemSelected.ModeDisplayType = Constants.ModeDisplayType.TimeLine Then Application.Current.Dispatcher.Invoke(Sub() GetPastEventTimelineAlarm())
+            If PastEventResultModel.ModeDisplayItemSelected.ModeDisplayType = Constants.ModeDisplayType.TimeLine Then
+                Application.Current.Dispatcher.Invoke(Sub() GetPastEventTimelineAlarm())
+            End If
             ' Load more stays visible only while fewer results are shown than the server total and
             ' the search was not cancelled.
             PastEventResultModel.IsDisplayLoadMoreButton = IIf(PastEventResultModel.ResultCount < PastEventResultModel.TotalResultCount AndAlso IsCancelRequestSearch = False, True, False)
