@@ -4,8 +4,9 @@ Imports Newtonsoft.Json
 
 ''' <summary>
 ''' Event monitor: the alarm message of the ASM300 listener, the past tab's alarm search and presets,
-''' and an alarm's status change and actions sent to an AI server on this machine. The report groupings, the common CSV and HTML reports and the
-''' event monitor's own request building are not run here: ReportEngine, AlarmItemViewModel (and so
+''' and an alarm's status change and actions sent to an AI server on this machine. The report
+''' groupings, the common CSV and HTML reports and the event monitor's own request building are not
+''' run here: ReportEngine, AlarmItemViewModel (and so
 ''' AlarmParam and every alarm row), SupportedCameraItem and EventMonitorViewModel hold WPF images in
 ''' their fields or method bodies, which Mono cannot load.
 ''' </summary>
