@@ -166,6 +166,7 @@ Public Class AIPluginViewModel
         IsPeopleAppSupported = False
         IsVehicleAppSupported = False
 
+        If BestShotTypes Is Nothing Then Return
         For Each item In BestShotTypes
             Dim section = item.Section
             If section = Constants.SystemType.Face.ToString().ToLower() Then
@@ -319,6 +320,7 @@ Public Class AIPluginViewModel
 
     Private Sub HandleServerConnected(serverItem As ServerItemResult, cameraResponse As CameraInfoResponse, ByRef serverItemModel As ServerViewModel)
         serverItemModel.IsConnected = True
+        If serverItem.ServerId Is Nothing Then Return
 
         ' Each system type whose SrvIdList matches this server assigns a new CameraInfo
         ' collection. Only the cameras of the last matching type remain.
@@ -343,7 +345,7 @@ Public Class AIPluginViewModel
                     ' capability are dropped. Other screens keep every enabled camera.
                     Select Case _PluginScreenType
                         Case Constants.PluginWorkspaceType.RecordingSearch
-                            If Not camera.AICapability.Contains(Constants.SystemType.Face.ToString().ToLower()) AndAlso
+                            If camera.AICapability Is Nothing OrElse Not camera.AICapability.Contains(Constants.SystemType.Face.ToString().ToLower()) AndAlso
                                 Not camera.AICapability.Contains(Constants.SystemType.People.ToString().ToLower()) AndAlso
                                 Not camera.AICapability.Contains(Constants.SystemType.Vehicle.ToString().ToLower()) Then
 
@@ -676,9 +678,9 @@ Public Class AIPluginViewModel
         Dim hasVehicleOnCamera As Boolean = False
 
         If cameraInfoList IsNot Nothing Then
-            hasFaceOnCamera = cameraInfoList.Where(Function(a) a.Capability.Contains(Constants.SystemType.Face.ToString().ToLower())).Any()
-            hasPeopleOnCamera = cameraInfoList.Where(Function(a) a.Capability.Contains(Constants.SystemType.People.ToString().ToLower())).Any()
-            hasVehicleOnCamera = cameraInfoList.Where(Function(a) a.Capability.Contains(Constants.SystemType.Vehicle.ToString().ToLower())).Any()
+            hasFaceOnCamera = cameraInfoList.Where(Function(a) a.Capability IsNot Nothing AndAlso a.Capability.Contains(Constants.SystemType.Face.ToString().ToLower())).Any()
+            hasPeopleOnCamera = cameraInfoList.Where(Function(a) a.Capability IsNot Nothing AndAlso a.Capability.Contains(Constants.SystemType.People.ToString().ToLower())).Any()
+            hasVehicleOnCamera = cameraInfoList.Where(Function(a) a.Capability IsNot Nothing AndAlso a.Capability.Contains(Constants.SystemType.Vehicle.ToString().ToLower())).Any()
         End If
 
         ' A watchlist right is granted only when the user holds it and at least one listed camera
