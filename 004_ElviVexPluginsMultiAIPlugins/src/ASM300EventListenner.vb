@@ -130,6 +130,7 @@ Class ASM300EventListenner
     ''' 100 is only the initial capacity. The size cap is enforced in OnAlarmReceived.
     ''' </summary>
     Private _AlarmQueue As New Queue(Of AlarmRecv)(100)
+    Private ReadOnly _AlarmLock As New Object()
 
     ''' <summary>
     ''' Called from the native library's thread. System errors go straight to the error window;
@@ -156,12 +157,14 @@ Class ASM300EventListenner
             Else
                 ' The text is recorded as seen even when the queue is full, so a dropped alarm is
                 ' also ignored if it is sent again.
-                If Not _ListLiveEventToCheck.Contains(messageText) Then
-                    If _AlarmQueue IsNot Nothing AndAlso _AlarmQueue.Count < 100 Then
-                        _AlarmQueue.Enqueue(alarm)
+                SyncLock _AlarmLock
+                    If Not _ListLiveEventToCheck.Contains(messageText) Then
+                        If _AlarmQueue IsNot Nothing AndAlso _AlarmQueue.Count < 100 Then
+                            _AlarmQueue.Enqueue(alarm)
+                        End If
+                        _ListLiveEventToCheck.Add(messageText)
                     End If
-                    _ListLiveEventToCheck.Add(messageText)
-                End If
+                End SyncLock
             End If
         Catch ex As Exception
             Logger.WriteException(ex, Reflection.MethodBase.GetCurrentMethod.Name)
@@ -182,7 +185,10 @@ Class ASM300EventListenner
         Try
             If Not Plugin.IsReadyReceivedAlarm Then Return
             If _AlarmQueue.Count > 0 Then
-                Dim alarm = _AlarmQueue.Dequeue()
+                Dim alarm As AlarmRecv = Nothing
+                SyncLock _AlarmLock
+                    If _AlarmQueue.Count > 0 Then alarm = _AlarmQueue.Dequeue()
+                End SyncLock
                 If alarm IsNot Nothing Then
                     Dim ipAddress = alarm.ServerIPAddress
                     Dim lstMultiAIServer = PluginConfigUtils.AIServerConnections
@@ -347,6 +353,7 @@ Class ASM300EventListenner
     Public Sub New()
         Try
             LiveEventNotify = AddressOf OnAlarmReceived
+            ErrorNotify = AddressOf OnErrorReceived
 
             _ListLiveEventToCheck = New List(Of String)()
 
@@ -395,9 +402,11 @@ Class ASM300EventListenner
                     _AlarmReleaseTimer = Nothing
                 End If
 
-                If _AlarmQueue.Count > 0 Then
-                    _AlarmQueue.Clear()
-                End If
+                SyncLock _AlarmLock
+                    If _AlarmQueue.Count > 0 Then
+                        _AlarmQueue.Clear()
+                    End If
+                End SyncLock
             End If
 
             disposedValue = True
