@@ -206,6 +206,8 @@ Public Class ASM300ExportClip
                     Dim b As Boolean = MediaExportOpenSuccess()
                     If Not b Then
                         Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.DownloadErrorMessage, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1.0)
+                        ExportProcessing = False
+                        RunThreadDisposeMediaExport()
                         Exit Sub
                     Else
                         If IO.File.Exists(filePath) Then
@@ -368,13 +370,13 @@ Public Class ASM300ExportClip
             ExportMultipleVideosViaContextMenu()
         Else
             ExportProcessing = False
-            RunThreadDisposeMediaExport()
+            If _ExportFromMenu Then RunThreadDisposeMediaExport()
         End If
     End Sub
     ''' <summary>
     ''' Disposal runs on its own thread after at least one 2-second sleep, so this callback has
     ''' returned before the library is disposed. The loop waits up to 30 seconds for
-    ''' ExportProcessing to clear. Both callers clear it first, so the loop ends after one sleep.
+    ''' ExportProcessing to clear. Every caller clears it first, so the loop ends after one sleep.
     ''' </summary>
     Private Sub RunThreadDisposeMediaExport()
         Dim cancelThread As New Thread(New ThreadStart(Sub()
@@ -433,11 +435,6 @@ Public Class ASM300ExportClip
             Try
                 _FilePath = _ViewModel.ClipPath
                 Dim directory = IO.Path.GetDirectoryName(_FilePath)
-                ' The target is deleted before the permission and duration checks, so a rejected
-                ' export still removes the old file.
-                If IO.File.Exists(_FilePath) Then
-                    IO.File.Delete(_FilePath)
-                End If
                 If Not IO.Directory.Exists(directory) Then
                     IO.Directory.CreateDirectory(directory)
                 End If
@@ -447,6 +444,11 @@ Public Class ASM300ExportClip
                 End If
                 If Not _ViewModel.VerifyDurationTime() Then
                     Exit Sub
+                End If
+                ' The target is deleted only after the permission and duration checks pass, so a
+                ' rejected export keeps the old file.
+                If IO.File.Exists(_FilePath) Then
+                    IO.File.Delete(_FilePath)
                 End If
                 Dim ClipStartTime As String = Utilities.ConvertLocalToRecorderTime(_ViewModel.StartTime).ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
                 Dim ClipEndTime As String = Utilities.ConvertLocalToRecorderTime(_ViewModel.EndTime).ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
@@ -475,10 +477,10 @@ Public Class ASM300ExportClip
                 End If
                 Dim isDaylightSaving = Utilities.IsDaylightSaving()
                 MediaExport(ClipStartTime, ClipEndTime, VideoExportFormat, IIf(isDaylightSaving, Daylight.SUMMER, Daylight.NORMAL), _FilePath)
+                ExportProcessing = True
             Catch ex As Exception
                 Logger.WriteException(ex, Reflection.MethodBase.GetCurrentMethod.Name)
             End Try
-            ExportProcessing = True
         Else
             Try
                 If ExportProcessing Then
@@ -502,6 +504,8 @@ Public Class ASM300ExportClip
             ' Declining the prompt keeps the window open and the export running.
             If ExportProcessing Then
                 If Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.CancelExportWhileDownloading, String.Empty, Constants.MessageLayoutType.YesNoLayout, Nothing, False), False, True, 1.0) Then
+                    MediaExportCancel()
+                    ExportProcessing = False
                     Close()
                 End If
             Else
