@@ -261,9 +261,9 @@ Public Class ASM300ExportClipViewModel
             Dim file As String = Path.GetFileName(FilePath)
             Dim dir As String = Path.GetDirectoryName(FilePath)
             If ExportDestination = ExportDestinationTypes.MP4 Then
-                file = New StringBuilder(file.Remove(file.LastIndexOf("."))).Append(".mp4").ToString()
+                file = Path.ChangeExtension(file, ".mp4")
             ElseIf ExportDestination = ExportDestinationTypes.N3R Then
-                file = New StringBuilder(file.Remove(file.LastIndexOf("."))).Append(".n3r").ToString()
+                file = Path.ChangeExtension(file, ".n3r")
             End If
 
             Return Path.Combine(dir, file)
