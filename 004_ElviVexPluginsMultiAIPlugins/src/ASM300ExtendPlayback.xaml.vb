@@ -20,7 +20,7 @@ Partial Public Class ASM300ExtendPlayback
     ''' <summary>
     ''' Used only in Dispose to trim the process working set after the player is released.
     ''' </summary>
-    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (hProcess As IntPtr, dwMinimumWorkingSetSize As Integer, dwMaximumWorkingSetSize As Integer) As Integer
+    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (hProcess As IntPtr, dwMinimumWorkingSetSize As IntPtr, dwMaximumWorkingSetSize As IntPtr) As Integer
     ''' <summary>
     ''' These events pass on, unchanged, the matching events from the paused-frame overlay while it
     ''' is attached.
@@ -87,6 +87,7 @@ Partial Public Class ASM300ExtendPlayback
     Private _EndTimeLoopPlayback As DateTime
     Private _IsRepeatPlay As Boolean = True
     Private _PausedImage As String
+    Private _SnapshotFile As String
     Private _ASM300ImageAnalytic As New ASM300ImageAnalytic
 
 
@@ -327,7 +328,7 @@ Partial Public Class ASM300ExtendPlayback
                 RemoveASM300ImageAnalytic()
             End If
             If (Not _PausedImage Is Nothing) Then
-                If _ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth(), _MediaPlayer.GetImageHeight(), EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnablePeopleRegistration) Then
+                If _ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth(), _MediaPlayer.GetImageHeight(), EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnableVehicleRegistration) Then
                     AddASM300ImageAnalytic()
                 End If
             End If
@@ -349,15 +350,15 @@ Partial Public Class ASM300ExtendPlayback
                                                                                   RemoveASM300ImageAnalytic()
                                                                               End If
                                                                               If (Not _PausedImage Is Nothing) Then
-                                                                                  If _ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth(), _MediaPlayer.GetImageHeight(), EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnablePeopleRegistration) Then
+                                                                                  If _ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth(), _MediaPlayer.GetImageHeight(), EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnableVehicleRegistration) Then
                                                                                       AddASM300ImageAnalytic()
                                                                                       Await Task.Delay(1000)
                                                                                   End If
-
-                                                                                  btnNext.IsEnabled = True
-                                                                                  btnNext.Focus()
                                                                               End If
                                                                           End If
+
+                                                                          btnNext.IsEnabled = True
+                                                                          btnNext.Focus()
                                                                       End Function)
             ' Invoke returns the Task of the async lambda, and awaiting it lets the catch below
             ' see errors thrown after the delay.
@@ -387,12 +388,13 @@ Partial Public Class ASM300ExtendPlayback
             If Not _CurrentUser.AllowSnapshot Then
                 Utilities.OpenSubWindowDialog(New MessageBoxUI(My.Resources.SnapshotPermissionMessage, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True))
             Else
-                Dim tempFile As String = String.Format("{0}{1:yyyyMMddhhmmss}.jpg", IO.Path.GetTempPath(), DateTime.Now)
+                Dim tempFile As String = String.Format("{0}{1:yyyyMMddHHmmss}.jpg", IO.Path.GetTempPath(), DateTime.Now)
                 ' When PlayingStatus is True, the saved paused image is reused, not a new
                 ' snapshot.
                 If _PlaybackModel.PlayingStatus Then
                     tempFile = _PausedImage
                 Else
+                    _SnapshotFile = tempFile
                     _MediaPlayer.SnapShot(True, tempFile)
                 End If
                 ' The bytes are read into memory so the image does not keep the temporary file
@@ -409,7 +411,7 @@ Partial Public Class ASM300ExtendPlayback
     Public Sub DeleteTemporary(image As System.Drawing.Image)
         If Not image Is Nothing Then
             image.Dispose()
-            Dim tempFile As String = String.Format("{0}\{1:yyyyMMddhhmmss}.jpg", IO.Path.GetTempPath(), DateTime.Now)
+            Dim tempFile As String = _SnapshotFile
             If File.Exists(tempFile) Then
                 File.Delete(tempFile)
             End If
@@ -481,7 +483,7 @@ Partial Public Class ASM300ExtendPlayback
                                                                                 _PausedImage = Nothing
                                                                             End If
                                                                             If (Not _PausedImage Is Nothing) AndAlso (Not _MediaPlayer Is Nothing) Then
-                                                                                If _ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth(), _MediaPlayer.GetImageHeight(), EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnablePeopleRegistration) Then
+                                                                                If _ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth(), _MediaPlayer.GetImageHeight(), EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnableVehicleRegistration) Then
                                                                                     AddASM300ImageAnalytic()
                                                                                 End If
                                                                             End If
@@ -541,7 +543,7 @@ Partial Public Class ASM300ExtendPlayback
                                                                                     _PausedImage = Nothing
                                                                                 End If
                                                                                 If _PausedImage IsNot Nothing AndAlso (Not _MediaPlayer Is Nothing) Then
-                                                                                    If _ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth(), _MediaPlayer.GetImageHeight(), EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnablePeopleRegistration) Then
+                                                                                    If _ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth(), _MediaPlayer.GetImageHeight(), EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnableVehicleRegistration) Then
                                                                                         AddASM300ImageAnalytic()
                                                                                     End If
                                                                                 End If
@@ -558,7 +560,7 @@ Partial Public Class ASM300ExtendPlayback
             ' The file name has a resolution of one second, so two saves in the same second use
             ' the same path. The old file is deleted first for that reason. If an exception
             ' occurs, _PausedImage is set to Nothing and the callers skip the overlay.
-            _PausedImage = String.Format("{0}\PausedImage{1:yyyyMMddhhmmss}.jpg", IO.Path.GetTempPath(), DateTime.Now)
+            _PausedImage = String.Format("{0}\PausedImage{1:yyyyMMddHHmmss}.jpg", IO.Path.GetTempPath(), DateTime.Now)
             If File.Exists(_PausedImage) Then
                 File.Delete(_PausedImage)
             End If
@@ -643,8 +645,8 @@ Partial Public Class ASM300ExtendPlayback
             ' The frame time arrives as "yyyy/MM/dd HH:mm:ss:fff", with a colon before the
             ' milliseconds. When a rendered frame passes the loop end, playback seeks back to the
             ' start time, so the same window of footage repeats.
-            If (DateTime.ParseExact(frame, "yyyy/MM/dd HH:mm:ss:fff", Nothing) > _EndTimeLoopPlayback) Then
-                _MediaPlayer.Seek(_FireDate.ToString("yyyy/MM/dd HH:mm:ss"))
+            If (DateTime.ParseExact(frame, "yyyy/MM/dd HH:mm:ss:fff", CultureInfo.InvariantCulture) > _EndTimeLoopPlayback) Then
+                _MediaPlayer.Seek(_FireDate.ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture))
             End If
         End If
     End Sub
@@ -731,7 +733,7 @@ Partial Public Class ASM300ExtendPlayback
                 ' the process.
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
-                SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess().Handle, -1, -1)
+                SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess().Handle, New IntPtr(-1), New IntPtr(-1))
             End If
             _Disposing = True
         End If
