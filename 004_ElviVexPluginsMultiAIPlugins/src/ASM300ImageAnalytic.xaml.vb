@@ -119,13 +119,13 @@ Public Class ASM300ImageAnalytic
         Me._EnablePeopleRegistration = enablePeopleRegistration
         Me._EnableVehicleRegistration = enableVehicleRegistration
 
-        Me._ImageWidth = bi.Width
-        Me._ImageHeight = bi.Height
+        Me._ImageWidth = bi.PixelWidth
+        Me._ImageHeight = bi.PixelHeight
 
         Dim scaleX As Double = actualWidth / bi.Width
         Dim scaleY As Double = actualHeight / bi.Height
-        Me._PausedImage.Width = actualWidth
-        Me._PausedImage.Height = actualHeight
+        Me._PausedImage.Width = actualWidth / magnification
+        Me._PausedImage.Height = actualHeight / magnification
 
         Dim top As Double = 0
         Dim left As Double = 0
@@ -424,19 +424,19 @@ Public Class ASM300ImageAnalytic
         rectangle.Margin = New Thickness(newXmin + thickness.Left, newYmin + thickness.Top, 0, 0)
 
         ' Limits the right and bottom edges against the displayed image size, measured from the
-        ' unpadded xMin and YMin.
-        If rectangle.Width + xMin > Me._PausedImage.Width Then
-            rectangle.Width = Me._PausedImage.Width - xMin
+        ' padded left and top edges.
+        If rectangle.Width + newXmin > Me._PausedImage.Width Then
+            rectangle.Width = Me._PausedImage.Width - newXmin
         End If
 
-        If rectangle.Height + YMin > Me._PausedImage.Height Then
-            rectangle.Height = Me._PausedImage.Height - YMin
+        If rectangle.Height + newYmin > Me._PausedImage.Height Then
+            rectangle.Height = Me._PausedImage.Height - newYmin
         End If
 
     End Sub
 
     ''' <summary>
-    ''' Search entries appear only when research is enabled. The registration entry is always added.
+    ''' Search entries appear only when research is enabled. Registration entries appear only when that registration is enabled.
     ''' People get two search entries that differ only in how many attributes are sent.
     ''' </summary>
     Private Sub CreateRectangleContextMenu(rectangle As Rectangle, analyticImage As AnalyticImageItemResponse)
@@ -448,7 +448,9 @@ Public Class ASM300ImageAnalytic
                 If Me._EnableResearch Then
                     contextMenu.Items.Add(CreateMenuItem(faceParam, My.Resources.DisplaySearchSimilarFace, SearchFace))
                 End If
-                contextMenu.Items.Add(CreateMenuItem(faceParam, My.Resources.DisplayTextFaceRegistration, RegisterFace))
+                If Me._EnableFaceRegistration Then
+                    contextMenu.Items.Add(CreateMenuItem(faceParam, My.Resources.DisplayTextFaceRegistration, RegisterFace))
+                End If
                 rectangle.ContextMenu = contextMenu
 
             Case Constants.CODLableTypeDetect.Body
@@ -460,7 +462,9 @@ Public Class ASM300ImageAnalytic
                 If Me._EnableResearch Then
                     contextMenu.Items.Add(CreateMenuItem(peopleItem, My.Resources.DisplayTextResearchPeopleOption2, SearchPeople2))
                 End If
-                contextMenu.Items.Add(CreateMenuItem(peopleItem, My.Resources.DisplayTextPeopleRegistration, RegisterPeople))
+                If Me._EnablePeopleRegistration Then
+                    contextMenu.Items.Add(CreateMenuItem(peopleItem, My.Resources.DisplayTextPeopleRegistration, RegisterPeople))
+                End If
                 rectangle.ContextMenu = contextMenu
             Case Constants.CODLableTypeDetect.DefaultValue
             Case Constants.CODLableTypeDetect.Bike, Constants.CODLableTypeDetect.Car
@@ -468,7 +472,9 @@ Public Class ASM300ImageAnalytic
                 If Me._EnableResearch Then
                     contextMenu.Items.Add(CreateMenuItem(vehicleItem, My.Resources.SearchForSimilarCharacteristics, SearchVehicle))
                 End If
-                contextMenu.Items.Add(CreateMenuItem(vehicleItem, My.Resources.DisplayTextVehicleRegistration, RegisterVehicle))
+                If Me._EnableVehicleRegistration Then
+                    contextMenu.Items.Add(CreateMenuItem(vehicleItem, My.Resources.DisplayTextVehicleRegistration, RegisterVehicle))
+                End If
                 rectangle.ContextMenu = contextMenu
             Case Constants.CODLableTypeDetect.Upshot
         End Select
@@ -579,6 +585,7 @@ Public Class ASM300ImageAnalytic
             Dim encoder = New PngBitmapEncoder()
             encoder.Frames.Add(BitmapFrame.Create(source))
             encoder.Save(memoryStream)
+            memoryStream.Position = 0
             Dim bitmapImage = New BitmapImage()
             bitmapImage.BeginInit()
             bitmapImage.DecodePixelWidth = width
@@ -601,7 +608,7 @@ Public Class ASM300ImageAnalytic
         faceParam.FaceMatchingItem1.IsSearchByImage = True
         faceParam.FaceMatchingItem1.IsSearchByMachingListId = False
         faceParam.FaceMatchingItem1.FaceCoordinatX = faceItem.ItemCoordinateX
-        faceParam.FaceMatchingItem1.FaceCoordinatX = faceItem.ItemCoordinateX
+        faceParam.FaceMatchingItem1.FaceCoordinatY = faceItem.ItemCoordinateY
         faceParam.FaceMatchingItem1.FaceWidth = faceItem.ItemWidth
         faceParam.FaceMatchingItem1.FaceHeight = faceItem.ItemHeight
         faceParam.FaceMatchingItem1.Base64FaceImageItem = faceItem.Base64DetectItem
