@@ -4,14 +4,19 @@ Imports Newtonsoft.Json
 
 
 Public Class ASM300Service
+    Private Shared ReadOnly PluginSDKLock As New Object
     Protected Shared ReadOnly Property PluginSDK() As ASM300PluginSDK.PluginSDKAPI
         Get
             ' The SDK instance is created on first access and stored on Plugin, so every later
             ' call shares it. Its name joins vendor and plugin name with an underscore; vendor "V"
             ' and name "N" give "V_N".
             If Plugin.PluginSDK Is Nothing Then
-                Dim spi As New Plugin
-                Plugin.PluginSDK = New ASM300PluginSDK.PluginSDKAPI($"{spi.VendorName}_{spi.Name}", spi.VendorName)
+                SyncLock PluginSDKLock
+                    If Plugin.PluginSDK Is Nothing Then
+                        Dim spi As New Plugin
+                        Plugin.PluginSDK = New ASM300PluginSDK.PluginSDKAPI($"{spi.VendorName}_{spi.Name}", spi.VendorName)
+                    End If
+                End SyncLock
             End If
 
             Return Plugin.PluginSDK
@@ -34,7 +39,7 @@ Public Class ASM300Service
     End Sub
     Public Shared Sub Live(cameraId As Integer, monitor As Integer)
         Try
-            PluginSDK.Live(cameraId, 1)
+            PluginSDK.Live(cameraId, monitor)
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod.Name)
         End Try
@@ -248,7 +253,7 @@ Public Class ASM300Service
 
                             ' Map entries whose camera is not in the camera list are skipped, so
                             ' they get no icon.
-                            Dim cam As ASM300Camera = cameras.FirstOrDefault(Function(x) x.CameraID.Equals(c.CameraId))
+                            Dim cam As ASM300Camera = cameras?.FirstOrDefault(Function(x) x.CameraID.Equals(c.CameraId))
 
                             If cam IsNot Nothing Then
                                 mapitems.Add(New FacilityMapItem With {
