@@ -167,6 +167,7 @@ Public Class ASM300Snapshot
     End Sub
 
     Private Sub Snapshot_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        Dim fullSource As BitmapSource = _BitmapSource
         If radioBtnCropped.IsChecked() Then
             If _SelectRectWidth = 0 Or _SelectRectHeight = 0 Then
                 Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.SnapshotSelectImageArea, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, False), False, True, 1.0)
@@ -176,10 +177,22 @@ Public Class ASM300Snapshot
             ' Maps canvas coordinates to bitmap pixels: subtract the centring offset, scale by
             ' bitmap/display size. E.g. canvas 608, image 600, bitmap 1200, left 154: (154 - 4) /
             ' 600 * 1200 = 300.
-            Dim x As Integer = (_SelectRectLeft - (CanvasImage.ActualWidth - SnapshotImage.ActualWidth) / 2.0) / SnapshotImage.ActualWidth * _BitmapSource.Width
-            Dim y As Integer = (_SelectRectTop - (CanvasImage.ActualHeight - SnapshotImage.ActualHeight) / 2.0) / SnapshotImage.ActualHeight * _BitmapSource.Height
-            Dim w As Integer = _SelectRectWidth / SnapshotImage.ActualWidth * _BitmapSource.Width
-            Dim h As Integer = _SelectRectHeight / SnapshotImage.ActualHeight * _BitmapSource.Height
+            Dim left As Integer = Math.Min(_SelectRectLeft, _SelectRectLeft + _SelectRectWidth)
+            Dim top As Integer = Math.Min(_SelectRectTop, _SelectRectTop + _SelectRectHeight)
+            Dim x As Integer = (left - (CanvasImage.ActualWidth - SnapshotImage.ActualWidth) / 2.0) / SnapshotImage.ActualWidth * _BitmapSource.PixelWidth
+            Dim y As Integer = (top - (CanvasImage.ActualHeight - SnapshotImage.ActualHeight) / 2.0) / SnapshotImage.ActualHeight * _BitmapSource.PixelHeight
+            Dim w As Integer = Math.Abs(_SelectRectWidth) / SnapshotImage.ActualWidth * _BitmapSource.PixelWidth
+            Dim h As Integer = Math.Abs(_SelectRectHeight) / SnapshotImage.ActualHeight * _BitmapSource.PixelHeight
+            Dim right As Integer = Math.Min(x + w, _BitmapSource.PixelWidth)
+            Dim bottom As Integer = Math.Min(y + h, _BitmapSource.PixelHeight)
+            x = Math.Max(x, 0)
+            y = Math.Max(y, 0)
+            w = right - x
+            h = bottom - y
+            If w <= 0 Or h <= 0 Then
+                Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.SnapshotSelectImageArea, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, False), False, True, 1.0)
+                Return
+            End If
 
             ' Replaces _BitmapSource, so the clipboard, file and print branches below all use the
             ' cropped frame.
@@ -196,6 +209,7 @@ Public Class ASM300Snapshot
             Try
                 If Not Utilities.IsGrantedDirectoryPermission(txtLocation.Text) Then
                     Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.ErrorSavingFile2, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1.0)
+                    _BitmapSource = fullSource
                     Return
                 End If
 
@@ -210,6 +224,7 @@ Public Class ASM300Snapshot
             Catch ex As Exception
                 Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
                 Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.ErrorSavingFile2, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1.0)
+                _BitmapSource = fullSource
                 Return
             End Try
         Else
@@ -268,6 +283,7 @@ Public Class ASM300Snapshot
     End Function
 
     Private Sub Close_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        If _Timer IsNot Nothing Then _Timer.Stop()
         Me.Close()
     End Sub
 
