@@ -79,6 +79,7 @@ Public Class ASM300VideoPlayer
     Private _EnableFaceRegistration As Boolean = True
     Private _EnablePeopleRegistration As Boolean = True
     Private _EnableVehicleRegistration As Boolean = True
+    Private _TemporaryImagePath As String
 
 #End Region
 
@@ -167,6 +168,7 @@ Public Class ASM300VideoPlayer
             _CurrentUser = ASM300Service.GetCurrentUser
             _PlaybackModel = New PlaybackModel
             _Recorder = recorder
+            _ParentScrollViewer = parentScrollViewer
             ' The invariant culture keeps the "/" separators literal whatever the system date
             ' separator is.
             _MediaPlayer = New ASM300MediaPlayer(recorder.DeviceType, recorder.IPAddress, recorder.Port, recorder.UserName, recorder.Password, recorder.ChanelID, _FireDate.ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), False)
@@ -310,7 +312,7 @@ Public Class ASM300VideoPlayer
                 End If
 
                 If _PausedImage IsNot Nothing Then
-                    If Me._ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth, _MediaPlayer.GetImageHeight, EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnablePeopleRegistration) Then
+                    If Me._ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth, _MediaPlayer.GetImageHeight, EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnableVehicleRegistration) Then
                         AddASM300ImageAnalytic()
                     End If
 
@@ -341,7 +343,7 @@ Public Class ASM300VideoPlayer
                                                                                        End If
 
                                                                                        If _PausedImage IsNot Nothing Then
-                                                                                           If Me._ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth, _MediaPlayer.GetImageHeight, EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnablePeopleRegistration) Then
+                                                                                           If Me._ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth, _MediaPlayer.GetImageHeight, EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnableVehicleRegistration) Then
                                                                                                AddASM300ImageAnalytic()
                                                                                                ' Keeps Next disabled for one second after the
                                                                                                ' overlay appears, which limits how fast frames can
@@ -386,7 +388,7 @@ Public Class ASM300VideoPlayer
                 Return
             End If
 
-            Dim snapshotImagePath As String = String.Format("{0}{1:yyyyMMddhhmmss}.jpg", Path.GetTempPath(), DateTime.Now)
+            Dim snapshotImagePath As String = String.Format("{0}{1:yyyyMMddHHmmss}.jpg", Path.GetTempPath(), DateTime.Now)
 
             ' While PlayingStatus is True, the frame already saved by SavePausedImage is shown
             ' instead of taking a new snapshot.
@@ -431,6 +433,7 @@ Public Class ASM300VideoPlayer
                     Utilities.OpenSubWindowDialog(_ExtendVideoController)
                 Else
                     Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.RecoderDisconnectMessage, String.Empty, Constants.MessageLayoutType.OKLayout), False)
+                    Me.CloseExtendPlayer()
                 End If
             End If
         Catch ex As Exception
@@ -442,7 +445,7 @@ Public Class ASM300VideoPlayer
         Try
             ' The file name has one-second resolution, so an existing file with the same name is
             ' deleted first and the snapshot is written fresh.
-            _PausedImage = String.Format("{0}\PausedImage{1:yyyyMMddhhmmss}.jpg", Path.GetTempPath(), DateTime.Now)
+            _PausedImage = String.Format("{0}\PausedImage{1:yyyyMMddHHmmss}.jpg", Path.GetTempPath(), DateTime.Now)
 
             If File.Exists(_PausedImage) Then
                 File.Delete(_PausedImage)
@@ -466,7 +469,8 @@ Public Class ASM300VideoPlayer
     Public Function GetImage() As Drawing.Image
         Try
             If _MediaPlayer IsNot Nothing Then
-                Dim imagePath As String = String.Format("{0}\{1:yyyyMMddhhmmss}.jpg", Path.GetTempPath(), DateTime.Now)
+                Dim imagePath As String = String.Format("{0}\{1:yyyyMMddHHmmss}.jpg", Path.GetTempPath(), DateTime.Now)
+                _TemporaryImagePath = imagePath
                 _MediaPlayer.SnapShot(True, imagePath)
 
                 If File.Exists(imagePath) Then
@@ -486,7 +490,7 @@ Public Class ASM300VideoPlayer
                 ' The image is disposed before the delete so its lock on the file is released
                 ' first.
                 image.Dispose()
-                Dim imagePath As String = String.Format("{0}\{1:yyyyMMddhhmmss}.jpg", Path.GetTempPath(), DateTime.Now)
+                Dim imagePath As String = _TemporaryImagePath
 
                 If File.Exists(imagePath) Then
                     File.Delete(imagePath)
@@ -598,7 +602,7 @@ Public Class ASM300VideoPlayer
                                                                                 End If
 
                                                                                 If _PausedImage IsNot Nothing AndAlso _MediaPlayer IsNot Nothing Then
-                                                                                    If Me._ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth, _MediaPlayer.GetImageHeight, EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnablePeopleRegistration) Then
+                                                                                    If Me._ASM300ImageAnalytic.LoadPausedImage(_PausedImage, _MediaPlayer.GetImageWidth, _MediaPlayer.GetImageHeight, EnableResearchObjectWhenVideoPaused, EnableFaceRegistration, EnablePeopleRegistration, EnableVehicleRegistration) Then
                                                                                         AddASM300ImageAnalytic()
                                                                                     End If
 
@@ -708,8 +712,8 @@ Public Class ASM300VideoPlayer
     Private Sub OnFrameRender(timeZone As Integer, frame As String)
         If Me._PlayMode Then
             If Me._IsRepeatPlay Then
-                If DateTime.Compare(DateTime.ParseExact(frame, "yyyy/MM/dd HH:mm:ss:fff", Nothing), Me._EndTimeLoopPlayback) > 0 Then
-                    _MediaPlayer.Seek(Me._FireDate.ToString("yyyy/MM/dd HH:mm:ss"))
+                If DateTime.Compare(DateTime.ParseExact(frame, "yyyy/MM/dd HH:mm:ss:fff", System.Globalization.CultureInfo.InvariantCulture), Me._EndTimeLoopPlayback) > 0 Then
+                    _MediaPlayer.Seek(Me._FireDate.ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture))
                 End If
             End If
         End If
@@ -810,6 +814,7 @@ Public Class ASM300VideoPlayer
     Private Sub SetRegion(x1 As Integer, y1 As Integer, x2 As Integer, y2 As Integer)
         SetWindowRgn(_MediaPlayer.Handle, CreateRectRgn(x1, y1, x2, y2), True)
         m_WndHdc = GetWindowDC(_MediaPlayer.Handle)
+        ReleaseDC(_MediaPlayer.Handle, m_WndHdc)
     End Sub
 
     Public Shared Function ScaleRectDownFromDPI(sourceRect As Rect, dpiScale As DpiScale) As Rect
@@ -870,7 +875,7 @@ Public Class ASM300VideoPlayer
 
     Private _Disposing As Boolean = False
     <System.Runtime.InteropServices.DllImport("kernel32.dll", CharSet:=System.Runtime.InteropServices.CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
-    Private Shared Function SetProcessWorkingSetSize(ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As Integer, ByVal dwMaximumWorkingSetSize As Integer) As Integer
+    Private Shared Function SetProcessWorkingSetSize(ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As IntPtr, ByVal dwMaximumWorkingSetSize As IntPtr) As Integer
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -896,7 +901,7 @@ Public Class ASM300VideoPlayer
 
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
-                SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess().Handle, -1, -1)
+                SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess().Handle, New IntPtr(-1), New IntPtr(-1))
             End If
             _Disposing = True
         End If
