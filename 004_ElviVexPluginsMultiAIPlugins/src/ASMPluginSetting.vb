@@ -86,13 +86,15 @@ Public Class ASMPluginSetting
                                                    CreateSettingFolder(CStr(If(presetSetting, _PresetSettingFilePath, _PluginSettingFilePath)))
                                                    Using settingWriter = New StringWriter()
                                                        If (presetSetting = True) Then
-                                                           Dim settingFileStream = File.Create(String.Format("{0}", _PresetSettingFilePath))
-                                                           dataFormatter.Serialize(settingFileStream, settings)
-                                                           settingFileStream.Close()
+                                                           Using settingFileStream = File.Create(String.Format("{0}", _PresetSettingFilePath))
+                                                               dataFormatter.Serialize(settingFileStream, settings)
+                                                               settingFileStream.Close()
+                                                           End Using
                                                        Else
-                                                           Dim settingFileStream = File.Create(String.Format("{0}", _PluginSettingFilePath))
-                                                           dataFormatter.Serialize(settingFileStream, settings)
-                                                           settingFileStream.Close()
+                                                           Using settingFileStream = File.Create(String.Format("{0}", _PluginSettingFilePath))
+                                                               dataFormatter.Serialize(settingFileStream, settings)
+                                                               settingFileStream.Close()
+                                                           End Using
                                                        End If
                                                    End Using
 
