@@ -281,7 +281,7 @@ Public Class SectionFaceAlarmViewModel
         End Get
         Set(value As Integer)
             _SelectedFaceAlarmTab = value
-            OnPropertyChanged("FaceAlarmEventTabSelected")
+            OnPropertyChanged("SelectedFaceAlarmTab")
             RaiseEvent OnHandleFilterEvent()
         End Set
     End Property
@@ -448,6 +448,10 @@ Public Class SectionFaceAlarmViewModel
         ' Starting equal to the placeholder means the first real face choice counts as a
         ' change.
         CurrentBase64String = WatchlistItem.base64Watchlist
+        If _ConditionSearchModel IsNot Nothing Then
+            RemoveHandler Me._ConditionSearchModel.OnHandleSetWatchlistItem, AddressOf SetFaceWatchingImage
+            _ConditionSearchModel.Dispose()
+        End If
         _ConditionSearchModel = New ConditionSearchViewModel(Constants.PluginWorkspaceType.EventMonitor, False)
         _ConditionSearchModel.FaceRegisteredSearchResult(False, False) 'get initial list face registered  
         ' Picking a registered face in the search model updates this section's watchlist
@@ -535,6 +539,7 @@ Public Class SectionFaceAlarmViewModel
         ' Hooks the alarm items and the face picker again when the past-event tab is shown.
         MyBase.AddHandlerForAlarmEventItem()
         If ConditionSearchModel IsNot Nothing Then
+            RemoveHandler Me.ConditionSearchModel.OnHandleSetWatchlistItem, AddressOf SetFaceWatchingImage
             AddHandler Me.ConditionSearchModel.OnHandleSetWatchlistItem, AddressOf SetFaceWatchingImage
         End If
         ' The bitmap is rebuilt from the stored base64 text only when it is missing, so an
