@@ -432,9 +432,9 @@ Public Class AlarmItemViewModel
 
     Public ReadOnly Property DoubleSimilarity As Double
         Get
-            ' Nothing gives 0. Any other text goes through Double.Parse with the current
+            ' Nothing gives 0. Any other text goes through Double.Parse with the invariant
             ' culture and throws FormatException if it is not numeric there.
-            Return If(Me.Similarity Is Nothing, 0, Double.Parse(Me.Similarity))
+            Return If(Me.Similarity Is Nothing, 0, Double.Parse(Me.Similarity, Globalization.CultureInfo.InvariantCulture))
         End Get
     End Property
 
@@ -497,9 +497,11 @@ Public Class AlarmItemViewModel
                 End If
                 Return
             End If
+        Else
+            Return
         End If
-        ' ConfirmedStatus changes locally after the call. This also happens when no response
-        ' or no status body came back.
+        ' ConfirmedStatus changes locally after the call. This happens only when a status
+        ' body came back.
         If Not String.IsNullOrEmpty(command) Then
             Me.ConfirmedStatus = command
         End If
