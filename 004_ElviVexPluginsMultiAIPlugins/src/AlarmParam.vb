@@ -865,6 +865,13 @@ Public Class AlarmParam
                     ListAlarmItemResultToFilter.Clear()
                     ListAlarmItemResultToFilter = Nothing
                 End If
+                If _VideoController IsNot Nothing Then
+                    RemoveHandler _VideoController.OnOpenFaceRegistrationWindow, AddressOf OpenFaceRegistrationWindow
+                    RemoveHandler _VideoController.OnOpenPeopleRegistrationWindow, AddressOf OpenPeopleRegistrationWindow
+                    RemoveHandler _VideoController.OnOpenVehicleRegistrationWindow, AddressOf OpenVehicleRegistrationWindow
+                    _VideoController.Dispose()
+                    _VideoController = Nothing
+                End If
                 If PluginMenuModel IsNot Nothing Then
                     PluginMenuModel.Dispose()
                     PluginMenuModel = Nothing
