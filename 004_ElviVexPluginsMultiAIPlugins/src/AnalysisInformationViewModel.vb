@@ -476,7 +476,7 @@ Public Class AnalysisInformationViewModel
                         ' anything else shows None.
                         InfoList.Add(New DetectedInfoItem() With {.TitleName = String.Format("{0}", My.Resources.DisplayTextRecommendedSize), .ContentName = IIf(recommendedSizes.Recommended.ToLower().Equals("yes"), My.Resources.DisplayTextYes, My.Resources.DisplayTextNone)})
                     End If
-                    If Not recommendedSizes.DetectPixelWidth Is Nothing AndAlso recommendedSizes.DetectPixelHeight Then
+                    If Not recommendedSizes.DetectPixelWidth Is Nothing AndAlso Not recommendedSizes.DetectPixelHeight Is Nothing Then
                         ' The size shows as width x height; a width of 64 and height of 128
                         ' display as "64x128".
                         InfoList.Add(New DetectedInfoItem() With {.TitleName = String.Format("{0}", My.Resources.DisplayTextDetectSize), .ContentName = String.Format("{0}x{1}", recommendedSizes.DetectPixelWidth, recommendedSizes.DetectPixelHeight)})
