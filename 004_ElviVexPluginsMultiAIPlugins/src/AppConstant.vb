@@ -557,7 +557,7 @@ Public Class AppConstant
     Public Const ExportFilterN3R = "Lorvolin Proprietary Video File|*.n3r"
     Public Const ExportDestinationAVI = "AVI (Audio Video Interleave)"
     Public Const ExportDestinationG64X = "G64 (Genetec Original Format)"
-    Public Const FileFormatDate = "yyyyMMdd_hh_mm_ss"
+    Public Const FileFormatDate = "yyyyMMdd_HH_mm_ss"
     Public Const ExportFileFormatDate = "yyyyMMdd_HH_mm_ss"
     Public Const ROIRegionFormat = "Top {0}%, Left {1}%, Width {2}%, Height {3}%"
 
