@@ -605,11 +605,11 @@ Public Class AttributeSettingViewModel
 #End Region
 
     ''' <summary>
-    ''' This is an Async Sub, so callers cannot await it, and the per-type lists stay Nothing
-    ''' until the stored settings have been read. An entry that is empty, missing or
+    ''' Callers wait on the returned task; the per-type lists stay Nothing until the stored
+    ''' settings have been read. An entry that is empty, missing or
     ''' deserializes to Nothing falls back to the InitData defaults.
     ''' </summary>
-    Public Async Sub LoadConfigAsync()
+    Public Async Function LoadConfigAsync() As Task
         Try
             ' Starts from an empty list so that a missing entry reaches the InitData branch
             ' below.
@@ -674,7 +674,7 @@ Public Class AttributeSettingViewModel
             'Write log error
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
-    End Sub
+    End Function
     ''' <summary>
     ''' Validates, asks before deleting the watchlists affected by the change, then saves.
     ''' Returns True only when the store write succeeds; returns False on validation failure,

@@ -35,6 +35,7 @@ Partial Public Class AttributeSettingWindow
             Dim cancellationTokenSource = New CancellationTokenSource()
             Dim token = cancellationTokenSource.Token
             Dim ui = TaskScheduler.Current
+            Dim loadTask As Task = Nothing
             ' Every step runs through Dispatcher.Invoke because the controls and DataContext
             ' belong to the UI thread. Order: dim and disable the body, show the spinner, create
             ' the view model, start loading, then bind.
@@ -45,20 +46,28 @@ Partial Public Class AttributeSettingWindow
                                                                SpinnerLoading.Visibility = Visibility.Visible
                                                                _ViewModel = New AttributeSettingViewModel(_CameraSearchModel)
                                                                _ViewModel.IsLoading = True
-                                                               _ViewModel.LoadConfigAsync()
+                                                               loadTask = _ViewModel.LoadConfigAsync()
                                                                _ViewModel.GetDataWatchlistAllServer()
                                                                DataContext = _ViewModel
                                                            End Sub)
+                                      ' The wait blocks only this pool thread; the load's awaits resume on the
+                                      ' UI thread, which Invoke has released.
+                                      If loadTask IsNot Nothing Then
+                                          loadTask.Wait()
+                                      End If
                                   End Sub, token, TaskCreationOptions.None, ui).ContinueWith(Sub(t As Task)
                                                                                                  ' ContinueWith with no options runs whether the
                                                                                                  ' first task completed or faulted, so the body is
                                                                                                  ' re-enabled and the spinner hidden either way.
+                                                                                                 If t.IsFaulted Then
+                                                                                                     Logger.WriteException(t.Exception, System.Reflection.MethodBase.GetCurrentMethod().Name)
+                                                                                                 End If
                                                                                                  Me.Dispatcher.Invoke(Sub()
                                                                                                                           gridBody.Opacity = 1
                                                                                                                           gridBody.IsEnabled = True
                                                                                                                           SpinnerLoading.Visibility = Visibility.Hidden
-                                                                                                                          _ViewModel.IsLoading = False
                                                                                                                           If _ViewModel IsNot Nothing Then
+                                                                                                                              _ViewModel.IsLoading = False
                                                                                                                               DataContext = _ViewModel
                                                                                                                           End If
                                                                                                                       End Sub)
