@@ -216,19 +216,20 @@ Public Class BaseViewModel
     ''' </summary>
     Public Shared Function CropImage(imageSource As Bitmap, xCoordinate As Integer, yCoordinate As Integer, width As Integer, height As Integer) As String
         Dim sourceRectangle = New Rectangle(xCoordinate, yCoordinate, width, height) 'Create Rectangle, defining boundaries of the crop
-        Dim bitMapTarget As Bitmap = New Bitmap(sourceRectangle.Width, sourceRectangle.Height) 'Create new Bitmap, used as a target for the cropped image
+        Using bitMapTarget As Bitmap = New Bitmap(sourceRectangle.Width, sourceRectangle.Height) 'Create new Bitmap, used as a target for the cropped image
         Using targetGraphics = Graphics.FromImage(bitMapTarget) 'Cropping image
             targetGraphics.DrawImage(imageSource, New Rectangle(0, 0, bitMapTarget.Width, bitMapTarget.Height), sourceRectangle, GraphicsUnit.Pixel)
         End Using
         Return ConvertBitmapToBase64(bitMapTarget) 'Return cropped image as Base 64 string
+        End Using
     End Function
     Public Shared Function GetThumnailImageByKey(ByVal thumnail_key As String) As BitmapSource
         Return Base64ToImage(String.Empty)
     End Function
     ''' <summary>
     ''' Stride is the width times bytes per pixel, rounded up. Example: 100 pixels wide at 32
-    ''' bits gives 400 bytes per row. The Bitmap reads the unmanaged buffer directly, so that
-    ''' memory must stay valid while the Bitmap is in use. The pixel format is fixed at 32 bits.
+    ''' bits gives 400 bytes per row. The pixels are copied out of the unmanaged buffer, so that
+    ''' memory is freed before returning. The pixel format is fixed at 32 bits.
     ''' </summary>
     Public Shared Function ConvertToBitmap(ByVal bitmapSource As BitmapSource) As Bitmap
         ' Get width and height, both needed for Bitmap constructor.
@@ -240,11 +241,22 @@ Public Class BaseViewModel
 
         ' Marshal pixel bytes to unmanaged object.
         Dim pointer As IntPtr = Marshal.AllocHGlobal(CType((height * stride), Integer))
-        bitmapSource.CopyPixels(New Int32Rect(0, 0, width, height), pointer, CType((height * stride), Integer),
-            CType(stride, Integer))
+        Try
+            bitmapSource.CopyPixels(New Int32Rect(0, 0, width, height), pointer, CType((height * stride), Integer),
+                CType(stride, Integer))
 
-        ' Create and return Bitmap instance.
-        Return New Bitmap(width, height, CType(stride, Integer), System.Drawing.Imaging.PixelFormat.Format32bppPArgb, pointer)
+            ' Create and return Bitmap instance.
+            Using tmp As New Bitmap(width, height, CType(stride, Integer), System.Drawing.Imaging.PixelFormat.Format32bppPArgb, pointer)
+                Dim result As New Bitmap(width, height, System.Drawing.Imaging.PixelFormat.Format32bppPArgb)
+                Using g As Graphics = Graphics.FromImage(result)
+                    g.CompositingMode = System.Drawing.Drawing2D.CompositingMode.SourceCopy
+                    g.DrawImage(tmp, New Rectangle(0, 0, width, height))
+                End Using
+                Return result
+            End Using
+        Finally
+            Marshal.FreeHGlobal(pointer)
+        End Try
     End Function
     ''' <summary>
     ''' Invalid Base 64 text throws FormatException; nothing is caught here.
@@ -253,7 +265,9 @@ Public Class BaseViewModel
         Dim bmp As Bitmap
         Using ms As New MemoryStream(Convert.FromBase64String(base64String))
             ms.Position = 0
-            bmp = CType(System.Drawing.Image.FromStream(ms), Bitmap)
+            Using img As System.Drawing.Image = System.Drawing.Image.FromStream(ms)
+                bmp = New Bitmap(img)
+            End Using
         End Using
         Return bmp
     End Function
