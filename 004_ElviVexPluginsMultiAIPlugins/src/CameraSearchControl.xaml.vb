@@ -156,8 +156,6 @@ Partial Public Class CameraSearchControl : Inherits UserControl : Implements IDi
                 ' While the map is open, returning here keeps the handlers from being attached a
                 ' second time.
                 If CType(DataContext, CameraSearchViewModel).IsExpandMapContainer Then Return
-                AddHandler CType(DataContext, CameraSearchViewModel).OnHandleSelectedMapItem, AddressOf MapItemSelectionChanged
-                AddHandler CType(DataContext, CameraSearchViewModel).OnHandleCameraSizeChanged, AddressOf CameraSizeSelectionChanged
 
                 If CType(DataContext, CameraSearchViewModel).MaplocationItemList Is Nothing OrElse CType(DataContext, CameraSearchViewModel).MaplocationItemList.Count = 0 Then
                     Dim message = My.Resources.ViewMapPermissionMessage
@@ -169,6 +167,8 @@ Partial Public Class CameraSearchControl : Inherits UserControl : Implements IDi
                     Utilities.ShowMessageBox(New MessageBoxUI(message, String.Empty, Constants.MessageLayoutType.OKLayout), False, True)
                     Return
                 End If
+                AddHandler CType(DataContext, CameraSearchViewModel).OnHandleSelectedMapItem, AddressOf MapItemSelectionChanged
+                AddHandler CType(DataContext, CameraSearchViewModel).OnHandleCameraSizeChanged, AddressOf CameraSizeSelectionChanged
                 CType(DataContext, CameraSearchViewModel).IsExpandMapContainer = True
                 CType(DataContext, CameraSearchViewModel).GetMapItemSelected()
 
