@@ -135,9 +135,9 @@ Public Class ConditionSearchControl
         ' digit test.
         If Not String.IsNullOrWhiteSpace(e.Text) AndAlso Not String.IsNullOrWhiteSpace(txtTarget.Text) Then
             Dim value As Integer
-            ' Example: current text "10" plus typed "5" parses as 105 and is rejected; "9" plus
-            ' "5" gives 95 and is accepted.
-            Integer.TryParse((txtTarget.Text + e.Text), value)
+            ' Example: current text "10" plus "5" typed at the end parses as 105 and is rejected;
+            ' "9" plus "5" gives 95 and is accepted. Selected text is replaced by the typed text.
+            Integer.TryParse(txtTarget.Text.Remove(txtTarget.SelectionStart, txtTarget.SelectionLength).Insert(txtTarget.SelectionStart, e.Text), value)
             outOfRange = IIf(value <= 100, False, True)
         End If
         ' Input is rejected if it contains a non-digit or would push the value above 100.
