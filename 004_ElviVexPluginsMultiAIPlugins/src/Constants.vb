@@ -325,7 +325,7 @@ Public Class Constants
         AIVMDAlarmEvent = 7
         SoundAlarmEvent = 8
         OtherAlarmEvent = 9
-        ServerSearch = 9
+        ServerSearch = 15
         AnomalySearch = 10
         _None = None
         AccessControlEvent = 11
