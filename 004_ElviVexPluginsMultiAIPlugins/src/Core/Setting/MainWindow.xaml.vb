@@ -32,7 +32,7 @@ Public Partial Class MainWindow
                 ' working set.
                 GC.Collect()
                 GC.WaitForPendingFinalizers()
-                SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, -1, -1)
+                SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, New IntPtr(-1), New IntPtr(-1))
 
             End If
             ' Set even when disposing is False, so a later Dispose(True) does nothing.
@@ -40,7 +40,7 @@ Public Partial Class MainWindow
         End If
     End Sub
 
-    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As Integer, ByVal dwMaximumWorkingSetSize As Integer) As Integer
+    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As IntPtr, ByVal dwMaximumWorkingSetSize As IntPtr) As Integer
 #End Region
 
     ''' <summary>
@@ -87,6 +87,7 @@ Public Partial Class MainWindow
             End If
         Catch ex As Exception
             Logger.WriteException(ex, Reflection.MethodBase.GetCurrentMethod().Name)
+            Throw
         End Try
     End Sub
 
