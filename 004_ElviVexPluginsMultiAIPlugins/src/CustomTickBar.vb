@@ -44,7 +44,7 @@ Public Class CustomTickBar
                                   VisualTreeHelper.GetDpi(Me).PixelsPerDip)
             ' Subtracting half the text width centres each label on its tick. The y of 45 is
             ' fixed and does not follow ActualHeight.
-            dc.DrawText(text, New Point((segment * i) + offset - text.Width / 2, 45))
+            dc.DrawText(text, New Point((segment * Index) + offset - text.Width / 2, 45))
             Index += 1
         Next
         ' The base tick marks are drawn after the labels, so they paint over any overlap.
