@@ -366,7 +366,7 @@ Public Class DateTimePicker
   ''' </summary>
   Private Sub CalDisplay_SelectedDatesChanged(sender As Object, e As SelectionChangedEventArgs) Handles CalDisplay.SelectedDatesChanged
     ' New Date().Date is 1/1/0001, the empty date, so a selection on that day changes nothing.
-    If Not (CalDisplay.SelectedDate.Value.Date = New Date().Date) Then
+    If CalDisplay.SelectedDate.HasValue AndAlso Not (CalDisplay.SelectedDate.Value.Date = New Date().Date) Then
       If Not IsNotUpdateSelectedDate Then
 
         UpdateSelectedDate()
@@ -421,9 +421,8 @@ Public Class DateTimePicker
     End If
 
     If IsDate(DateDisplay.Text) Then
-      ' When SelectedDate is Nothing, the comparison gives Nothing, which If treats as False, so
-      ' the text is not applied.
-      If SelectedDate <> CDate(DateDisplay.Text) Then
+      ' When SelectedDate is Nothing, the text is applied as well.
+      If Not SelectedDate.HasValue OrElse SelectedDate.Value <> CDate(DateDisplay.Text) Then
         SelectedDate = CDate(DateDisplay.Text)
         If SelectedDate IsNot Nothing Then
           ' Keeps the hour, minute and second parts in step with the typed date.
@@ -544,9 +543,8 @@ Public Class DateTimePicker
     End If
 
     If Not Is24Hour() Then
-      ' The designator is taken from the current clock hour, not from SelectedTime.
-      Dim date2 = Date.Parse(Date.Now.ToString("yyyy/MM/dd HH:mm:ss"))
-      SelectedDesignator = Get12HourFormat(date2.Hour)
+      ' The designator is taken from SelectedTime.
+      SelectedDesignator = Get12HourFormat()
     End If
 
     CalendarPopup.IsOpen = True
