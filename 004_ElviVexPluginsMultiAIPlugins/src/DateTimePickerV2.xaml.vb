@@ -389,7 +389,7 @@ Partial Public Class DateTimePickerV2
     ' ##### Update selected date when changing in the date or designator ("AM"/"PM") ######
     Private Sub CalDisplay_SelectedDatesChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles CalDisplay.SelectedDatesChanged
 
-        If Not CalDisplay.SelectedDate.Value.Date = New DateTime(1, 1, 1).Date Then
+        If CalDisplay.SelectedDate.HasValue AndAlso Not CalDisplay.SelectedDate.Value.Date = New DateTime(1, 1, 1).Date Then
             ' ##### Update selected date when changing in the date or designator ("AM"/"PM") ######
             If Not _IsNotUpdateSelectedDate Then
                 ' Tells CalDisplay_DisplayDateChanged that the next display change follows a new
@@ -621,9 +621,9 @@ Partial Public Class DateTimePickerV2
                 DateDisplay.Text = SelectedDate.Value.ToString(DateFormat)
             End If
         End If
-        ' When SelectedDate is Nothing, the lifted comparison yields Nothing, which If treats as
-        ' False, so the typed text is not applied.
-        If SelectedDate <> CDate(DateDisplay.Text) Then
+        ' When SelectedDate is Nothing, the typed text is applied as well. Text that is not a date
+        ' is left as it is.
+        If IsDate(DateDisplay.Text) AndAlso (Not SelectedDate.HasValue OrElse SelectedDate.Value <> CDate(DateDisplay.Text)) Then
             SelectedDate = CDate(DateDisplay.Text)
             If SelectedDate.HasValue Then
                 SelectedTime = SelectedDate.Value.TimeOfDay
@@ -732,8 +732,8 @@ Partial Public Class DateTimePickerV2
             _IsNotUpdateSelectedDate = False
         End If
 
-        ' As in DateDisplay_LostFocus, this comparison is False when SelectedDate is Nothing.
-        If SelectedDate <> CDate(DateDisplay.Text) Then
+        ' As in DateDisplay_LostFocus, the text is applied when SelectedDate is Nothing too.
+        If IsDate(DateDisplay.Text) AndAlso (Not SelectedDate.HasValue OrElse SelectedDate.Value <> CDate(DateDisplay.Text)) Then
             SelectedDate = CDate(DateDisplay.Text)
             If SelectedDate.HasValue Then
                 SelectedTime = SelectedDate.Value.TimeOfDay
