@@ -183,20 +183,20 @@ Public Class DirectionSearchViewModel
     End Sub
 
     ''' <summary>
-    ''' Must run before Dispose sets the properties to Nothing, because RemoveHandler on a Nothing
-    ''' field throws.
+    ''' Must run before Dispose sets the properties to Nothing, or the handlers would not be
+    ''' removed. Fields that are already Nothing are skipped.
     ''' </summary>
     Private Sub RemoveHandleDirectionItem()
-        RemoveHandler _LeftUpDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
-        RemoveHandler _LeftDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
-        RemoveHandler _LeftDownDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
+        If _LeftUpDirectionItem IsNot Nothing Then RemoveHandler _LeftUpDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
+        If _LeftDirectionItem IsNot Nothing Then RemoveHandler _LeftDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
+        If _LeftDownDirectionItem IsNot Nothing Then RemoveHandler _LeftDownDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
 
-        RemoveHandler _UpDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
-        RemoveHandler _DownDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
+        If _UpDirectionItem IsNot Nothing Then RemoveHandler _UpDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
+        If _DownDirectionItem IsNot Nothing Then RemoveHandler _DownDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
 
-        RemoveHandler _RightUpDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
-        RemoveHandler _RightDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
-        RemoveHandler _RightDownDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
+        If _RightUpDirectionItem IsNot Nothing Then RemoveHandler _RightUpDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
+        If _RightDirectionItem IsNot Nothing Then RemoveHandler _RightDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
+        If _RightDownDirectionItem IsNot Nothing Then RemoveHandler _RightDownDirectionItem.OnHandleDirectionItemChecked, AddressOf DirectionItemChecked
     End Sub
 
     ''' <summary>

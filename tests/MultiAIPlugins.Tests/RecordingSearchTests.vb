@@ -112,4 +112,15 @@ Public Class RecordingSearchTests
             Assert.Empty(SentSearches(_Server))
         End Using
     End Function
+
+    ' A direction already set to Nothing is skipped when the view model is disposed; the others are still released.
+    <Fact>
+    Public Sub DisposingAfterADirectionWasSetToNothingReleasesTheRest()
+        Dim directions As New DirectionSearchViewModel()
+        directions.UpDirectionItem = Nothing
+
+        directions.Dispose()
+
+        Assert.Null(directions.RightDownDirectionItem)
+    End Sub
 End Class
