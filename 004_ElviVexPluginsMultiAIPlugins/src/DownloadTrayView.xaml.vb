@@ -19,7 +19,7 @@ Partial Public Class DownloadTrayView
             Return _WorkSpace
         End Get
         Private Set(value As Workspace)
-            _WorkSpace = Workspace
+            _WorkSpace = value
         End Set
     End Property
 
@@ -100,6 +100,8 @@ Partial Public Class DownloadTrayView
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If _ExportClipPopupView IsNot Nothing Then
+            RemoveHandler _ExportClipPopupView.Closed, AddressOf OnExportClipPopupClosed
+            _ExportClipPopupView.Close()
             _ExportClipPopupView = Nothing
         End If
     End Sub
