@@ -207,6 +207,10 @@ Public Class PastEventUserPresetData
                     AiVmdPreset.Dispose()
                     AiVmdPreset = Nothing
                 End If
+                If SoundPreset IsNot Nothing Then
+                    SoundPreset.Dispose()
+                    SoundPreset = Nothing
+                End If
                 If OccupancyPreset IsNot Nothing Then
                     OccupancyPreset.Dispose()
                     OccupancyPreset = Nothing
