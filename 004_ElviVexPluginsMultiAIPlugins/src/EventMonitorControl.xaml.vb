@@ -205,6 +205,10 @@ Public Class EventMonitorControl
                                                 Me.EventMonitorSizeChanged()
                                             End Sub))
 
+            If _ViewModel IsNot Nothing Then
+                RemoveHandlerElementModel()
+                _ViewModel.Dispose()
+            End If
             _ViewModel = New EventMonitorViewModel(eventMonitor)
             _ViewModel.ScrollViewerMargin = New Thickness(0, -1, 0, 0)
             Me.Dispatcher.Invoke(New Action(Sub()
@@ -214,6 +218,9 @@ Public Class EventMonitorControl
                                                 _ViewModel.LiveEventResultModel.ResetFilterByStatus()
                                             End Sub))
 
+            If _EventListener IsNot Nothing Then
+                _EventListener.Dispose()
+            End If
             _EventListener = New ASM300EventListenner()
 
         Catch ex As Exception
@@ -232,12 +239,14 @@ Public Class EventMonitorControl
             If (_ViewModel Is Nothing) Then
                 Return
             End If
+            RemoveFilterControlHandlers()
             AddHandler _ViewModel.OnHandleGetCurrentViewData, AddressOf HandleGetCurrentViewData
             If _ViewModel.SearchTimePastEventModel IsNot Nothing Then
                 SearchTimePastEvent.DataContext = _ViewModel.SearchTimePastEventModel
             End If
             If _ViewModel.CameraServerItemLiveModel IsNot Nothing Then
                 CameraSearchLiveEventControl.DataContext = _ViewModel.CameraServerItemLiveModel
+                CameraSearchLiveEventControl.RemovePreferenceHandler()
                 CameraSearchLiveEventControl.AddPreferenceHandler()
             End If
             If _ViewModel.CameraServerItem IsNot Nothing Then
@@ -369,6 +378,34 @@ Public Class EventMonitorControl
     End Sub
 
 
+    Private Sub RemoveFilterControlHandlers()
+        RemoveHandler FaceLiveEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler PeopleLiveEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler AIVMDLiveEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler SoundLiveEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler OtherLiveEvent.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler VehicleLiveEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler AnomalyLiveEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler FacePastEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler PeoplePastEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler AIVMDPastEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler SoundPastEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler OtherPastEvent.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler VehiclePastEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler AnomalyPastEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler CameraSearchLiveEventControl.OnHandleRenderPositionLayout, AddressOf EventMonitorControl_RenderPositionLayout
+        RemoveHandler CameraSearchLiveEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler CameraSearchPastEventControl.OnHandleRenderPositionLayout, AddressOf EventMonitorControl_RenderPositionLayout
+        RemoveHandler CameraSearchPastEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler ServerSearchPastEventControl.OnHandleRenderPositionLayout, AddressOf EventMonitorControl_RenderPositionLayout
+        RemoveHandler ServerSearchPastEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler ServerSearchPastEventControl.OnHandleServerSelectionChanged, AddressOf PastEventSelectServerSearchActivedTab
+        RemoveHandler ServerSearchLiveEventControl.OnHandleRenderPositionLayout, AddressOf EventMonitorControl_RenderPositionLayout
+        RemoveHandler ServerSearchLiveEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+        RemoveHandler ServerSearchLiveEventControl.OnHandleServerSelectionChanged, AddressOf LiveEventSelectServerSearchActivedTab
+        RemoveHandler LiveEventResultControl.OnHandleGetStatus, AddressOf FilterControl_GetStatus
+    End Sub
+
     ''' <summary>
     ''' Only ever disables or hides. Nothing here turns these controls back on when the multi-server
     ''' live alarm setting is off.
@@ -487,6 +524,12 @@ Public Class EventMonitorControl
             RemoveHandler OtherLiveEvent.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
             OtherLiveEvent.Dispose()
             OtherLiveEvent = Nothing
+            RemoveHandler VehicleLiveEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+            VehicleLiveEventControl.Dispose()
+            VehicleLiveEventControl = Nothing
+            RemoveHandler AnomalyLiveEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+            AnomalyLiveEventControl.Dispose()
+            AnomalyLiveEventControl = Nothing
 
             SearchTimePastEvent.Dispose()
             SearchTimePastEvent = Nothing
@@ -512,6 +555,9 @@ Public Class EventMonitorControl
             RemoveHandler VehiclePastEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
             VehiclePastEventControl.Dispose()
             VehiclePastEventControl = Nothing
+            RemoveHandler AnomalyPastEventControl.OnHandleUpdateBorderBrushColor, AddressOf FilterControl_UpdateBorderBrushColor
+            AnomalyPastEventControl.Dispose()
+            AnomalyPastEventControl = Nothing
             RemoveHandler PastEventResultControl.OnHandleEventMonitorReport, AddressOf HandlePastEventMonitorReport
             PastEventResultControl.Dispose()
             PastEventResultControl = Nothing
