@@ -27,8 +27,7 @@ Partial Public Class EventMonitorViewModel
             ' Call some thing update UI after select date time.
             If Not ValidSearchAlarmItem() Then Return
             ' The first trigger sets the loading flag, hides the load-more button and waits one
-            ' second. A trigger that arrives while loading is already set skips the wait and
-            ' requests straight away.
+            ' second. A trigger that arrives while loading is already set is ignored.
             If Not IsLoadingDataPastEventTab Then
                 IsLoadingDataPastEventTab = True
 
@@ -37,6 +36,8 @@ Partial Public Class EventMonitorViewModel
                 End If
 
                 Await Task.Delay(1000)
+            Else
+                Return
             End If
             ' True here, unlike the False for a new search, and the token of the current search
             ' source is reused.
