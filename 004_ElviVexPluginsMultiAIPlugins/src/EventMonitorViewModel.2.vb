@@ -411,7 +411,7 @@ Partial Public Class EventMonitorViewModel
             ' before it, LastOrDefault yields the enum's default value. Because of the
             ' OrderBy, the order in which the list was filled does not matter.
             Dim previousSection = _FilterStatusByType.Where(Function(filter) filter < filterType).OrderBy(Function(filter) filter).LastOrDefault()
-            If previousSection.Equals(New KeyValuePair(Of Integer, Boolean)) Then
+            If Not _FilterStatusByType.Any(Function(filter) filter < filterType) Then
                 SetMarginFilter(filterType, resultMargin)
                 Exit Sub
             Else
@@ -574,7 +574,7 @@ Partial Public Class EventMonitorViewModel
                 ' The past-event search sections are switched on only when at least one camera
                 ' exists and AlarmTypes is set. These flags are only ever set to True here and
                 ' are never cleared.
-                If CameraServerItem.CameraInfoList.Count > 0 AndAlso AlarmTypes IsNot Nothing Then
+                If CameraServerItem IsNot Nothing AndAlso CameraServerItem.CameraInfoList IsNot Nothing AndAlso CameraServerItem.CameraInfoList.Count > 0 AndAlso AlarmTypes IsNot Nothing Then
                     For Each systemType As AlarmType In AlarmTypes
                         ' Section names are matched case-insensitively against the enum names.
                         ' Sections with no matching case are ignored.
