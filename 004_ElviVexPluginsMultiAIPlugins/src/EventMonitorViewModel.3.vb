@@ -215,6 +215,7 @@ Partial Public Class EventMonitorViewModel
     Private Sub StartAlertWorkspaceTimer()
         ' DispatcherTimer raises Tick on the dispatcher thread that created it, so this must
         ' be called from the UI thread for the tick to update bound properties there.
+        StopAlertWorkspaceTimer()
         _AlertWorkspaceTimer = New System.Windows.Threading.DispatcherTimer()
         AddHandler _AlertWorkspaceTimer.Tick, AddressOf AlertWorkspaceTimer_Tick
         ' TimeSpan(0, 0, 5) is hours, minutes, seconds: five seconds.
@@ -568,7 +569,7 @@ Partial Public Class EventMonitorViewModel
                                 Return FilterSearchItemType.CameraSearch
                             ElseIf FaceLiveEventModel IsNot Nothing AndAlso PeopleLiveEventModel Is Nothing Then
                                 Return FilterSearchItemType.FaceSearch
-                            ElseIf FaceLiveEventModel IsNot Nothing AndAlso PeopleLiveEventModel IsNot Nothing Then
+                            Else
                                 Return FilterSearchItemType.PeopleSearch
                             End If
                         Case EventMonitorTabSelected.PastEventTab
@@ -588,7 +589,7 @@ Partial Public Class EventMonitorViewModel
                                 Return FilterSearchItemType.CameraSearch
                             ElseIf FaceLiveEventModel IsNot Nothing AndAlso PeopleLiveEventModel Is Nothing AndAlso AIVMDLiveEventModel Is Nothing Then
                                 Return FilterSearchItemType.FaceSearch
-                            ElseIf FaceLiveEventModel IsNot Nothing AndAlso PeopleLiveEventModel IsNot Nothing AndAlso AIVMDLiveEventModel Is Nothing Then
+                            ElseIf PeopleLiveEventModel IsNot Nothing AndAlso AIVMDLiveEventModel Is Nothing Then
                                 Return FilterSearchItemType.PeopleSearch
                             Else
                                 Return FilterSearchItemType.AIVMDAlarmEvent
@@ -598,7 +599,7 @@ Partial Public Class EventMonitorViewModel
                                 Return FilterSearchItemType.CameraSearch
                             ElseIf FacePastEventModel IsNot Nothing AndAlso PeoplePastEventModel Is Nothing AndAlso AIVMDPastEventModel Is Nothing Then
                                 Return FilterSearchItemType.FaceSearch
-                            ElseIf FacePastEventModel IsNot Nothing AndAlso PeoplePastEventModel IsNot Nothing AndAlso AIVMDPastEventModel Is Nothing Then
+                            ElseIf PeoplePastEventModel IsNot Nothing AndAlso AIVMDPastEventModel Is Nothing Then
                                 Return FilterSearchItemType.PeopleSearch
                             Else
                                 Return FilterSearchItemType.AIVMDAlarmEvent
