@@ -199,7 +199,7 @@ Partial Public Class EventMonitorViewModel
 
                     ' True when the unchecked count equals the total, e.g. 3 of 3 unchecked. An
                     ' empty camera list gives 0 = 0 and also counts as no camera selected.
-                    Dim validCam = CameraServerItemLiveModel.CameraInfoList.Where(Function(a) Not CBool(a.IsChecked)).Count.Equals(CameraServerItemLiveModel.CameraInfoList.Count)
+                    Dim validCam = CameraServerItemLiveModel.CameraInfoList.Where(Function(a) Not a.IsChecked.GetValueOrDefault()).Count.Equals(CameraServerItemLiveModel.CameraInfoList.Count)
                     ' The generic no-camera message is used only when no per-type message was
                     ' chosen. In that case titleMess stays empty.
                     If Not validSystemAlarm Then
@@ -366,7 +366,10 @@ Partial Public Class EventMonitorViewModel
     ''' </summary>
     Private Sub SearchLatestAlarmFromAnotherThread(token As CancellationToken)
         Try
-            If token.IsCancellationRequested Then Return
+            If token.IsCancellationRequested Then
+                SearchLatestAlarmCompleted()
+                Return
+            End If
             'Search alarm
             Dim searchAlarmRequest As New AlarmSearchRequest
             CreateAlarmSearchRequest(searchAlarmRequest, False)
