@@ -151,6 +151,7 @@ Partial Public Class EventMonitorViewModel
                 Next
             End If
             If Not hasError Then
+                _RetryTime = 0
                 If alarmResultResponse IsNot Nothing AndAlso alarmResultResponse.StatusBody IsNot Nothing _
                     AndAlso "true".Equals(alarmResultResponse.StatusBody.Status) _
                     AndAlso alarmResultResponse.ResultBody IsNot Nothing _
@@ -239,9 +240,9 @@ Partial Public Class EventMonitorViewModel
         While _IsGettingAlarmPastEvent
             Thread.Sleep(500)
         End While
-        ' ConcurrentDictionary.Values does not follow key order, so this list is not in search
-        ' result order.
-        localAlarmPastEventViewModels.AddRange(_LocalAlarmPastEventThread.Values)
+        ' ConcurrentDictionary.Values does not follow key order, so the items are sorted by their
+        ' index key to keep search result order.
+        localAlarmPastEventViewModels.AddRange(_LocalAlarmPastEventThread.OrderBy(Function(kv) CInt(kv.Key)).Select(Function(kv) kv.Value))
         ' Thumbnail logs are written only after the whole batch is done, then cleared for the next
         ' batch.
         If _LogMultiThreadGetThumbnailPastEvent IsNot Nothing Then
@@ -513,7 +514,7 @@ Partial Public Class EventMonitorViewModel
                 ' This lookup does not depend on cam, so it gives the same result for every
                 ' camera.
                 Dim item = CameraServerItem.SupportedCameraList.FirstOrDefault(Function(a) a.SupportedValue.Equals(Constants.SystemType.Face.ToString.ToLower()))
-                Dim isChecked = cam.IsChecked AndAlso cam.Capability.Contains(Constants.SystemType.Face.ToString.ToLower())
+                Dim isChecked = cam.IsChecked AndAlso cam.Capability IsNot Nothing AndAlso cam.Capability.Contains(Constants.SystemType.Face.ToString.ToLower())
                 ' isEnable is True only for a checked camera with face capability while the server
                 ' lists face as supported.
                 Dim isEnable = If(isChecked = False, False, If(item Is Nothing, False, isChecked))
