@@ -183,6 +183,7 @@ Partial Public Class EventMonitorViewModel
             End If
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+            Return False
         End Try
         Return True
     End Function
