@@ -75,11 +75,12 @@ Partial Public Class EventMonitorViewModel
                                If PastEventResultModel.IsFilterByStatus() Then PastEventResultModel.FilterAlarmByStatus()
                            End Sub))
             _TempResult = New List(Of AlarmItemViewModel)()
-            _IsPastEventThreadRunning = False
         Catch ex As Exception
             ' Errors are logged and swallowed; the caller gets no signal that the fill stopped
             ' early.
             Logger.WriteException(ex, MethodBase.GetCurrentMethod.Name)
+        Finally
+            _IsPastEventThreadRunning = False
         End Try
     End Sub
 
