@@ -156,7 +156,7 @@ Partial Public Class EventMonitorViewModel
                         ' case.
                         If isCheckedSupported Is Nothing OrElse isCheckedSupported = True Then
                             ' Select all supported-camera
-                            If (cameraItem.Capability.ConvertAll(Function(d) d.ToLower).Contains(systemType.ToString.ToLower)) AndAlso (isCheckedSupported.HasValue) Then
+                            If (cameraItem.Capability IsNot Nothing AndAlso cameraItem.Capability.ConvertAll(Function(d) d.ToLower).Contains(systemType.ToString.ToLower)) AndAlso (isCheckedSupported.HasValue) Then
                                 cameraSectionItemList.Add(New CameraSectionItem With {
                                                           .CameraID = cameraItem.CameraId,
                                                           .SrvId = cameraItem.SrvId
@@ -177,7 +177,7 @@ Partial Public Class EventMonitorViewModel
 
                             If isCheckedSupported Is Nothing OrElse isCheckedSupported = True Then
                                 ' Select all supported-camera
-                                If (cameraItem.Capability.ConvertAll(Function(d) d.ToLower).Contains(systemType.ToString.ToLower)) AndAlso (isCheckedSupported.HasValue) Then
+                                If (cameraItem.Capability IsNot Nothing AndAlso cameraItem.Capability.ConvertAll(Function(d) d.ToLower).Contains(systemType.ToString.ToLower)) AndAlso (isCheckedSupported.HasValue) Then
                                     cameraSectionItemList.Add(New CameraSectionItem With {
                                                               .CameraID = cameraItem.CameraId,
                                                               .SrvId = cameraItem.SrvId
@@ -191,8 +191,8 @@ Partial Public Class EventMonitorViewModel
             Return cameraSectionItemList
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
-            ' Any failure, such as a null live model or a null Capability list, gives an empty
-            ' list, which the camera validation then reports as no camera selected.
+            ' Any failure, such as a null live model, gives an empty list, which the camera
+            ' validation then reports as no camera selected.
             Return New List(Of CameraSectionItem)
         End Try
     End Function
@@ -273,7 +273,7 @@ Partial Public Class EventMonitorViewModel
                 ' Vehicle model is on filter.
                 If request.SectionVehicle Is Nothing OrElse request.SectionVehicle.Cameras.Count = 0 Then
                     ' Warning: No camera is selected for Vehicle section filter
-                    IsLoadingDataLiveEventTab = False
+                    IsLoadingDataPastEventTab = False
                     System.Windows.Application.Current.Dispatcher.Invoke(Sub()
                                                                              Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.Resources.NoVehicleCameraSelectMessage, String.Empty, Constants.MessageLayoutType.OKLayout, My.Resources.Resources.NoCameraFilterSelect, True), False, True, 1.0)
                                                                          End Sub)
@@ -285,7 +285,7 @@ Partial Public Class EventMonitorViewModel
                 ' Anomaly model is on filter.
                 If request.SectionAnomaly Is Nothing OrElse request.SectionAnomaly.Cameras.Count = 0 Then
                     ' Warning: No camera is selected for Anomaly section filter
-                    IsLoadingDataLiveEventTab = False
+                    IsLoadingDataPastEventTab = False
                     System.Windows.Application.Current.Dispatcher.Invoke(Sub()
                                                                              Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.Resources.NoAnomalyCameraSelectMessage, String.Empty, Constants.MessageLayoutType.OKLayout, My.Resources.Resources.NoCameraFilterSelect, True), False, True, 1.0)
                                                                          End Sub)
