@@ -52,7 +52,6 @@ Public Class EventsLayer
         End If
 
         'insert Event
-        x -= constraint.Width
 
         visual.SetValue(Canvas.LeftProperty, x)
         visual.SetValue(Canvas.TopProperty, CDbl(0))
