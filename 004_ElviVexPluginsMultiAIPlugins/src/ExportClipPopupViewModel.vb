@@ -32,19 +32,21 @@ Public Class ExportClipPopupViewModel
 	Public Sub DownloadProcessor_ClipProgress(clipID As Integer, percentComplete As Integer)
 		' Zero reports are skipped because new entries already start at 0.
 		If percentComplete.Equals(0) = False Then
-			' Adds are queued through the dispatcher while this lookup runs at once. Progress that
-			' arrives before its add has run finds no entry and is dropped.
+			' The lookup is queued on the UI thread after the clip's add, so it finds the entry.
+			Application.Current.Dispatcher.BeginInvoke(Sub()
 			Dim cDownvm As VideoDownloadViewModel = CType(_Downloads.FirstOrDefault(Function(clip) clip.ID = clipID), VideoDownloadViewModel)
 			If cDownvm IsNot Nothing Then
 				Application.Current.Dispatcher.BeginInvoke(Sub()
 																 If cDownvm IsNot Nothing Then cDownvm.ProgressValue = percentComplete
 															 End Sub)
 			End If
+			End Sub)
 		End If
 	End Sub
 
 	Public Sub DownloadProcessor_ClipFinished(clipID As Integer, fileName As String)
 		' Count converts to Boolean, so any nonzero count passes.
+		Application.Current.Dispatcher.BeginInvoke(Sub()
 		If _Downloads.Count Then
 			Dim cVideoDownload As VideoDownloadViewModel = CType(_Downloads.FirstOrDefault(Function(clip) clip.ID = clipID), VideoDownloadViewModel)
 			If cVideoDownload IsNot Nothing Then
@@ -56,9 +58,11 @@ Public Class ExportClipPopupViewModel
 															 End Sub)
 			End If
 		End If
+		End Sub)
 	End Sub
 
 	Public Sub DownloadProcessor_ClipCancelled(clipID As Integer, fileName As String)
+		Application.Current.Dispatcher.BeginInvoke(Sub()
 		If _Downloads.Count Then
 			Dim cVideoDownload As VideoDownloadViewModel = CType(_Downloads.FirstOrDefault(Function(clip) clip.ID = clipID), VideoDownloadViewModel)
 			If cVideoDownload IsNot Nothing Then
@@ -66,5 +70,6 @@ Public Class ExportClipPopupViewModel
 				_Downloads.Remove(cVideoDownload)
 			End If
 		End If
+		End Sub)
 	End Sub
 End Class
