@@ -358,15 +358,15 @@ Public Class FaceDetectUtils
         Dim width = peopleItemThumbnail.XMax - peopleItemThumbnail.XMin
         Dim height = peopleItemThumbnail.YMax - peopleItemThumbnail.YMin
 
-        ' Padding is added to the size, but X and Y stay at the box corner. All of the extra 40%
-        ' width and 10% height therefore lands right of and below the box. Example: a 100 x 200
-        ' box at (50, 40) becomes a 140 x 220 crop at (50, 40). Assigning the Double sums to
+        ' Padding is added on each side, so X and Y move out by one padding. The extra 40%
+        ' width and 10% height is split evenly around the box. Example: a 100 x 200
+        ' box at (50, 40) becomes a 140 x 220 crop at (30, 30). Assigning the Double sums to
         ' Integer rounds them.
         Dim paddingWidth = width * 0.2
         Dim paddingHeight = height * 0.05
 
-        Dim internalX As Integer = X
-        Dim internalY As Integer = Y
+        Dim internalX As Integer = X - paddingWidth
+        Dim internalY As Integer = Y - paddingHeight
         Dim internalWidth As Integer = width + 2.0 * paddingWidth
         Dim internalHeight As Integer = height + 2.0 * paddingHeight
 
@@ -449,13 +449,13 @@ Public Class FaceDetectUtils
         Dim width = vehicleItemThumbnail.XMax - vehicleItemThumbnail.XMin
         Dim height = vehicleItemThumbnail.YMax - vehicleItemThumbnail.YMin
 
-        ' Same scheme with 10% per side. All of the padding is added to the right and bottom,
-        ' since X and Y are not shifted.
+        ' Same scheme with 10% per side. The padding is split evenly around the box,
+        ' since X and Y are shifted out by one padding.
         Dim paddingWidth = width * 0.1
         Dim paddingHeight = height * 0.1
 
-        Dim internalX As Integer = X
-        Dim internalY As Integer = Y
+        Dim internalX As Integer = X - paddingWidth
+        Dim internalY As Integer = Y - paddingHeight
         Dim internalWidth As Integer = width + 2.0 * paddingWidth
         Dim internalHeight As Integer = height + 2.0 * paddingHeight
 
@@ -555,18 +555,19 @@ Public Class FaceDetectUtils
     ''' after instead of staying locked.
     ''' </summary>
     Public Shared Function CreateFrameBitmapImage(ByVal fileName As String) As BitmapImage
-        Dim frameStream = File.OpenRead(fileName)
+        Using frameStream = File.OpenRead(fileName)
 
-        Dim frameBitmapImage = New BitmapImage()
+            Dim frameBitmapImage = New BitmapImage()
 
-        frameBitmapImage.BeginInit()
-        frameBitmapImage.CacheOption = BitmapCacheOption.OnLoad
-        frameBitmapImage.StreamSource = frameStream
-        frameBitmapImage.EndInit()
+            frameBitmapImage.BeginInit()
+            frameBitmapImage.CacheOption = BitmapCacheOption.OnLoad
+            frameBitmapImage.StreamSource = frameStream
+            frameBitmapImage.EndInit()
 
-        frameStream.Close()
+            frameStream.Close()
 
-        Return frameBitmapImage
+            Return frameBitmapImage
+        End Using
     End Function
 
     ''' <summary>
