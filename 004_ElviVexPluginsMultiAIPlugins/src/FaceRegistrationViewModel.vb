@@ -520,22 +520,22 @@ Public Class FaceRegistrationViewModel
 
                         Me.IsShowDetectFaceList = True
                     Else
-                        ' The interval is shortened by the time already spent so ticks stay near
-                        ' FaceTrackInterval. For example, a stopwatch at 320 ms with a last
-                        ' elapsed of 0 gives 500 - 320 = 180 ms; anything at or past 490 ms falls
-                        ' to the 10 ms floor.
-                        Dim elapsed As Int64 = Me._StopWatchTraking.ElapsedMilliseconds - Me._StopWatchTrakingLastElapsed
-                        Dim newInterval As Double = (FaceTrackInterval - elapsed)
-                        ' Timers.Timer rejects an interval of zero or less, so the computed value
-                        ' is never allowed below MinTimerInterval.
-                        If newInterval < MinTimerInterval Then
-                            newInterval = MinTimerInterval
-                        End If
-
+                        ' The interval is shortened by the time this tick's snapshot took so ticks
+                        ' stay near FaceTrackInterval. For example, a snapshot taking 320 ms gives
+                        ' 500 - 320 = 180 ms; one taking 490 ms or more falls to the 10 ms floor.
                         If objTimer IsNot Nothing Then
+                            Me._StopWatchTrakingLastElapsed = Me._StopWatchTraking.ElapsedMilliseconds
                             Me.GetSnapshot()
                             FaceDetectUtils.TrackingFace(Me.PauseImage, False)
                             Me.DeleteTemporary()
+
+                            Dim elapsed As Int64 = Me._StopWatchTraking.ElapsedMilliseconds - Me._StopWatchTrakingLastElapsed
+                            Dim newInterval As Double = (FaceTrackInterval - elapsed)
+                            ' Timers.Timer rejects an interval of zero or less, so the computed value
+                            ' is never allowed below MinTimerInterval.
+                            If newInterval < MinTimerInterval Then
+                                newInterval = MinTimerInterval
+                            End If
 
                             'Refresh Timer Again
                             objTimer.Interval = newInterval
