@@ -101,7 +101,7 @@ Public Class FaceSearchViewModel
         End Get
         Set(value As Integer)
             _SelectedSearchFaceTab = value
-            OnPropertyChanged("SearchFaceTabSelected")
+            OnPropertyChanged("SelectedSearchFaceTab")
         End Set
     End Property
 
@@ -156,11 +156,11 @@ Public Class FaceSearchViewModel
         End Get
         Set(value As String)
             Dim intVal As Integer
-            ' Any integer text reaches FaceParam.Similarity, even out of range. Only 0-100 also
-            ' updates the text and the slider. For example, "150" changes FaceParam only.
+            ' Only integer text in 0-100 reaches FaceParam.Similarity, and it also updates the
+            ' text and the slider. For example, "150" changes nothing.
             If value IsNot Nothing AndAlso Integer.TryParse(value.ToString.Trim, intVal) Then
-                _FaceParam.Similarity = value
                 If intVal >= 0 AndAlso intVal <= 100 Then
+                    _FaceParam.Similarity = value
                     _Similarity = value
                     ' This writes the backing field so the SliderValue setter does not rewrite the
                     ' typed text. Going through the setter would turn " 70" into "70".
@@ -218,9 +218,13 @@ Public Class FaceSearchViewModel
 
         ElseIf Me.FaceParam.FaceMatchingItem1.IsSearchByMachingListId Then
             userPresetData.FacePreset.FaceMatchingItem1.MatchingListId = Me.FaceParam.FaceMatchingItem1.MatchingListId
-            ' This needs _FaceRegisteredItem, which only SetFaceWatchingImage sets.
-            ' RestorePresetFaceSearch sets the list-id mode without it.
-            userPresetData.FacePreset.FaceMatchingItem1.Base64FaceImageItem = _FaceRegisteredItem.Base64FaceImage
+            ' _FaceRegisteredItem is only set by SetFaceWatchingImage. Without it, the image
+            ' restored by RestorePresetFaceSearch is used.
+            If _FaceRegisteredItem IsNot Nothing Then
+                userPresetData.FacePreset.FaceMatchingItem1.Base64FaceImageItem = _FaceRegisteredItem.Base64FaceImage
+            Else
+                userPresetData.FacePreset.FaceMatchingItem1.Base64FaceImageItem = Me.FaceParam.FaceMatchingItem1.Base64FaceImageItem
+            End If
         End If
         userPresetData.FacePreset.FaceMatchingItem1.IsSearchByMachingListId = Me.FaceParam.FaceMatchingItem1.IsSearchByMachingListId
         userPresetData.FacePreset.FaceMatchingItem1.IsSearchByImage = Me.FaceParam.FaceMatchingItem1.IsSearchByImage
@@ -246,6 +250,7 @@ Public Class FaceSearchViewModel
                 Me.FaceParam.FaceMatchingItem1.FaceHeight = presetData.FacePreset.FaceMatchingItem1.FaceHeight
             ElseIf presetData.FacePreset.FaceMatchingItem1.IsSearchByMachingListId Then
                 Me.FaceParam.FaceMatchingItem1.MatchingListId = presetData.FacePreset.FaceMatchingItem1.MatchingListId
+                Me.FaceParam.FaceMatchingItem1.Base64FaceImageItem = presetData.FacePreset.FaceMatchingItem1.Base64FaceImageItem
             End If
         End If
     End Sub
