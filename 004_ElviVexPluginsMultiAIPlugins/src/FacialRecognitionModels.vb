@@ -320,8 +320,8 @@ Public Class FaceThumbnail
         End If
         ' The coordinates are converted without an empty check, so empty or non-numeric text
         ' throws InvalidCastException. CDbl follows the current culture.
-        Me.CoordinateX = CDbl(thumbnailItem.CoordinateX)
-        Me.CoordinateY = CDbl(thumbnailItem.CoordinateY)
+        Me.CoordinateX = CDbl(thumbnailItem.FaceCoordinateX)
+        Me.CoordinateY = CDbl(thumbnailItem.FaceCoordinateY)
         ' The raw strings are kept next to the converted numbers, so the original text is
         ' still available.
         Me.FaceWidthStr = thumbnailItem.FaceWidth
@@ -389,14 +389,14 @@ Public Class FaceWatchlistSearch
             ' The value must not be Nothing, because Equals is called on it. The AgeFromItem
             ' notification is raised before the dependent fields change.
             If Me._AgeFromItem.Equals("100+") Then
-                ' These assignments write the backing fields directly, so no change
-                ' notification is raised for AgeToItem or IsActiveAgeToItem.
-                Me._AgeToItem = "-"
-                Me._IsActiveAgeToItem = False
+                ' These assignments go through the property setters, so change
+                ' notifications are raised for AgeToItem and IsActiveAgeToItem.
+                Me.AgeToItem = "-"
+                Me.IsActiveAgeToItem = False
             Else
                 ' Any value other than "100+" re-enables the upper bound but leaves AgeToItem
                 ' as it was, possibly still "-".
-                Me._IsActiveAgeToItem = True
+                Me.IsActiveAgeToItem = True
             End If
         End Set
         Get
