@@ -128,6 +128,7 @@ Public Class FilterSearchControl
                 presetItem = CType(e.OriginalSource, TextBlock).DataContext
                 If CType(e.OriginalSource, TextBlock).Text.Equals("!") Then
                     CType(DataContext, FilterSearchViewModel).DisplayTooltipPresetName(String.Empty)
+                    Return
                 End If
             Case GetType(Grid)
                 presetItem = CType(e.OriginalSource, Grid).DataContext
