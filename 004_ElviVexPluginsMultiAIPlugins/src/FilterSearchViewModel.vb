@@ -464,9 +464,10 @@ Public Class FilterSearchViewModel
             End Select
         Next
 
-        ' Built whenever the list is non-empty, even if no code matched. In that case ContentText
-        ' is an empty string.
-        result = New SettingPresetItem With {.Title = $"{My.Resources.FeatureAgesTitlte}: ", .ContentText = String.Join(", ", settingList), .HasContent = True}
+        ' Built only when at least one code matched.
+        If settingList.Count > 0 Then
+            result = New SettingPresetItem With {.Title = $"{My.Resources.FeatureAgesTitlte}: ", .ContentText = String.Join(", ", settingList), .HasContent = True}
+        End If
 
         Return result
     End Function
