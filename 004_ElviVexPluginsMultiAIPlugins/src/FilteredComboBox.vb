@@ -119,9 +119,9 @@ Public Class FilteredComboBox
                     Items.MoveCurrentToNext()
                     Return
                 End If
-            ' This case comes before Case Else, so the letter C only refreshes the filter and
+            ' This case comes before Case Else, so releasing Ctrl only refreshes the filter and
             ' skips the typing handling below.
-            Case Key.C, Key.LeftCtrl, Key.RightCtrl
+            Case Key.LeftCtrl, Key.RightCtrl
                 RefreshFilter()
                 Return
             Case Key.Tab, Key.Return
@@ -155,7 +155,7 @@ Public Class FilteredComboBox
                 RefreshFilter()
                 Return
             Case Else
-                If Not IsSpecialKey(e.Key) Then
+                If Not IsSpecialKey(e.Key) AndAlso Text <> _OldFilter Then
                     If EditableTextBox.SelectionStart = 0 AndAlso EditableTextBox.SelectionLength = EditableTextBox.Text.Length Then
                         Text = String.Empty
                     End If
