@@ -14,12 +14,12 @@ Public Class FontsizeCameraConverter
             Dim workspaceType As Constants.PluginWorkspaceType = value
             Select Case workspaceType
                 Case Constants.PluginWorkspaceType.CameraInfo, Constants.PluginWorkspaceType.EventMonitor
-                    Return 12
+                    Return 12.0
                 Case Else
                     Exit Select
             End Select
         End If
-        Return 16
+        Return 16.0
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
