@@ -412,6 +412,9 @@ Partial Public Class GenetecVideoTimeline
 
     Private Sub DrawFiredEvent()
         _LayerFiredEvent.Clear()
+        If _FiredEventTime = Nothing Then
+            Return
+        End If
         Dim fHighlight As New DrawingVisual()
         Dim ctx As DrawingContext = fHighlight.RenderOpen()
 
