@@ -169,7 +169,8 @@ Public Class GenetecConfigPage
     End Sub
 
     Public Overloads Sub Dispose(disposing As Boolean)
-        If _Disposed Then
+        If Not _Disposed Then
+            _Disposed = True
             Deactivate()
             If _User IsNot Nothing Then
                 _User = Nothing
