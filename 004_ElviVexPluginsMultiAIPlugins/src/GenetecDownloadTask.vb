@@ -129,6 +129,7 @@ Public Class GenetecDownloadTask
                     _ConverterMp4.Initialize(e.ExportFileList.Item(0), _IncludeAudio, _FileInfo.FullName)
                     _ConverterMp4.ConvertAsync()
                 Else
+                    IsFinished = True
                     RaiseFinishedEvent(DownloadTaskResult.Success)
                 End If
             Case ExportResults.Cancel

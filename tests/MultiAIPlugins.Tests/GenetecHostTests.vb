@@ -141,4 +141,16 @@ Public Class GenetecHostTests
         Assert.Empty(IO.Directory.GetFiles(_Folder))
     End Sub
 
+    ' The download queue starts its next task only once the finished one reports IsFinished.
+    <Fact>
+    Public Sub G64xDownloadReportsItselfFinished()
+        GenetecDownloadTask._SdkEngine = _Engine
+        Dim start = New DateTime(2026, 12, 14, 10, 0, 0, DateTimeKind.Utc)
+        Using task As New GenetecDownloadTask(_CameraID, ConverterTypes.G64X, New Genetec.Sdk.DateTimeRange(start, start.AddSeconds(15)), IO.Path.Combine(_Folder, "clip.g64x"), True, False, False)
+            task.Begin()
+            Assert.True(task.FinishedSignal.WaitOne(TimeSpan.FromSeconds(10)))
+            Assert.True(task.IsFinished)
+        End Using
+    End Sub
+
 End Class
