@@ -120,6 +120,7 @@ Public Class GenetecPluginSetting
     ''' Replaces the whole shared list in one mapping. Returns False and logs on any failure.
     ''' </summary>
     Private Function SaveGenetecSetting_Async(ByVal settings As List(Of Setting)) As Boolean
+        Dim transactionOpen As Boolean = False
         Try
             Dim GenetecSetting = New List(Of Setting)()
             Dim saver As New XmlSerializer(GenetecSetting.GetType())
@@ -132,12 +133,15 @@ Public Class GenetecPluginSetting
             Using writes As New StringWriter()
                 saver.Serialize(writes, GenetecSetting)
                 _SdkEngine.TransactionManager.CreateTransaction()
+                transactionOpen = True
                 _Role.AddMapping(_Role.Guid, writes.ToString())
                 _SdkEngine.TransactionManager.CommitTransaction()
+                transactionOpen = False
             End Using
             Return True
         Catch ex As Exception
             Utilities.WriteLogException(ex.Message, MethodBase.GetCurrentMethod().Name)
+            If transactionOpen Then _SdkEngine.TransactionManager.RollbackTransaction()
             Return False
         End Try
     End Function

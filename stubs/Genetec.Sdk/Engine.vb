@@ -102,6 +102,9 @@ Namespace Genetec.Sdk
             _Active = False
             _CommittedCount += 1
         End Sub
+        Public Sub RollbackTransaction()
+            _Active = False
+        End Sub
     End Class
 
     ''' <summary>The stand-in engine: a store of the entities the run puts in.</summary>
