@@ -25,7 +25,7 @@ Public Class GenetecRecordingWorkspacePage
     ''' <summary>
     ''' Passing -1 for both sizes asks Windows to trim the process working set.
     ''' </summary>
-    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (hProcess As IntPtr, dwMinimumWorkingSetSize As Integer, dwMaximumWorkingSetSize As Integer) As Integer
+    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (hProcess As IntPtr, dwMinimumWorkingSetSize As IntPtr, dwMaximumWorkingSetSize As IntPtr) As Integer
 
     Protected Overrides Sub Initialize()
         MyBase.Initialize()
@@ -87,6 +87,7 @@ Public Class GenetecRecordingWorkspacePage
             ' Null checks let this run more than once, e.g. on page change and again on release.
             If Me._MapVisualLayerBuilder IsNot Nothing Then
                 Workspace.Components.Unregister(_MapVisualLayerBuilder)
+                RemoveHandler GenetecRecordingWorkspacePage.ResizeCameraView, AddressOf _MapVisualLayerBuilder.OnReSizeCameraView
                 _MapVisualLayerBuilder = Nothing
             End If
 
@@ -155,7 +156,7 @@ Public Class GenetecRecordingWorkspacePage
         ' trimmed.
         GC.Collect()
         GC.WaitForPendingFinalizers()
-        SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess.Handle, -1, -1)
+        SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess.Handle, New IntPtr(-1), New IntPtr(-1))
 
     End Sub
 
