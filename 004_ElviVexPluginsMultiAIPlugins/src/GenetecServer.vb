@@ -10,8 +10,10 @@ Public Class GenetecServer
         Get
             If Not String.IsNullOrEmpty(PublicEndPoint) AndAlso PublicEndPoint.Contains(":") Then
                 'tcp://192.168.100.153:5500
-                Dim publicEdps As String() = Split(PublicEndPoint, ":")
-                ' Split cuts at every colon, so this is the text before the first colon.
+                Dim endPoint As String = PublicEndPoint
+                If endPoint.Contains("://") Then endPoint = endPoint.Substring(endPoint.IndexOf("://") + 3)
+                Dim publicEdps As String() = Split(endPoint, ":")
+                ' Split cuts at every colon, so this is the text before the first colon after the scheme.
                 Return publicEdps(0)
             End If
 
@@ -22,10 +24,12 @@ Public Class GenetecServer
         Get
             If Not String.IsNullOrEmpty(PublicEndPoint) AndAlso PublicEndPoint.Contains(":") Then
                 'tcp://192.168.100.153:5500
-                Dim publicEdps As String() = Split(PublicEndPoint, ":")
-                ' This is the text between the first and second colon, or up to the end if
-                ' there is only one colon.
-                Return publicEdps(1)
+                Dim endPoint As String = PublicEndPoint
+                If endPoint.Contains("://") Then endPoint = endPoint.Substring(endPoint.IndexOf("://") + 3)
+                Dim publicEdps As String() = Split(endPoint, ":")
+                ' After the scheme, this is the text between the first and second colon, or up to
+                ' the end if there is only one colon.
+                If publicEdps.Length > 1 Then Return publicEdps(1)
             End If
 
             Return Nothing
