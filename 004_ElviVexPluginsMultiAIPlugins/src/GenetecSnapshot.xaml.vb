@@ -161,11 +161,14 @@ Partial Public Class GenetecSnapshot
     ''' <param name="e">EventArg that contains the event data </param>
     Private Sub Snapshot_Click(sender As Object, e As RoutedEventArgs)
 
+        ' Each attempt starts again from the full frame shown on screen.
+        _BitmapSource = CType(SnapshotImage.Source, BitmapSource)
+
         ' IsChecked is nullable, and Nothing counts as not checked.
         If radioBtnCropped.IsChecked() Then
             ' Width and height stay zero until the mouse moves after a press, so a click without a
             ' drag is rejected here.
-            If _SelectRectWidth = 0 Or _SelectRectHeight = 0 Then
+            If _SelectRectWidth <= 0 Or _SelectRectHeight <= 0 Then
                 Dim messageBox = New MessageBoxUI(My.Resources.Resources.SnapshotSelectImageArea, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True)
                 messageBox.ShowDialog()
                 Return
@@ -182,6 +185,17 @@ Partial Public Class GenetecSnapshot
                 Dim cropH As Integer = (_SelectRectHeight / SnapshotImage.ActualHeight) * _BitmapSource.Height
 
 
+                Dim cropRight As Integer = Math.Min(cropX + cropW, _BitmapSource.PixelWidth)
+                Dim cropBottom As Integer = Math.Min(cropY + cropH, _BitmapSource.PixelHeight)
+                cropX = Math.Max(cropX, 0)
+                cropY = Math.Max(cropY, 0)
+                cropW = cropRight - cropX
+                cropH = cropBottom - cropY
+                If cropW <= 0 OrElse cropH <= 0 Then
+                    Dim areaMessageBox = New MessageBoxUI(My.Resources.Resources.SnapshotSelectImageArea, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True)
+                    areaMessageBox.ShowDialog()
+                    Return
+                End If
                 ' This replaces _BitmapSource, so from here on the uncropped frame is no longer
                 ' held in this field.
                 _BitmapSource = New CroppedBitmap(_BitmapSource, New Int32Rect(cropX, cropY, cropW, cropH))
@@ -348,6 +362,7 @@ Partial Public Class GenetecSnapshot
     End Sub
 
     Private Sub Close_Click(sender As Object, e As RoutedEventArgs)
+        _Timer.Stop()
         Close()
     End Sub
 
