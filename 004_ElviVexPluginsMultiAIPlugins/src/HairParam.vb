@@ -211,7 +211,7 @@ Public Class HairParam
                     item.IsSelectSimilarColor = False
                     ' The entry is found by display text, and only the first match is removed.
                     ' When nothing matches, Remove is given Nothing and removes nothing.
-                    Dim _itemDelete = FilterDataItemList.FirstOrDefault(Function(a) a.DisplayText.Equals(item.DisplayStr))
+                    Dim _itemDelete = FilterDataItemList.FirstOrDefault(Function(a) String.Equals(a.DisplayText, item.DisplayStr))
                     FilterDataItemList.Remove(_itemDelete)
                 Next
             End If
