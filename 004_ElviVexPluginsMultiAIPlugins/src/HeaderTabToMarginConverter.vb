@@ -12,7 +12,7 @@ Public Class HeaderTabToMarginConverter
             Return New Thickness(150, 0, 0, 0)
         End If
 
-        Return HorizontalAlignment.Left
+        Return New Thickness(0)
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
