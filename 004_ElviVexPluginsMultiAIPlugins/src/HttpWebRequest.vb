@@ -26,7 +26,7 @@ Public Class HttpWebRequest
     ''' <summary>
     ''' Timeout retry counter. It belongs to the instance and is shared by
     ''' GetRequestWithQueryParameter, GetRequestWithBody and both POST methods, so retries taken
-    ''' by one method count against the others. The shown code only ever increments it.
+    ''' by one method count against the others. Each of them resets it on success or when it gives up.
     ''' </summary>
     Dim _Retry As Integer = 0
 
@@ -102,9 +102,11 @@ Public Class HttpWebRequest
             ' Abort runs after the response has been read and closed. It only releases request
             ' state and does not affect strCode.
             request.Abort()
+            _Retry = 0
             Return strCode
         Catch ex As WebException
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+            If ex.Response IsNot Nothing Then ex.Response.Close()
             ' A timeout retries by calling this method again. _Retry values 0 through 3 pass
             ' the check, so up to four retries follow the first attempt. Any other status
             ' returns an empty string, and non-WebException errors propagate to the caller.
@@ -112,6 +114,7 @@ Public Class HttpWebRequest
                 _Retry += 1
                 Return GetRequestWithQueryParameter(uri)
             End If
+            _Retry = 0
             Return String.Empty
         End Try
     End Function
@@ -169,6 +172,7 @@ Public Class HttpWebRequest
             Return strCode
         Catch ex As WebException
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+            If ex.Response IsNot Nothing Then ex.Response.Close()
             ' Every WebException reports the numeric value of
             ' WebExceptionStatus.ConnectFailure, whatever ex.Status was, because GetHashCode
             ' on an enum returns its underlying value. Success sets 0. Other exception types
@@ -226,6 +230,7 @@ Public Class HttpWebRequest
             Return strCode
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+            TryCast(ex, WebException)?.Response?.Close()
             Return String.Empty
         End Try
     End Function
@@ -296,13 +301,16 @@ Public Class HttpWebRequest
             response.Close()
             request.Abort()
 
+            _Retry = 0
             Return responseStr
         Catch ex As WebException
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+            If ex.Response IsNot Nothing Then ex.Response.Close()
             If ex.Status.Equals(WebExceptionStatus.Timeout) AndAlso _Retry <= 3 Then
                 _Retry += 1
                 Return GetRequestWithBody(str, strJsonData)
             End If
+            _Retry = 0
             Return String.Empty
         End Try
     End Function
@@ -371,13 +379,16 @@ Public Class HttpWebRequest
             ' 关闭流，释放资源
             request.Abort()
 
+            _Retry = 0
             Return responseStr
         Catch ex As WebException
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+            If ex.Response IsNot Nothing Then ex.Response.Close()
             If ex.Status.Equals(WebExceptionStatus.Timeout) AndAlso _Retry <= 3 Then
                 _Retry += 1
                 Return PostRequestWithBody(str, strJsonData)
             End If
+            _Retry = 0
             ' A failure returns Nothing here, while the GET and DELETE methods return
             ' String.Empty. Callers must handle both.
             Return Nothing
@@ -445,6 +456,7 @@ Public Class HttpWebRequest
             Return responseStr
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+            TryCast(ex, WebException)?.Response?.Close()
             Return Nothing
         End Try
     End Function
@@ -587,15 +599,19 @@ Public Class HttpWebRequest
             ' 关闭流，释放资源
             request.Abort()
 
+            _Retry = 0
             Return responseStr
         Catch ex As WebException
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
+            If ex.Response IsNot Nothing Then ex.Response.Close()
             If ex.Status.Equals(WebExceptionStatus.Timeout) AndAlso _Retry <= 3 Then
                 _Retry += 1
-                Return PostRequestWithBody(str, strJsonData)
+            Else
+                _Retry = 0
+                Return Nothing
             End If
-            Return Nothing
         End Try
+        Return Await PostRequestWithBodyAsync(str, strJsonData)
     End Function
 
 
