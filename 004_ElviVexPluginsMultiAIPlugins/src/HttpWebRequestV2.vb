@@ -54,11 +54,14 @@ Public Class HttpWebRequestV2
         Dim data As Stream
         data = response.GetResponseStream
         Dim sr As New StreamReader(data)
-        responseBodyText = sr.ReadToEnd
-        ' Closing the reader also closes the response stream under it.
-        sr.Close()
+        Try
+            responseBodyText = sr.ReadToEnd
+        Finally
+            ' Closing the reader also closes the response stream under it.
+            sr.Close()
 
-        response.Close()
+            response.Close()
+        End Try
         request.Abort()
 
         Return responseBodyText
