@@ -122,7 +122,7 @@ Partial Public Class InformationRegistrationWindow
     End Sub
     ''' <summary>
     ''' Blocks any keystroke that is not a digit, or that would push the value above 100. The new
-    ''' text is assumed to go at the end: "10" + "5" = 105 is blocked, "9" + "9" = 99 is allowed.
+    ''' text goes in place of the selection: "10" + "5" typed at the end = 105 is blocked, "9" + "9" = 99 is allowed.
     ''' When the box is empty, only the digit check applies.
     ''' </summary>
     Private Sub TextBox_PreviewTextInput(sender As Object, e As TextCompositionEventArgs)
@@ -130,7 +130,7 @@ Partial Public Class InformationRegistrationWindow
         Dim isUpperBoundInput As Boolean = False
         If Not String.IsNullOrWhiteSpace(e.Text) AndAlso Not String.IsNullOrWhiteSpace(textboxProtect.Text) Then
             Dim tmpValue As Integer
-            Integer.TryParse(textboxProtect.Text + e.Text, tmpValue)
+            Integer.TryParse(textboxProtect.Text.Remove(textboxProtect.SelectionStart, textboxProtect.SelectionLength).Insert(textboxProtect.SelectionStart, e.Text), tmpValue)
             isUpperBoundInput = CBool(IIf(tmpValue <= 100, False, True))
         End If
         e.Handled = System.Text.RegularExpressions.Regex.IsMatch(e.Text, "[^0-9]+") Or isUpperBoundInput
@@ -232,7 +232,7 @@ Partial Public Class InformationRegistrationWindow
                     RaiseEvent OnHandleUpdateCategoryList(String.Empty)
                     ' Only the result for the current server decides whether the deleted-item
                     ' event fires. Results from other selected servers are ignored here.
-                    If viewModel.MessageDataResult.FirstOrDefault(Function(msg) msg.IPAddress.Equals(viewModel.CurrentServerIPAddress)).Code.Equals(My.Resources.SuccessText) Then
+                    If String.Equals(viewModel.MessageDataResult.FirstOrDefault(Function(msg) msg.IPAddress.Equals(viewModel.CurrentServerIPAddress))?.Code, My.Resources.SuccessText) Then
                         RaiseEvent OnHandleDeleteFaceRegisteredItem()
                     End If
                 End If
@@ -258,7 +258,7 @@ Partial Public Class InformationRegistrationWindow
                 viewModel.IsChangeData = False
                 ' Only the result for the current server decides whether the follow-up updates
                 ' run.
-                If viewModel.MessageDataResult IsNot Nothing AndAlso viewModel.MessageDataResult.FirstOrDefault(Function(msg) msg.IPAddress.Equals(viewModel.CurrentServerIPAddress)).Code.Equals(My.Resources.SuccessText) Then
+                If viewModel.MessageDataResult IsNot Nothing AndAlso String.Equals(viewModel.MessageDataResult.FirstOrDefault(Function(msg) msg.IPAddress.Equals(viewModel.CurrentServerIPAddress))?.Code, My.Resources.SuccessText) Then
                     If Not String.IsNullOrEmpty(viewModel.SaveMatchingListID) Then
                         RaiseEvent OnHandleUpdateFaceRegisteredItem(viewModel.SaveMatchingListID)
                     End If
