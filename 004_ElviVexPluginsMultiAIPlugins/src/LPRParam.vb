@@ -318,6 +318,7 @@ Public Class LPRParam
         End Get
         Set(ByVal value As String)
             _VehicleSpeedUnitLocal = value
+            _MaxValueVehicleSpeed = 0
             OnPropertyChanged("VehicleSpeedUnitLocal")
             'Set max value
             OnPropertyChanged("MaxValueVehicleSpeed")
@@ -539,7 +540,7 @@ Public Class LPRParam
                                                                              ' _ServerName when one is set. Example: with an
                                                                              ' existing "Audi", a second "Audi" from another
                                                                              ' server is not added.
-                                                                             If Not VehicleBrands.Any(Function(p) p.DisplayText.Equals(item.DisplayText) AndAlso (_ServerName Is Nothing OrElse (_ServerName IsNot Nothing AndAlso item.ServerName.Equals(_ServerName)))) Then
+                                                                             If (_ServerName Is Nothing OrElse (_ServerName IsNot Nothing AndAlso item.ServerName.Equals(_ServerName))) AndAlso Not VehicleBrands.Any(Function(p) p.DisplayText.Equals(item.DisplayText)) Then
                                                                                  VehicleBrands.Add(item)
                                                                              End If
                                                                          Next
@@ -975,7 +976,7 @@ Public Class LPRParam
                         item.IsFlagNotRaiseChange = False
                     End If
                 Case Constants.FeatureItemType.Color
-                    Dim item = VehicleColorList.FirstOrDefault(Function(a) a.IsSelect.Value)
+                    Dim item = VehicleColorList.FirstOrDefault(Function(a) (If(a.IsSelect, False)))
                     If item IsNot Nothing Then
                         item.IsFlagNotRaiseChange = True
                         item.IsSelect = Not item.IsSelect
