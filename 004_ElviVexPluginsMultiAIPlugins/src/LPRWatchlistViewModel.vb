@@ -287,6 +287,7 @@ Public Class LPRWatchlistViewModel
         End Get
         Set(ByVal value As String)
             _VehicleSpeedUnitLocal = value
+            _MaxValueVehicleSpeed = 0
             OnPropertyChanged()
             OnPropertyChanged(NameOf(MaxValueVehicleSpeed))
         End Set
@@ -295,7 +296,7 @@ Public Class LPRWatchlistViewModel
     Public ReadOnly Property MaxValueVehicleSpeed As Integer
         Get
             ' Worked out on the first read once the unit is "mph" (100) or "km/h" (160), then
-            ' cached. It stays 0 while the unit is anything else.
+            ' cached until the unit is set again. It stays 0 while the unit is anything else.
             If _MaxValueVehicleSpeed = 0 Then
                 If "mph".Equals(VehicleSpeedUnitLocal) Then
                     _MaxValueVehicleSpeed = 100
@@ -1678,6 +1679,7 @@ Public Class LPRWatchlistViewModel
             Groups = New ObservableCollection(Of DataItem)()
         End If
         If GroupViewModel IsNot Nothing Then
+            RemoveHandler GroupViewModel.LPRGroupsChanged, AddressOf LPRGroups_DataChanged
             AddHandler GroupViewModel.LPRGroupsChanged, AddressOf LPRGroups_DataChanged
         End If
     End Sub
