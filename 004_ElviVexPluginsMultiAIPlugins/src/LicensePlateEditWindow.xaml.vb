@@ -59,7 +59,6 @@ Partial Public Class LicensePlateEditWindow
         Else
           msBox.Owner = Application.Current.MainWindow
         End If
-        msBox.Owner = Application.Current.MainWindow
         msBox.ShowInTaskbar = False
         msBox.Topmost = True
         msBox.WindowStartupLocation = WindowStartupLocation.CenterOwner
