@@ -160,6 +160,7 @@ Public Class LicensePlateItem : Implements IDisposable, INotifyPropertyChanged
                 _ExpireDateValue = Nothing
             End If
             OnPropertyChanged("ExpireDate")
+            OnPropertyChanged("ExpireDateValue")
             Me.IsEdited = True
         End Set
     End Property
