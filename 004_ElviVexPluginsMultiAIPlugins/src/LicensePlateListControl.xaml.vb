@@ -130,6 +130,10 @@ Public Class LicensePlateListControl
                                                                                                                                             ' overlay, IsImporting and the button text are
                                                                                                                                             ' therefore always restored, and an exception from
                                                                                                                                             ' the import task is not rethrown here.
+                                                                                                                                            If t.IsFaulted Then
+                                                                                                                                                result = False
+                                                                                                                                                Logger.WriteException(t.Exception, System.Reflection.MethodBase.GetCurrentMethod.Name)
+                                                                                                                                            End If
                                                                                                                                             Me.Dispatcher.Invoke(Sub()
                                                                                                                                                                      Me.gridBody.Opacity = 1
                                                                                                                                                                      Me.gridBody.IsEnabled = True
