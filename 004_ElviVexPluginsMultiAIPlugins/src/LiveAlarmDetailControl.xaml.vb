@@ -20,6 +20,8 @@ Public Class LiveAlarmDetailControl
     ''' </summary>
     Public Const WIDTH_OF_WINDOW As Double = 922
     Private _Disposing As Boolean = False
+    Private _CloseHandled As Boolean = False
+    Private _ClosingFromWindow As Boolean = False
 #End Region
 
 #Region "Constructors"
@@ -45,6 +47,7 @@ Public Class LiveAlarmDetailControl
     Private Sub Window_Closing(sender As Object, e As CancelEventArgs)
         Try
 
+            _ClosingFromWindow = True
             ClosePlayBackWindow()
 
         Catch ex As Exception
@@ -63,17 +66,25 @@ Public Class LiveAlarmDetailControl
 
     Private Sub ClosePlayBackWindow()
         Try
+            If _CloseHandled Then
+                Return
+            End If
+            _CloseHandled = True
             ' The detail item is closed and the list reloaded from cache before the window goes
             ' away, so the alarm list is current once it closes.
             If Not _ViewModel Is Nothing Then
                 _ViewModel.CloseDetailAlarmItem(False)
                 _ViewModel.UpdateListAlarmFromCache()
             End If
-            SystemCommands.CloseWindow(Me)
+            If Not _ClosingFromWindow Then
+                SystemCommands.CloseWindow(Me)
+            End If
             'you can do all types of closing clean up here.
 
             Dispose(True)
-            Close()
+            If Not _ClosingFromWindow Then
+                Close()
+            End If
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
@@ -182,7 +193,7 @@ Public Class LiveAlarmDetailControl
 #Region "Disposer"
 
     <DllImport("kernel32.dll", CharSet:=CharSet.Ansi, SetLastError:=True, ExactSpelling:=True)>
-    Private Shared Function SetProcessWorkingSetSize(ByVal hProcess As System.IntPtr, ByVal dwMinimumWorkingSetSize As Integer, ByVal dwMaximumWorkingSetSize As Integer) As Integer
+    Private Shared Function SetProcessWorkingSetSize(ByVal hProcess As System.IntPtr, ByVal dwMinimumWorkingSetSize As System.IntPtr, ByVal dwMaximumWorkingSetSize As System.IntPtr) As Integer
     End Function
     Public Overloads Sub Dispose(dispose As Boolean)
 
@@ -193,7 +204,7 @@ Public Class LiveAlarmDetailControl
                 GC.WaitForPendingFinalizers()
                 ' With both sizes set to -1, Windows trims as many pages as it can from the whole
                 ' process's working set, not just this window's memory.
-                SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, -1, -1)
+                SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, New System.IntPtr(-1), New System.IntPtr(-1))
             End If
             Me._Disposing = True
         End If
