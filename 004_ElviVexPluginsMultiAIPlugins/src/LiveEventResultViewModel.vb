@@ -248,8 +248,10 @@ Public Class LiveEventResultViewModel
             Dim isConnectedVideo As Boolean = liveVideo.IsNVRConnected()
             ' The disconnect message is skipped when a message box is already active, so repeated
             ' alarms do not stack dialogs. The live window is still not opened in that case.
-            If Not isConnectedVideo AndAlso Not Utilities.IsWindowActivated(Of MessageBoxUI)() Then
-                Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.Resources.RecoderDisconnectMessage, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1)
+            If Not isConnectedVideo Then
+                If Not Utilities.IsWindowActivated(Of MessageBoxUI)() Then
+                    Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.Resources.RecoderDisconnectMessage, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1)
+                End If
                 Exit Sub
             End If
             Utilities.OpenSubWindowDialog(liveVideo)
