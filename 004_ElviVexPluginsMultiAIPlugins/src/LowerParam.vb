@@ -334,7 +334,9 @@ Public Class LowerParam
                         color.IsSelectSimilarColor = False
                     Else
                         lowerColor = color
-                        Me.FilterDataItemList.Add(New FilterDataItem() With {.DisplayText = color.DisplayStr, .ValueText = color.ValueRequest, .Category = Constants.FeatureCategory.Bottom})
+                        If Not Me.FilterDataItemList.Any(Function(a) String.Equals(a.DisplayText, color.DisplayStr)) Then
+                            Me.FilterDataItemList.Add(New FilterDataItem() With {.DisplayText = color.DisplayStr, .ValueText = color.ValueRequest, .Category = Constants.FeatureCategory.Bottom})
+                        End If
                     End If
                 Next
                 ' The anchor's similar colours become IsSelect Nothing with IsSelectSimilarColor
