@@ -222,9 +222,10 @@ Public Class MapContainer
                         Try
                             Dim NameElement As String = CType(elementDraw, FrameworkElement).Name
                             If NameElement.Length > 0 Then
-                                ' The 8-character GUID suffix keeps names unique. RegisterName
-                                ' throws on a duplicate, and here that only gets logged.
-                                MapCanvas.RegisterName(NameElement.Trim() + System.Guid.NewGuid().ToString().Substring(0, 8), elementDraw)
+                                ' The element is registered under its Name, so a redraw can
+                                ' unregister it. RegisterName throws on a duplicate, and here
+                                ' that only gets logged.
+                                MapCanvas.RegisterName(NameElement, elementDraw)
                             End If
                         Catch ex As Exception
                             Logger.WriteException(ex, MethodBase.GetCurrentMethod.Name)
@@ -255,7 +256,7 @@ Public Class MapContainer
             pFigure.Segments.Add(New LineSegment(New Point(0, 0), True))
             Dim pPath = New PathGeometry()
             pPath.Figures.Add(pFigure)
-            If MapCanvas.Children.Count = 0 Then
+            If MapCanvas.FindName(GetUIElementName(facilityMapItem, False, True, False)) Is Nothing Then
                 Dim path = New Shapes.Path() With {
                     .Data = pPath,
                     .Stroke = _CameraRangeBrush,
@@ -266,7 +267,7 @@ Public Class MapContainer
                 ' This rotates about the apex. At 0 degrees the wedge points toward +X, and larger
                 ' angles turn it clockwise because Y grows downward.
                 path.RenderTransform = New RotateTransform(facilityMapItem.Direction)
-                MapCanvas.RegisterName(path.Name + System.Guid.NewGuid().ToString().Substring(0, 8) + mapIndex.ToString(), path)
+                MapCanvas.RegisterName(path.Name, path)
                 ' startPoint is the icon centre, so adding half the size puts the apex at the
                 ' icon's lower-right corner.
                 Canvas.SetLeft(path, startPoint.X + itemSize.Width / 2)
@@ -297,8 +298,8 @@ Public Class MapContainer
                .Child = txtblCaption,
                .Name = GetUIElementName(facilityMapItem, True, False, False)
                }
-            ' The caption is registered as "CAM" plus a GUID fragment, not under its Name.
-            MapCanvas.RegisterName("CAM" + System.Guid.NewGuid().ToString().Substring(0, 8), bdCaption)
+            ' The caption is registered under its Name.
+            MapCanvas.RegisterName(bdCaption.Name, bdCaption)
             Canvas.SetLeft(bdCaption, startPoint.X - itemSize.Width / 2)
             ' The caption's left edge lines up with the icon's left edge. Its top is the icon
             ' bottom plus StartPointY times the icon height. Example: centre (200,100), size 60x40
@@ -470,7 +471,7 @@ Public Class MapContainer
     End Function
     Private Sub DrawItemLocation(mapItem As FacilityMapItemInfo, startPoint As Point)
         Try
-            If MapCanvas.Children.Count = 0 Then
+            If MapCanvas.FindName(GetUIElementName(mapItem, False, False, True)) Is Nothing Then
                 Dim assemblyName As String = "pack://application:,,,/ElviVex.Plugins.MultiAIPlugins;component/Resources/map_pointer.png"
                 Dim bmImage As BitmapImage = New BitmapImage(New Uri(assemblyName))
                 Dim iconCamera As New Image With {
@@ -481,7 +482,7 @@ Public Class MapContainer
                     .Name = GetUIElementName(mapItem, False, False, True),
                     .Stretch = Stretch.Uniform
                     }
-                MapCanvas.RegisterName(iconCamera.Name + System.Guid.NewGuid().ToString().Substring(0, 8), iconCamera)
+                MapCanvas.RegisterName(iconCamera.Name, iconCamera)
                 Canvas.SetLeft(iconCamera, startPoint.X - iconCamera.Width / 2 - (iconCamera.Margin.Left + iconCamera.Margin.Right))
                 Canvas.SetTop(iconCamera, startPoint.Y - iconCamera.Height / 2 - (iconCamera.Margin.Top + iconCamera.Margin.Bottom))
                 MapCanvas.Children.Add(iconCamera)
@@ -636,8 +637,8 @@ Public Class MapContainer
                 If MapItemType.Equals(MapItemTypes.PeopleWatchlistPane) Then
                     RaiseEvent OnHandlePreviewMouseWheel(False)
                 End If
-                ' The box stays anchored at the press point. It is resized only while the button
-                ' is held and the pointer is at or right of that point.
+                ' The box spans the press point and the pointer, in any direction. It is resized
+                ' only while the button is held.
                 If e.LeftButton <> MouseButtonState.Released AndAlso _RectangleSelected IsNot Nothing Then
                     Dim pos As Point = e.GetPosition(MapCanvas)
                     Dim x = Math.Min(pos.X, _StartPoint.X)
@@ -645,12 +646,10 @@ Public Class MapContainer
                     Dim w = Math.Max(pos.X, _StartPoint.X) - x
                     Dim h = Math.Max(pos.Y, _StartPoint.Y) - y
 
-                    If pos.X >= _StartPoint.X Then
-                        _RectangleSelected.Width = w
-                        _RectangleSelected.Height = h
-                        Canvas.SetLeft(_RectangleSelected, _StartPoint.X)
-                        Canvas.SetTop(_RectangleSelected, _StartPoint.Y)
-                    End If
+                    _RectangleSelected.Width = w
+                    _RectangleSelected.Height = h
+                    Canvas.SetLeft(_RectangleSelected, x)
+                    Canvas.SetTop(_RectangleSelected, y)
 
                 End If
             Case MapItemTypes.PlaybackPane
@@ -817,7 +816,7 @@ Public Class MapContainer
 
                     ' ActualWidth and ActualHeight are used, so the box is tested at its last
                     ' laid-out size.
-                    Dim rectSelected As System.Drawing.Rectangle = New System.Drawing.Rectangle(CInt(_StartPoint.X), CInt(_StartPoint.Y), CInt(_RectangleSelected.ActualWidth), CInt(_RectangleSelected.ActualHeight))
+                    Dim rectSelected As System.Drawing.Rectangle = New System.Drawing.Rectangle(CInt(Canvas.GetLeft(_RectangleSelected)), CInt(Canvas.GetTop(_RectangleSelected)), CInt(_RectangleSelected.ActualWidth), CInt(_RectangleSelected.ActualHeight))
                     If rectSelected.Contains(New System.Drawing.Point(CInt(itemStartPoint.X), CInt(itemStartPoint.Y))) AndAlso rectSelected.Contains(New System.Drawing.Point(CInt(itemStartPoint.X + itemSize.Width), CInt(itemStartPoint.Y + itemSize.Height))) Then
                         ' Drag selection only checks cameras. It never unchecks them.
                         SelectedCamera(mapItem, True)
