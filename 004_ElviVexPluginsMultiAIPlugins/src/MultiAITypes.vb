@@ -802,6 +802,7 @@ End Class
 ''' Image reference with the person's box. Coordinates and size are kept as text and not parsed
 ''' here. Raises no change notices.
 ''' </summary>
+<Serializable>
 Public Class PeopleImageIDAlarm
     Implements IDisposable
 
