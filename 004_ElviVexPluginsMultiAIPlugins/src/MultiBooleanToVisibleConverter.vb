@@ -12,7 +12,7 @@ Public Class MultiBooleanToVisibleConverter
     Public Function Convert(values() As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IMultiValueConverter.Convert
         If values IsNot Nothing AndAlso values.Length > 1 Then
             ' CType turns a null entry into False.
-            If CType(values(0), Boolean) OrElse CType(values(1), Boolean) Then
+            If (values(0) IsNot DependencyProperty.UnsetValue AndAlso CType(values(0), Boolean)) OrElse (values(1) IsNot DependencyProperty.UnsetValue AndAlso CType(values(1), Boolean)) Then
                 Return Visibility.Collapsed
             End If
         End If
@@ -20,6 +20,6 @@ Public Class MultiBooleanToVisibleConverter
     End Function
 
     Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-        Return Binding.DoNothing
+        Return Enumerable.Repeat(Binding.DoNothing, targetTypes.Length).ToArray()
     End Function
 End Class
