@@ -175,6 +175,7 @@ Public Class PeopleWatchlistItem
 #End Region
 End Class
 
+<Serializable()>
 Public Class PeopleImageIdItem
     Implements IDisposable
 
