@@ -20,6 +20,7 @@ Partial Public Class MainDisplay
         End If
         If codecRegistryKey IsNot Nothing Then
             result = codecRegistryKey.GetSubKeyNames.Count > 0
+            codecRegistryKey.Close()
         Else
             result = False
         End If
