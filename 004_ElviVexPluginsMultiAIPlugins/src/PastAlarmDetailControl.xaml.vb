@@ -17,7 +17,7 @@ Public Class PastAlarmDetailControl
     ''' 使未使用的内存可用，减小C#应用程序占用过多的内存
     ''' </summary>
     <DllImport("kernel32.dll", CharSet:=CharSet.Ansi, SetLastError:=True, ExactSpelling:=True)>
-    Private Shared Function SetProcessWorkingSetSize(ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As Integer, ByVal dwMaximumWorkingSetSize As Integer) As Integer
+    Private Shared Function SetProcessWorkingSetSize(ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As IntPtr, ByVal dwMaximumWorkingSetSize As IntPtr) As Integer
     End Function
 
 #Region "Constructors"
@@ -47,7 +47,11 @@ Public Class PastAlarmDetailControl
     Private Sub Window_Closing(sender As Object, e As CancelEventArgs)
         Try
             'dispose all child Unmanaged resources
-            ClosePlayBackWindow()
+            If _ClosePlayBackStarted Then Return
+            If _ViewModel IsNot Nothing Then
+                _ViewModel.CloseDetailAlarmItem(False)
+            End If
+            Dispose(True)
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodInfo.GetCurrentMethod.Name)
         End Try
@@ -68,6 +72,7 @@ Public Class PastAlarmDetailControl
     Private Sub ClosePlayBackWindow()
 
         Try
+            _ClosePlayBackStarted = True
             If _ViewModel IsNot Nothing Then
                 _ViewModel.CloseDetailAlarmItem(False)
             End If
@@ -100,6 +105,9 @@ Public Class PastAlarmDetailControl
     ' Flag: Has Dispose already been called? 
     Dim _Disposing As Boolean = False
 
+    ' Set when ClosePlayBackWindow starts, so the Closing handler leaves the work to it.
+    Dim _ClosePlayBackStarted As Boolean = False
+
 #End Region
 
     Public Overloads Sub Dispose(ByVal dispose As Boolean)
@@ -114,7 +122,7 @@ Public Class PastAlarmDetailControl
             GC.WaitForPendingFinalizers()
             ' Passing -1 for both sizes asks Windows to remove as many pages as it can from the
             ' process working set. This trims the whole process, not just this window.
-            SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess().Handle, -1, -1)
+            SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess().Handle, New IntPtr(-1), New IntPtr(-1))
         End If
         _Disposing = True
     End Sub
