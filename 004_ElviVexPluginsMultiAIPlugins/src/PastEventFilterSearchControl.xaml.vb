@@ -165,6 +165,7 @@ Partial Public Class PastEventFilterSearchControl
             presetItem = DirectCast(obj.DataContext, PastEventPresetItemViewModel)
             If obj.Text.Equals("!") Then
                 CType(DataContext, PastEventFilterSearchViewModel).DisplayTooltipPresetName(String.Empty)
+                Exit Sub
             End If
         ElseIf type Is GetType(Grid) Then
             Dim obj As Grid = DirectCast(e.OriginalSource, Grid)
