@@ -107,7 +107,7 @@ Public Class PastEventFilterSearchViewModel
         End Get
         Set(ByVal value As List(Of AlarmType))
             _AlarmTypeList = value
-            OnPropertyChanged("BestShotList")
+            OnPropertyChanged("AlarmTypeList")
         End Set
     End Property
 
@@ -203,14 +203,14 @@ Public Class PastEventFilterSearchViewModel
         ' True only when no detection filter is on. In that case every section whose preset object
         ' exists is shown, not only the active ones.
         Dim isPresetControlVisible = False
-        If presetItem.PresetData.FacePreset.IsFilterControlTurnOn = False AndAlso
-            presetItem.PresetData.PeoplePreset.IsFilterControlTurnOn = False AndAlso
-            presetItem.PresetData.AiVmdPreset.IsFilterControlTurnOn = False AndAlso
-            presetItem.PresetData.SoundPreset.IsFilterControlTurnOn = False AndAlso
-            presetItem.PresetData.VehiclePreset.IsFilterControlTurnOn = False AndAlso
-            presetItem.PresetData.AnomalyPreset.IsFilterControlTurnOn = False AndAlso
-            presetItem.PresetData.OccupancyPreset.IsFilterControlTurnOn = False AndAlso
-            presetItem.PresetData.AnomalyPreset.IsFilterControlTurnOn = False Then
+        If If(presetItem.PresetData.FacePreset?.IsFilterControlTurnOn, False) = False AndAlso
+            If(presetItem.PresetData.PeoplePreset?.IsFilterControlTurnOn, False) = False AndAlso
+            If(presetItem.PresetData.AiVmdPreset?.IsFilterControlTurnOn, False) = False AndAlso
+            If(presetItem.PresetData.SoundPreset?.IsFilterControlTurnOn, False) = False AndAlso
+            If(presetItem.PresetData.VehiclePreset?.IsFilterControlTurnOn, False) = False AndAlso
+            If(presetItem.PresetData.AnomalyPreset?.IsFilterControlTurnOn, False) = False AndAlso
+            If(presetItem.PresetData.OccupancyPreset?.IsFilterControlTurnOn, False) = False AndAlso
+            If(presetItem.PresetData.AnomalyPreset?.IsFilterControlTurnOn, False) = False Then
             isPresetControlVisible = True
         Else
             isPresetControlVisible = False
