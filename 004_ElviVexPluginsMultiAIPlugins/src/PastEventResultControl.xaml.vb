@@ -651,7 +651,7 @@ Partial Public Class PastEventResultControl
         If e.VerticalChange <> 0 Then
             Dim selfSizeSender As ScrollViewer = CType(sender, ScrollViewer)
             If selfSizeSender IsNot Nothing Then
-                If selfSizeSender.VerticalOffset = selfSizeSender.ScrollableWidth AndAlso e.VerticalChange > 0 Then
+                If selfSizeSender.VerticalOffset = selfSizeSender.ScrollableHeight AndAlso e.VerticalChange > 0 Then
                     selfSizeSender.ScrollToVerticalOffset(selfSizeSender.VerticalOffset + 100)
                 End If
                 If e.HorizontalChange <> 0 Then
