@@ -452,8 +452,6 @@ Public Class PeopleSearchViewModel
     ''' </summary>
     Private Sub PeopleDataItemChanged(ByVal listItemChanged As List(Of FilterDataItem))
 
-        'check enable status for next button (common function)
-        SelectedFilterItemCound = PeopleFeatureItemList.Where(Function(a) a.Selected = True).Count()
         For Each itemData In PeopleFeatureItemList
             If Not itemData.IsDirectionItem Then
                 Dim itemReplace = listItemChanged.Where(Function(a) a.Category.Equals(itemData.Category)).Any()
@@ -484,13 +482,13 @@ Public Class PeopleSearchViewModel
         Next
         IsDisplayFilterItemSelected = PeopleFeatureItemList.Where(Function(a) a.Selected = True).Any()
 
+        'check enable status for next button (common function)
+        SelectedFilterItemCound = PeopleFeatureItemList.Where(Function(a) a.Selected = True).Count()
         IsCheckChangeStatusButton(SelectedFilterItemCound, PeopleFeatureItemList)
     End Sub
 
     Private Sub DirectionItemSelectionChanged(ByVal listItemChanged As List(Of FilterDataItem))
 
-        'check enable status for next button (common function)
-        SelectedFilterItemCound = PeopleFeatureItemList.Where(Function(a) a.Selected = True).Count()
         For Each itemData In PeopleFeatureItemList
             If itemData.IsDirectionItem Then
                 ' Direction items are matched by DisplayText, not ValueText.
@@ -505,6 +503,8 @@ Public Class PeopleSearchViewModel
 
         IsDisplayFilterItemSelected = PeopleFeatureItemList.Where(Function(a) a.Selected = True).Any()
 
+        'check enable status for next button (common function)
+        SelectedFilterItemCound = PeopleFeatureItemList.Where(Function(a) a.Selected = True).Count()
         IsCheckChangeStatusButton(SelectedFilterItemCound, PeopleFeatureItemList)
     End Sub
 
@@ -701,10 +701,10 @@ Public Class PeopleSearchViewModel
             Dim similarColor As Boolean = IIf("yes".Equals(presetData.UpperPreset.IncludeSimilarSelect), True, False)
 
             If similarColor Then
-                ' When the saved flag is "yes", at least one upper color must be restored as
-                ' selected. Otherwise FirstOrDefault gives Nothing, and reading DisplayStr throws
-                ' out of this method, which has no Try block.
-                Utilities.CurrentTagUpper = Me.UpperParam.UpperColorList.Where(Function(a) If(a.IsSelect.HasValue, a.IsSelect, False)).FirstOrDefault().DisplayStr
+                ' When the saved flag is "yes", CurrentTagUpper follows the first upper color
+                ' restored as selected. If none is restored, it keeps its old value.
+                Dim upperColorItem = Me.UpperParam.UpperColorList.Where(Function(a) If(a.IsSelect.HasValue, a.IsSelect, False)).FirstOrDefault()
+                If upperColorItem IsNot Nothing Then Utilities.CurrentTagUpper = upperColorItem.DisplayStr
             End If
             Me.UpperParam.IsIncludeSimilar = similarColor
         End If
@@ -720,9 +720,10 @@ Public Class PeopleSearchViewModel
 
             Dim similarColor As Boolean = IIf("yes".Equals(presetData.LowerPreset.IncludeSimilarSelect), True, False)
             If similarColor Then
-                ' The same rule applies here: a "yes" flag needs at least one restored lower
-                ' color, or reading DisplayStr throws.
-                Utilities.CurrentTagLower = Me.LowerParam.LowerColorList.Where(Function(a) If(a.IsSelect.HasValue, a.IsSelect, False)).FirstOrDefault().DisplayStr
+                ' The same rule applies here: CurrentTagLower keeps its old value if no lower
+                ' color is restored as selected.
+                Dim lowerColorItem = Me.LowerParam.LowerColorList.Where(Function(a) If(a.IsSelect.HasValue, a.IsSelect, False)).FirstOrDefault()
+                If lowerColorItem IsNot Nothing Then Utilities.CurrentTagLower = lowerColorItem.DisplayStr
             End If
             Me.LowerParam.IsIncludeSimilar = similarColor
         End If
@@ -747,7 +748,7 @@ Public Class PeopleSearchViewModel
         End If
 
         ' dirctionSearch
-        If DirectionSearchModel IsNot Nothing Then
+        If DirectionSearchModel IsNot Nothing AndAlso presetData.PeoplePreset IsNot Nothing Then
             ' Direction choices are stored in PeoplePreset rather than in a preset of their own.
             DirectionSearchModel.RestoreDirectionItemFromPreset(presetData.PeoplePreset.ItemDirectionSelectList)
         End If
