@@ -93,10 +93,10 @@ Public Class PeopleThumbnail
         Me.ThumbnailBase64 = base64Thumbnail
         ' These conversions run whatever IsUpperBody is. Face values are stored unparsed as
         ' strings.
-        Me.UpperbodyCoordinateX = CInt(resultModel.UpperBodyCoordinateX)
-        Me.UpperbodyCoordinateY = CInt(resultModel.UpperBodyCoordinateY)
-        Me.UpperbodyWidth = CInt(resultModel.UpperBodyWidth)
-        Me.UpperbodyHeight = CInt(resultModel.UpperBodyHeight)
+        Me.UpperbodyCoordinateX = If(String.IsNullOrEmpty(resultModel.UpperBodyCoordinateX), 0, CInt(resultModel.UpperBodyCoordinateX))
+        Me.UpperbodyCoordinateY = If(String.IsNullOrEmpty(resultModel.UpperBodyCoordinateY), 0, CInt(resultModel.UpperBodyCoordinateY))
+        Me.UpperbodyWidth = If(String.IsNullOrEmpty(resultModel.UpperBodyWidth), 0, CInt(resultModel.UpperBodyWidth))
+        Me.UpperbodyHeight = If(String.IsNullOrEmpty(resultModel.UpperBodyHeight), 0, CInt(resultModel.UpperBodyHeight))
         Me.FaceCoordinateXStr = resultModel.FaceCoordinateX
         Me.FaceCoordinateYStr = resultModel.FaceCoordinateY
         Me.FaceWidthStr = resultModel.FaceWidth
