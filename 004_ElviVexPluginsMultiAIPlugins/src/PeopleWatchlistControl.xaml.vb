@@ -72,6 +72,9 @@ Public Class PeopleWatchlistControl
                               AddHandlerForCameraLayout()
                           End Sub, source.Token, TaskCreationOptions.None, TaskScheduler.Current) _
                 .ContinueWith(Sub(t)
+                                  If t.IsFaulted Then
+                                      Logger.WriteException(t.Exception, "InitializeScreen")
+                                  End If
                                   Dispatcher.Invoke(Sub()
                                                         gridBody.Opacity = 1
                                                         gridBody.IsEnabled = True
@@ -172,7 +175,8 @@ Public Class PeopleWatchlistControl
                     e.Handled = True
                     ' A fresh MouseWheelEventArgs is built because the original is already handled
                     ' and is a preview event. The copy carries the bubbling MouseWheelEvent, the
-                    ' same delta, and this ScrollViewer as its source.
+                    ' same delta, and this ScrollViewer as its source. Each target gets its own
+                    ' copy, as the first one to scroll marks its args handled.
                     Dim eventArgCustom As Input.MouseWheelEventArgs = New Input.MouseWheelEventArgs(e.MouseDevice, e.Timestamp, e.Delta)
                     eventArgCustom.RoutedEvent = UIElement.MouseWheelEvent
                     eventArgCustom.Source = sender
@@ -182,13 +186,13 @@ Public Class PeopleWatchlistControl
                     If Not DirectCast(Me.DataContext, PeoplewatchlistViewModel).StopParentScrollCameraList Then
                         Dim scrollviewerCamera As System.Windows.Controls.ScrollViewer = Utilities.FindVisualChild(Of System.Windows.Controls.ScrollViewer)(CameraSearchPeopleWatchlist.CameraSideList)
                         If scrollviewerCamera IsNot Nothing Then
-                            scrollviewerCamera.RaiseEvent(eventArgCustom)
+                            scrollviewerCamera.RaiseEvent(New Input.MouseWheelEventArgs(e.MouseDevice, e.Timestamp, e.Delta) With {.RoutedEvent = UIElement.MouseWheelEvent, .Source = sender})
                         End If
                     End If
                     If Not DirectCast(Me.DataContext, PeoplewatchlistViewModel).StopParentScrollMapList Then
                         Dim scrollviewerMap As System.Windows.Controls.ScrollViewer = Utilities.FindVisualChild(Of System.Windows.Controls.ScrollViewer)(CameraSearchPeopleWatchlist.MapContainerList)
                         If scrollviewerMap IsNot Nothing Then
-                            scrollviewerMap.RaiseEvent(eventArgCustom)
+                            scrollviewerMap.RaiseEvent(New Input.MouseWheelEventArgs(e.MouseDevice, e.Timestamp, e.Delta) With {.RoutedEvent = UIElement.MouseWheelEvent, .Source = sender})
                         End If
                     End If
                 Else
@@ -312,7 +316,7 @@ Public Class PeopleWatchlistControl
                     Dim peopleItemSelected = viewModel.PeopleItemSelected
                     ' An entry that already has a MatchingListId never accepts a new photo, and no
                     ' dialog is shown for it.
-                    If peopleItemSelected.MatchingListId IsNot Nothing Then
+                    If Not String.IsNullOrEmpty(peopleItemSelected.MatchingListId) Then
                         Exit Sub
                     End If
                     ' If the entry already has any attribute set, the user must confirm the
@@ -458,8 +462,8 @@ Public Class PeopleWatchlistControl
                                     .PeopleCoordinateY = detectItem.ItemCoordinateY,
                                     .PeopleHeight = detectItem.ItemHeight,
                                     .PeopleWidth = detectItem.ItemWidth,
-                                    .UpperBodyCoordinateX = detectItem.ItemCoordinateX,
-                                    .UpperBodyCoordinateY = detectItem.ItemCoordinateY,
+                                    .UpperBodyCoordinateX = detectItem.Upperbody1CoordinateX,
+                                    .UpperBodyCoordinateY = detectItem.Upperbody1CoordinateY,
                                     .UpperBodyHeight = detectItem.Upperbody1Height,
                                     .UpperBodyWidth = detectItem.Upperbody1Width
                                 }
