@@ -311,7 +311,7 @@ Public Class PeoplewatchlistViewModel
                 Dim outputImageByte = Utilities.ToBytes(CType(value, BitmapImage))
                 Dim outputImageThumbnailBytes = Utilities.ToBytes(BaseViewModel.BitmapToImageSource(My.Resources.PeopleRegister))
                 If (Not (System.Linq.Enumerable.SequenceEqual(imageOutputByte, outputImageByte) OrElse System.Linq.Enumerable.SequenceEqual(outputImageThumbnailBytes, outputImageByte))) Then
-                    If PeopleItemSelected Is Nothing OrElse PeopleItemSelected.MatchingListId Is Nothing Then
+                    If PeopleItemSelected Is Nothing OrElse String.IsNullOrEmpty(PeopleItemSelected.MatchingListId) Then
                         VisibilityClearMenu = Visibility.Visible
                     Else
                         VisibilityClearMenu = Visibility.Collapsed
@@ -935,6 +935,7 @@ Public Class PeoplewatchlistViewModel
                 End If
             End If
         Catch ex As Exception
+            Logger.WriteException(ex, System.Reflection.MethodInfo.GetCurrentMethod.Name)
         End Try
     End Sub
 
@@ -1115,9 +1116,9 @@ Public Class PeoplewatchlistViewModel
             IsDisableMatching = True
             IsDeleteRegistration = False
             Remarks = String.Empty
-            ' The reversed placeholder marks an unsaved item (id Nothing, not empty). The plain
-            ' one is used otherwise and when no item is passed.
-            If itemSelected IsNot Nothing AndAlso itemSelected.MatchingListId Is Nothing Then
+            ' The reversed placeholder marks an unsaved item (no id). The plain one is used
+            ' otherwise and when no item is passed.
+            If itemSelected IsNot Nothing AndAlso String.IsNullOrEmpty(itemSelected.MatchingListId) Then
                 ImagePeopleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.PeopleRegisterRev)
             Else
                 ImagePeopleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.PeopleRegister)
@@ -1281,7 +1282,7 @@ Public Class PeoplewatchlistViewModel
                 Next
                 ' After saving, a stored item without an image shows the plain placeholder.
                 ' Otherwise only the clear-image menu is hidden.
-                If PeopleItemSelected IsNot Nothing AndAlso PeopleItemSelected.MatchingListId IsNot Nothing AndAlso PeopleItemSelected.Base64ItemPeoplewatchlist Is Nothing Then
+                If PeopleItemSelected IsNot Nothing AndAlso Not String.IsNullOrEmpty(PeopleItemSelected.MatchingListId) AndAlso PeopleItemSelected.Base64ItemPeoplewatchlist Is Nothing Then
                     ImagePeopleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.PeopleRegister)
                 Else
                     VisibilityClearMenu = Visibility.Collapsed
@@ -1367,7 +1368,7 @@ Public Class PeoplewatchlistViewModel
                 End If
                 If Not String.IsNullOrEmpty(item.Base64ItemPeoplewatchlist) Then
                     ImagePeopleThumbnail = BaseViewModel.Base64ToImage(item.Base64ItemPeoplewatchlist)
-                ElseIf item.MatchingListId Is Nothing Then
+                ElseIf String.IsNullOrEmpty(item.MatchingListId) Then
                     ImagePeopleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.PeopleRegisterRev)
                 Else
                     ImagePeopleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.PeopleRegister)
@@ -1512,7 +1513,7 @@ Public Class PeoplewatchlistViewModel
             PeopleItemSelected.Base64ItemPeoplewatchlist = Nothing
             PeopleItemSelected.ImageIDList = Nothing
             PeopleItemSelected.PeopleAttributes = Nothing
-            If PeopleItemSelected.MatchingListId Is Nothing Then
+            If String.IsNullOrEmpty(PeopleItemSelected.MatchingListId) Then
                 ImagePeopleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.PeopleRegisterRev)
             Else
                 ImagePeopleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.PeopleRegister)
