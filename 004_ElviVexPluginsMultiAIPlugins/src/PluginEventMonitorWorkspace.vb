@@ -49,7 +49,7 @@ Public Class PluginEventMonitorWorkspace
     End Sub
 
     <System.Runtime.InteropServices.DllImport("KERNEL32.DLL", CallingConvention:=System.Runtime.InteropServices.CallingConvention.StdCall, SetLastError:=True)>
-    Friend Shared Function SetProcessWorkingSetSize(pProcess As IntPtr, dwMinimumWorkingSetSize As Integer, dwMaximumWorkingSetSize As Integer) As Boolean
+    Friend Shared Function SetProcessWorkingSetSize(pProcess As IntPtr, dwMinimumWorkingSetSize As IntPtr, dwMaximumWorkingSetSize As IntPtr) As Boolean
     End Function
 
     <System.Runtime.InteropServices.DllImport("KERNEL32.DLL", CallingConvention:=System.Runtime.InteropServices.CallingConvention.StdCall, SetLastError:=True)>
@@ -68,7 +68,7 @@ Public Class PluginEventMonitorWorkspace
             _EventMonitor = Nothing
             GC.Collect()
             GC.WaitForPendingFinalizers()
-            SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess().Handle, -1, -1)
+            SetProcessWorkingSetSize(System.Diagnostics.Process.GetCurrentProcess().Handle, New IntPtr(-1), New IntPtr(-1))
         End If
     End Sub
 
@@ -103,6 +103,10 @@ Public Class PluginEventMonitorWorkspace
                 Dim allResourcePermission = UserPermissionUtils.GetAllResourcesPermission()
                 ' Each workspace builds its own screen (in ASM300 only the first control does).
                 Plugin.IsPluginAlreadyLoaded = False
+                If _EventMonitor IsNot Nothing Then
+                    RemoveHandler _EventMonitor.ReleaseMemoryPlugin, AddressOf ReleaseMemoryPluginWorkspace
+                    RemoveHandler Me.OnFaceWatchlistDataChanged, AddressOf _EventMonitor.FaceWatchlistDataChanged
+                End If
                 _EventMonitor = New EventMonitorControl(currentLoginUser)
                 AddHandler _EventMonitor.ReleaseMemoryPlugin, AddressOf ReleaseMemoryPluginWorkspace
                 AddHandler Me.OnFaceWatchlistDataChanged, AddressOf _EventMonitor.FaceWatchlistDataChanged
