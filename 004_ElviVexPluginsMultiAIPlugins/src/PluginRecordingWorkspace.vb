@@ -8,7 +8,7 @@ Partial Public Class PluginRecordingWorkspace
     Private _Control As IPluginWorkspaceControl
 
     <Runtime.InteropServices.DllImport("KERNEL32.DLL", CallingConvention:=Runtime.InteropServices.CallingConvention.StdCall, SetLastError:=True)>
-    Friend Shared Function SetProcessWorkingSetSize(pProcess As System.IntPtr, dwMinimumWorkingSetSize As Integer, dwMaximumWorkingSetSize As Integer) As Boolean
+    Friend Shared Function SetProcessWorkingSetSize(pProcess As System.IntPtr, dwMinimumWorkingSetSize As System.IntPtr, dwMaximumWorkingSetSize As System.IntPtr) As Boolean
     End Function
 
     <Runtime.InteropServices.DllImport("KERNEL32.DLL", CallingConvention:=Runtime.InteropServices.CallingConvention.StdCall, SetLastError:=True)>
@@ -59,7 +59,7 @@ Partial Public Class PluginRecordingWorkspace
             ' process working set.
             GC.Collect()
             GC.WaitForPendingFinalizers()
-            SetProcessWorkingSetSize(GetCurrentProcess(), -1, -1)
+            SetProcessWorkingSetSize(GetCurrentProcess(), New System.IntPtr(-1), New System.IntPtr(-1))
         End If
     End Sub
 
@@ -85,6 +85,12 @@ Partial Public Class PluginRecordingWorkspace
                 Dim userContext As String = ResponseWrapper.GetCurrentLoginUser()
                 UserPermissionUtils.GetAllCameraPermission()
                 UserPermissionUtils.GetAllResourcesPermission()
+                ' An earlier workspace may still be open: its control stays, unhooked, so that its
+                ' release no longer disposes the new one.
+                If _RecordingSearch IsNot Nothing Then
+                    RemoveHandler _RecordingSearch.ReleaseMemoryPlugin, AddressOf Me.ReleaseMemoryPluginWorkspace
+                    RemoveHandler _RecordingSearch.OnFaceWatchlistDataChanged, AddressOf Me.FaceWatchlistDataChanged
+                End If
                 _RecordingSearch = New RecordingSearchControl(userContext)
                 AddHandler _RecordingSearch.ReleaseMemoryPlugin, AddressOf Me.ReleaseMemoryPluginWorkspace
                 AddHandler _RecordingSearch.OnFaceWatchlistDataChanged, AddressOf Me.FaceWatchlistDataChanged
