@@ -715,12 +715,13 @@ Public Class PluginSetupViewModel
             Else
                 httpReq.Credentials = CredentialCache.DefaultCredentials
             End If
-            Dim httpResponse = httpReq.GetResponse()
-            Dim responseStream = httpResponse.GetResponseStream()
-            Dim reader As StreamReader = New StreamReader(responseStream)
-            Dim webAccessString As String = reader.ReadToEnd()
-            reader.Close()
-            httpResponse.Close()
+            Dim webAccessString As String
+            Using httpResponse = httpReq.GetResponse()
+                Dim responseStream = httpResponse.GetResponseStream()
+                Using reader As StreamReader = New StreamReader(responseStream)
+                    webAccessString = reader.ReadToEnd()
+                End Using
+            End Using
             Dim srvInfoResponse As ServerInfoResponse = JsonConvert.DeserializeObject(Of ServerInfoResponse)(webAccessString)
             If (srvInfoResponse IsNot Nothing AndAlso srvInfoResponse.StatusBody IsNot Nothing AndAlso "true".Equals(srvInfoResponse.StatusBody.Status) AndAlso srvInfoResponse.ResultBody IsNot Nothing AndAlso srvInfoResponse.ResultBody.SystemTypeList IsNot Nothing) Then
                 For Each systemTypeInfo In srvInfoResponse.ResultBody.SystemTypeList
@@ -731,6 +732,9 @@ Public Class PluginSetupViewModel
             End If
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+            If (TypeOf ex Is WebException AndAlso DirectCast(ex, WebException).Response IsNot Nothing) Then
+                DirectCast(ex, WebException).Response.Close()
+            End If
         End Try
         Return Nothing
     End Function
@@ -994,6 +998,8 @@ Public Class PluginSetupViewModel
             If (Not String.IsNullOrEmpty(systemResponse.ResultBody.MultiAISoftVersion)) Then
                 MultiAISoftVersion = systemResponse.ResultBody.MultiAISoftVersion
             End If
+            Dim vs As String() = MultiAISoftVersion.Split("."c)
+            MultiAISoftVersionDisplay = If(vs.Length > 3, String.Join(".", vs.Take(vs.Length - 1).ToArray()), MultiAISoftVersion)
 
 
             protocolAI = If(serverItem.HttpCheck, "http", "https")
@@ -1004,7 +1010,8 @@ Public Class PluginSetupViewModel
 
             If (result IsNot Nothing) Then
                 AIServerID = result.ServerId
-                AIWebAccess = $"https://{serverItem.IPAddress}{If(String.IsNullOrEmpty(result.HttpsPortTool), String.Empty, ":" & result.HttpsPortTool)}"
+                Dim hostWeb As IPAddress = Nothing
+                AIWebAccess = $"https://{If(IPAddress.TryParse(serverItem.IPAddress, hostWeb) AndAlso hostWeb.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 AndAlso Not serverItem.IPAddress.StartsWith("["), "[" & serverItem.IPAddress & "]", serverItem.IPAddress)}{If(String.IsNullOrEmpty(result.HttpsPortTool), String.Empty, ":" & result.HttpsPortTool)}"
             End If
         End If
 
@@ -1194,13 +1201,14 @@ Public Class PluginSetupViewModel
                     Dim vs As String() = _MultiAISoftVersion.Split("."c)
 
                     If (vs.Length > 3) Then
-                        ' Written to the field directly, so no change notification is raised for
-                        ' the display value.
+                        ' Written to the field directly; the change notification for the display
+                        ' value is raised once below.
                         _MultiAISoftVersionDisplay = String.Join(".", vs.Take(vs.Length - 1).ToArray())
                     Else
                         _MultiAISoftVersionDisplay = _MultiAISoftVersion
                     End If
                     ServerItemSelected.MultiAISoftVersionDisplay = _MultiAISoftVersionDisplay
+                    OnPropertyChanged("MultiAISoftVersionDisplay")
                 End If
 
         End Select
@@ -1464,7 +1472,9 @@ Public Class PluginSetupViewModel
             Dim portAI = If(serverItem.HttpCheck, If(serverItem.HttpPort, "8090"), If(serverItem.HttpsPort, "8091"))
             ' The base URL ending in "/ai/" is kept in the result so UpdateServerConnectionData
             ' can append the versioned servers/info path.
-            testResult.Url = (New StringBuilder()).Append(protocolAI).Append(":").Append("//").Append(serverItem.IPAddress).Append(":").Append(portAI)
+            Dim hostAI As IPAddress = Nothing
+            Dim hostText As String = If(IPAddress.TryParse(serverItem.IPAddress, hostAI) AndAlso hostAI.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 AndAlso Not serverItem.IPAddress.StartsWith("["), "[" & serverItem.IPAddress & "]", serverItem.IPAddress)
+            testResult.Url = (New StringBuilder()).Append(protocolAI).Append(":").Append("//").Append(hostText).Append(":").Append(portAI)
             testResult.Url.Append("/ai/")
             Dim httpReq = DirectCast(WebRequest.Create(testResult.Url.ToString() & "system/info"), System.Net.HttpWebRequest)
             httpReq.AutomaticDecompression = DecompressionMethods.GZip Or DecompressionMethods.Deflate
@@ -1502,6 +1512,9 @@ Public Class PluginSetupViewModel
 
         Catch e As WebException
             Logger.WriteException(e, MethodBase.GetCurrentMethod().Name)
+            If (e.Response IsNot Nothing) Then
+                e.Response.Close()
+            End If
             ' The status number is stored as text in Result. An HTTP error reply, for example 401,
             ' becomes the ProtocolError number; every other network failure becomes UnknownError.
             ' Callers compare against these strings.
@@ -1533,7 +1546,7 @@ Public Class PluginSetupViewModel
                         If (Not isProductVersion) Then
                             ' The editor fields are updated only when the tested item is the
                             ' selected one, matched by IP address.
-                            If (serverItem.IPAddress = ServerItemSelected.IPAddress) Then
+                            If (ServerItemSelected IsNot Nothing AndAlso serverItem.IPAddress = ServerItemSelected.IPAddress) Then
                                 AIStatus = My.Resources.StatusFailured
                                 AIWebAccess = String.Empty
                                 MultiAISoftVersion = "-"
@@ -1541,7 +1554,7 @@ Public Class PluginSetupViewModel
                             Utilities.ShowMessageBox(New MessageBoxUI(serverItem.ServerName, String.Empty, Constants.MessageLayoutType.OKLayout, My.Resources.AIServerDestinationError, True), True, True, 1.0)
                             Return False
                         ElseIf ((systemResponse.ResultBody.VMSOperation Is Nothing) Or (systemResponse.ResultBody.VMSOperation IsNot Nothing AndAlso "true".Equals(systemResponse.ResultBody.VMSOperation))) Then
-                            If (serverItem.IPAddress = ServerItemSelected.IPAddress) Then
+                            If (ServerItemSelected IsNot Nothing AndAlso serverItem.IPAddress = ServerItemSelected.IPAddress) Then
                                 AIStatus = My.Resources.StatusFailured
                                 AIWebAccess = String.Empty
                                 MultiAISoftVersion = "-"
@@ -1569,7 +1582,7 @@ Public Class PluginSetupViewModel
                 serverItem.WebAccess = String.Empty
                 serverItem.MultiAISoftVersion = "-"
                 serverItem.Version = "-"
-                If (serverItem.IPAddress = ServerItemSelected.IPAddress) Then
+                If (ServerItemSelected IsNot Nothing AndAlso serverItem.IPAddress = ServerItemSelected.IPAddress) Then
                     AIStatus = My.Resources.StatusFailured
                     AIWebAccess = String.Empty
                     MultiAISoftVersion = "-"
@@ -1598,7 +1611,7 @@ Public Class PluginSetupViewModel
                 serverItem.WebAccess = String.Empty
                 serverItem.MultiAISoftVersion = "-"
                 serverItem.Version = "-"
-                If (serverItem.IPAddress = ServerItemSelected.IPAddress) Then
+                If (ServerItemSelected IsNot Nothing AndAlso serverItem.IPAddress = ServerItemSelected.IPAddress) Then
                     AIStatus = My.Resources.StatusFailured
                     AIWebAccess = String.Empty
                     MultiAISoftVersion = "-"
@@ -1644,7 +1657,7 @@ Public Class PluginSetupViewModel
 
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
-
+            Return False
         End Try
         Return True
     End Function
