@@ -31,9 +31,9 @@ Partial Public Class PreferenceControl
         If result Then
             Me.Close()
         End If
-        ' If any alarm option changed, only the reopen message is shown and OnHandleShowAlert is
-        ' not raised, whether or not the save succeeded.
-        If _IsMultiServerLiveAlarm <> _ViewModel.IsMultiServerLiveAlarm OrElse _IsOpenLiveMonitorReceiveAlarm <> _ViewModel.IsOpenLiveMonitorReceiveAlarm OrElse _AlarmReceivePort <> _ViewModel.AlarmReceivePort Then
+        ' If the save succeeded and any alarm option changed, only the reopen message is shown and
+        ' OnHandleShowAlert is not raised.
+        If result AndAlso (_IsMultiServerLiveAlarm <> _ViewModel.IsMultiServerLiveAlarm OrElse _IsOpenLiveMonitorReceiveAlarm <> _ViewModel.IsOpenLiveMonitorReceiveAlarm OrElse _AlarmReceivePort <> _ViewModel.AlarmReceivePort) Then
             Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.ReopenEventMonitorMessage, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, False), False, True, 1D)
             Return
         End If
@@ -106,9 +106,9 @@ Partial Public Class PreferenceControl
         If Not String.IsNullOrWhiteSpace(e.Text) Then
             If Not String.IsNullOrWhiteSpace(myTextBox.Text) Then
                 Dim dCheckNewPort As Integer
-                ' The check assumes the typed text is appended at the end. For example, "6553"
-                ' plus "6" gives 65536, which is above 65535 and is rejected.
-                Integer.TryParse((myTextBox.Text + e.Text), dCheckNewPort)
+                ' The check places the typed text at the caret, replacing any selection. For example,
+                ' "6553" plus "6" at the end gives 65536, which is above 65535 and is rejected.
+                Integer.TryParse(myTextBox.Text.Remove(myTextBox.SelectionStart, myTextBox.SelectionLength).Insert(myTextBox.SelectionStart, e.Text), dCheckNewPort)
                 bIsPortInvalid = CBool(IIf(dCheckNewPort <= 65535, False, True))
             End If
         End If
