@@ -33,6 +33,7 @@ Public Class ROISelection
     End Class
 
     Private _IsMouseDown As Boolean
+    Private _StartPoint As Windows.Point
     ''' <summary>
     ''' PropertyChanged refreshes the bound TextBlock through ToString. ROIRegion itself raises
     ''' no change events, so an edit must replace the whole instance.
@@ -143,6 +144,7 @@ ByRef asx As Double, ByRef asy As Double, ByRef aw As Double, ByRef ah As Double
             .HeightPercent = 0
         }
 
+        _StartPoint = pos
         _IsMouseDown = True
     End Sub
 
@@ -150,13 +152,13 @@ ByRef asx As Double, ByRef asy As Double, ByRef aw As Double, ByRef ah As Double
         If _IsMouseDown Then
             Dim pos As Windows.Point = e.GetPosition(sender)
 
-            ' The start stays at the MouseDown point. A new instance is needed so the binding
+            ' The MouseDown point stays as one corner. A new instance is needed so the binding
             ' refreshes.
             ROISelection = New ROIRegion With {
-                .LeftPercent = _ROISelection.LeftPercent,
-                .TopPercent = _ROISelection.TopPercent,
-                .WidthPercent = (pos.X - _ROISelection.LeftPercent * canvasMain.ActualWidth) / canvasMain.ActualWidth,
-                .HeightPercent = (pos.Y - _ROISelection.TopPercent * canvasMain.ActualHeight) / canvasMain.ActualHeight
+                .LeftPercent = Math.Min(_StartPoint.X, pos.X) / canvasMain.ActualWidth,
+                .TopPercent = Math.Min(_StartPoint.Y, pos.Y) / canvasMain.ActualHeight,
+                .WidthPercent = Math.Abs(pos.X - _StartPoint.X) / canvasMain.ActualWidth,
+                .HeightPercent = Math.Abs(pos.Y - _StartPoint.Y) / canvasMain.ActualHeight
             }
         End If
     End Sub
