@@ -201,6 +201,7 @@ Public Class RecorderSetupViewModel
             End If
             Dim status As String = String.Empty
             settingData.TryGetValue("RecorderStatus", status)
+            RecorderTestStatus = status
             ' TryGetValue overwrites status with Nothing when the key is missing, so the
             ' String.Empty initializer never survives that case.
             If (status Is Nothing) Then

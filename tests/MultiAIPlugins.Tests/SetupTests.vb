@@ -193,4 +193,13 @@ Public Class SetupTests
         Assert.False(AIPluginViewModel.HasNotificationNewerVersion)
         Assert.False(AIPluginViewModel.HasInternetConnection)
     End Sub
+
+    ' The recorder pane keeps the stored test status, which CreateSettings writes back on a save
+    ' made without a new test.
+    <Fact>
+    Public Sub RecorderLoadKeepsTheStoredTestStatus()
+        Dim recorder As New RecorderSetupViewModel()
+        recorder.LoadConfig(New Dictionary(Of String, String) From {{"RecorderIpAddress", "127.0.0.1"}, {"RecorderStatus", "Connected"}})
+        Assert.Equal("Connected", recorder.RecorderTestStatus)
+    End Sub
 End Class
