@@ -622,6 +622,10 @@ Public Class RecordingSearchViewModel
     Private Sub StartAlertWorkspaceTimer()
         ' Every alert gets a fresh five-second DispatcherTimer. Its tick calls back here with
         ' IsStopShowAlert to hide the alert, stop the timer and detach the handler.
+        If _AlertWorkspaceTimer IsNot Nothing Then
+            RemoveHandler _AlertWorkspaceTimer.Tick, AddressOf AlertWorkspaceTimer_Tick
+            _AlertWorkspaceTimer.Stop()
+        End If
         _AlertWorkspaceTimer = New DispatcherTimer()
         AddHandler _AlertWorkspaceTimer.Tick, AddressOf AlertWorkspaceTimer_Tick
         _AlertWorkspaceTimer.Interval = New TimeSpan(0, 0, 5)
@@ -940,7 +944,7 @@ Public Class RecordingSearchViewModel
             End If
             If PeopleSearchModel.IsOnFilterItem AndAlso request.SectionPeople IsNot Nothing Then
                 PeopleSearchModel.SetParameterSearchRequest(request)
-            ElseIf Not PeopleSearchModel.IsOnFilterItem Then
+            ElseIf Not PeopleSearchModel.IsOnFilterItem AndAlso request.SectionPeople IsNot Nothing Then
                 ' With the people filter off, only color images are requested.
                 request.SectionPeople.DayNight = Constants.ColorImageOnlyParameter.color.ToString()
             End If
@@ -1015,14 +1019,18 @@ Public Class RecordingSearchViewModel
                         Continue For
                     End If
 
+                    Dim serverCameraNames As String = String.Empty
                     For Each cameraPreset In camerasInServer
                         If CameraServerItem.CameraInfoList.FirstOrDefault(Function(cam) cam.CameraId.Equals(cameraPreset.CameraID) AndAlso cam.SrvId.Equals(cameraPreset.ServerID)) Is Nothing Then
-                            cameraNames = cameraNames + IIf(Not String.IsNullOrEmpty(cameraNames), String.Format("  {0}", cameraPreset.CameraName), cameraPreset.CameraName)
+                            serverCameraNames = serverCameraNames + IIf(Not String.IsNullOrEmpty(serverCameraNames), String.Format("  {0}", cameraPreset.CameraName), cameraPreset.CameraName)
                             header = server.ServerName + Environment.NewLine
                         End If
                     Next
-                    listStrTooltip.Add(header)
-                    listStrTooltip.Add(cameraNames)
+                    If Not String.IsNullOrEmpty(serverCameraNames) Then
+                        cameraNames = serverCameraNames
+                        listStrTooltip.Add(header)
+                        listStrTooltip.Add(serverCameraNames)
+                    End If
                 Next
             Else
                 ' Without loaded servers or cameras every preset camera is listed, grouped by the
@@ -1031,6 +1039,7 @@ Public Class RecordingSearchViewModel
                 If groupCamera IsNot Nothing Then
                     For Each itemInGroup In groupCamera
                         Dim listCamera = itemInGroup.AsEnumerable().ToList()
+                        cameraNames = String.Empty
                         If listCamera IsNot Nothing Then
                             For Each camInGroup In listCamera
                                 cameraNames = cameraNames + IIf(Not String.IsNullOrEmpty(cameraNames), String.Format(" {0}", camInGroup.CameraName), camInGroup.CameraName)
