@@ -477,6 +477,15 @@ Public Class RegistrationWatchlistViewModel
                     vAttributeItem.FeatureItemTypeValueRequest = highScore.AttributeValue
                 End If
                 isCheck = False
+            ElseIf String.IsNullOrEmpty(vAttributeItem.FeatureItemTypeValueRequest) AndAlso
+                Not highScore.AttributeItem.Equals("hair_color") AndAlso
+                Not highScore.AttributeItem.Equals("upper_color") AndAlso
+                Not highScore.AttributeItem.Equals("bag_color") AndAlso
+                Not highScore.AttributeItem.Equals("shoes_color") AndAlso
+                Not highScore.AttributeItem.Equals("lower_color") Then
+                ' A row created by a colour key gets its style or garment value filled in place.
+                vAttributeItem.FeatureItemText = ParseInformation(highScore)
+                vAttributeItem.FeatureItemTypeValueRequest = highScore.AttributeValue
             End If
 
             If Not vAttributeItem Is Nothing Then
@@ -538,9 +547,10 @@ Public Class RegistrationWatchlistViewModel
             End If
 
 
-            ' An existing row found by title only gets its colour swatch filled in place, and it
-            ' is already in ObjectAttributes. Nothing is returned so the caller does not add it a
-            ' second time; only a newly created row is returned.
+            ' An existing row found by title only gets its colour swatch or its missing style or
+            ' garment value filled in place, and it is already in ObjectAttributes. Nothing is
+            ' returned so the caller does not add it a second time; only a newly created row is
+            ' returned.
             If isCheck Then vAttributeItem = Nothing
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
