@@ -168,7 +168,7 @@ Public Class ReportEngine
         Try
             ' append:=False replaces any existing file. Encoding.UTF8 writes a byte-order mark,
             ' which helps spreadsheets detect UTF-8.
-            Dim csvStream As New StreamWriter(ReportPath, False, Encoding.UTF8)
+            Using csvStream As New StreamWriter(ReportPath, False, Encoding.UTF8)
             Select Case reportType
                 Case Constants.ReportType.Common
                     csvStream.Write(My.Resources.ReportCsvCommonHeader)
@@ -188,9 +188,9 @@ Public Class ReportEngine
                 ' One row per registered person: name, total, then one count for each calendar
                 ' offset from DateFrom.
                 Case Constants.ReportType.PersonDate
-                    ' Whole days only. Example: DateFrom the 1st 09:00 and DateTo the 3rd 23:00
+                    ' Calendar days only. Example: DateFrom the 1st 09:00 and DateTo the 3rd 23:00
                     ' give 2, so the loop writes three date columns (offsets 0, 1 and 2).
-                    Dim totalMatchingDays = SearchTimePastEventModel.DateTo.Subtract(SearchTimePastEventModel.DateFrom).Days
+                    Dim totalMatchingDays = SearchTimePastEventModel.DateTo.Date.Subtract(SearchTimePastEventModel.DateFrom.Date).Days
                     ' No line break follows this header resource, so the date columns continue the
                     ' same header line.
                     csvStream.Write(My.Resources.ReportCsvByPersonDateHeader)
@@ -212,7 +212,7 @@ Public Class ReportEngine
                         Dim faceItem = FaceRegistedItems.FirstOrDefault(Function(a) a.matching_list_id.Equals(ThumbnailItems.Key))
                         If faceItem IsNot Nothing Then
                             faceName = $"{faceItem.FirstName} {faceItem.LastName}"
-                            csvStream.Write($"""{RemoveCSVInjection(faceName)}""")
+                            csvStream.Write($"""{RemoveCSVInjection(faceName).Replace("""", """""")}""")
                             csvStream.Write(",")
                             csvStream.Write(ThumbnailItems.Value.Sum())
                             csvStream.Write(",")
@@ -270,6 +270,7 @@ Public Class ReportEngine
             ' Flush and Close run only when the writes above succeed.
             csvStream.Flush()
             csvStream.Close()
+            End Using
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
@@ -313,6 +314,7 @@ Public Class ReportEngine
 
                 ' Wait blocks until the JPEG is on disk. Exceptions come back wrapped in an
                 ' AggregateException, which the outer Catch logs.
+                If bmpFrame IsNot Nothing Then
                 Task.Run(Sub()
                              ' FileMode.Create overwrites an existing file of the same name.
                              Using fileStream As New FileStream(faceFile, FileMode.Create)
@@ -321,6 +323,7 @@ Public Class ReportEngine
                                  jpegEncoder.Save(fileStream)
                              End Using
                          End Sub).Wait()
+                End If
             End If
 
         Catch ex As Exception
@@ -345,9 +348,8 @@ Public Class ReportEngine
                 ' displayed count.
                 DisplayedItem += 1
                 Dim reportItems As New ReportHtmlFormat()
-                ' Alarms without a thumbnail key all share this one file name, so each one
-                ' overwrites the last.
-                Dim detectionImageName = "default.jpg"
+                ' Alarms without a thumbnail key each get their own generated file name.
+                Dim detectionImageName = $"default_{Guid.NewGuid():N}.jpg"
                 If EventItem.BitmapDetection Is Nothing Then Continue For
                 If Not String.IsNullOrEmpty(EventItem.DetectedThumbnailKey) Then
                     ' Turns the key into a flat file name inside Image. Example:
@@ -375,6 +377,7 @@ Public Class ReportEngine
                     registerImageFile = $"{rootImageFolder}\{EventItem.MatchingListId}.jpg"
                     registerImagePath = $"Image\{EventItem.MatchingListId}.jpg"
                     StoreRegistedFaceImage(EventItem.MatchingListId)
+                    If Not File.Exists(registerImageFile) Then registerImagePath = String.Empty
                 Else
                     registerImageFile = String.Empty
                     registerImagePath = String.Empty
@@ -892,8 +895,8 @@ Public Class ReportEngine
                         End If
                     End If
 
-                    ' Reads VehicleParam directly, outside the VehicleParam null check above.
-                    If vehicleFilterItem.VehicleParam.VehicleColorList IsNot Nothing Then
+                    ' Checks VehicleParam again, since this block sits outside the null check above.
+                    If vehicleFilterItem.VehicleParam IsNot Nothing AndAlso vehicleFilterItem.VehicleParam.VehicleColorList IsNot Nothing Then
                         Dim selectedColorList As New List(Of String)()
                         For Each ColorItem In vehicleFilterItem.VehicleParam.VehicleColorList
                             If ColorItem.IsSelect Then
@@ -943,7 +946,7 @@ Public Class ReportEngine
                         End If
                     End If
 
-                    If vehicleFilterItem.VehicleParam.IsColorImageOnly Then
+                    If vehicleFilterItem.VehicleParam IsNot Nothing AndAlso vehicleFilterItem.VehicleParam.IsColorImageOnly Then
                         elements.Add($"{My.Resources.DisplayTextOthers}: {My.Resources.DisplayTextWithBlackWhiteImageOnly}")
                     End If
                 End If
@@ -981,12 +984,12 @@ Public Class ReportEngine
                     For Each resultItem In results
                         Dim csvFormat = New ReportCsvFormat With
                         {
-                            .CameraName = $"""{RemoveCSVInjection(resultItem.CameraInfo.CameraName)}""",
-                            .EventName = $"""{RemoveCSVInjection(resultItem.EventName)}""",
+                            .CameraName = $"""{RemoveCSVInjection(resultItem.CameraInfo.CameraName).Replace("""", """""")}""",
+                            .EventName = $"""{RemoveCSVInjection(resultItem.EventName).Replace("""", """""")}""",
                             .EventTime = $"""{resultItem.DateItem.ToString("yyyy/MM/dd HH:mm:ss")}""",
-                            .Similarity = $"""{RemoveCSVInjection(If(Not String.IsNullOrEmpty(resultItem.Similarity), resultItem.Similarity, "-"))}""",
+                            .Similarity = $"""{RemoveCSVInjection(If(Not String.IsNullOrEmpty(resultItem.Similarity), resultItem.Similarity, "-")).Replace("""", """""")}""",
                             .Details =
-                                $"""{RemoveCSVInjection(If(Not String.IsNullOrEmpty(resultItem.Details), resultItem.Details.Replace(Environment.NewLine, ","), "-"))}"""
+                                $"""{RemoveCSVInjection(If(Not String.IsNullOrEmpty(resultItem.Details), resultItem.Details.Replace(Environment.NewLine, ","), "-")).Replace("""", """""")}"""
                         }
                         _ReportCsvSearch.Add(csvFormat)
                     Next
@@ -1059,7 +1062,7 @@ Public Class ReportEngine
                     Continue For
                 End If
                 ' A camera needs "face" in its capability list to be searched.
-                If item.Capability.Contains(Constants.SystemType.Face.ToString().ToLower) AndAlso
+                If item.Capability IsNot Nothing AndAlso item.Capability.Contains(Constants.SystemType.Face.ToString().ToLower) AndAlso
                     cameraFaceEnableStatus.HasValue() Then
                     listFaceCameras.Add(New CameraSectionItem With {.CameraID = item.CameraID, .SrvId = item.SrvId})
                 End If
@@ -1095,13 +1098,13 @@ Public Class ReportEngine
                 Case Constants.ReportType.PersonDate
                     ' Must match the day count in SaveCsvCameraTime, which writes
                     ' totalMatchingDays + 1 columns.
-                    Dim totalMatchingDays = SearchTimePastEventModel.DateTo.Subtract(SearchTimePastEventModel.DateFrom).Days
+                    Dim totalMatchingDays = SearchTimePastEventModel.DateTo.Date.Subtract(SearchTimePastEventModel.DateFrom.Date).Days
                     For Each eventItem In searchResult
                         Dim eventTime = DateTime.Parse(eventItem.AlarmDatetime)
-                        ' Whole days from DateFrom. Example: DateFrom the 1st 09:00 and an alarm
-                        ' on the 3rd 08:00 give offset 1. An offset outside 0..totalMatchingDays
+                        ' Calendar days from DateFrom's date. Example: DateFrom the 1st 09:00 and an alarm
+                        ' on the 3rd 08:00 give offset 2. An offset outside 0..totalMatchingDays
                         ' throws, and the Catch below logs it and stops the aggregation.
-                        Dim currentDay = eventTime.Subtract(SearchTimePastEventModel.DateFrom).Days
+                        Dim currentDay = eventTime.Date.Subtract(SearchTimePastEventModel.DateFrom.Date).Days
                         ' The first alarm for an id creates the zero-filled list with a count of
                         ' 1. Later alarms for that id increment their slot.
                         If Not _FaceMatchingLists.ContainsKey(eventItem.MatchingListID) Then
@@ -1135,7 +1138,7 @@ Public Class ReportEngine
                         Dim reportCsvItem = New ReportCsvFormat With
                         {
                             .CameraName =
-                                $"""{RemoveCSVInjection(CameraSearchModel.CameraInfoList.FirstOrDefault(Function(a) a.CameraId.Equals(ThumbnailItems.Key)).CameraName)}""",
+                                $"""{RemoveCSVInjection(CameraSearchModel.CameraInfoList.FirstOrDefault(Function(a) a.CameraId.Equals(ThumbnailItems.Key)).CameraName).Replace("""", """""")}""",
                             .CameraSearchByHour = ThumbnailItems.Value,
                             .CameraSearchCount = ThumbnailItems.Value.Sum
                         }
@@ -1166,7 +1169,7 @@ Public Class ReportEngine
                             Dim faceName = $"{faceItem.FirstName} {faceItem.LastName} "
                             Dim reportCsvItem = New ReportCsvFormat With
                             {
-                                .CameraName = $"""{RemoveCSVInjection(faceName)}""",
+                                .CameraName = $"""{RemoveCSVInjection(faceName).Replace("""", """""")}""",
                                 .CameraSearchByHour = ThumbnailItems.Value,
                                 .CameraSearchCount = ThumbnailItems.Value.Sum
                             }
