@@ -12,9 +12,10 @@ Public Class ResponseWrapper
 
 
     ''' <summary>
-    ''' Retry count shared by both GetFaceRegisteredFromServer overloads and all callers; it goes
-    ''' back to zero only when it reaches 15.
+    ''' Retry count shared by both GetFaceRegisteredFromServer overloads, kept per thread; it goes
+    ''' back to zero when a call ends.
     ''' </summary>
+    <System.ThreadStatic()>
     Private Shared _RetryTime As Integer = 0
     ''' <summary>
     ''' Returns the thumbnail as Base64 text, or an empty string when there is no response, no
@@ -91,11 +92,12 @@ Public Class ResponseWrapper
                 Next
             End If
             If isRetry = False Then
+                _RetryTime = 0
                 Return Result
             End If
             _RetryTime += 1
-            ' Because the counter is shared, 15 counts busy answers since its last reset, not only
-            ' in this call. At the limit, the last busy result is returned.
+            ' 15 counts busy answers in this call on this thread. At the limit, the last busy
+            ' result is returned.
             If _RetryTime = 15 Then
                 _RetryTime = 0
                 Return Result
@@ -106,6 +108,7 @@ Public Class ResponseWrapper
             Return GetFaceRegisteredFromServer(request)
         Catch ex As Exception
             ' An exception in any attempt makes the whole retry chain return Nothing.
+            _RetryTime = 0
             Result = Nothing
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
@@ -231,6 +234,7 @@ Public Class ResponseWrapper
                 Next
             End If
             If isRetry = False Then
+                _RetryTime = 0
                 Return Result
             End If
             _RetryTime += 1
@@ -241,6 +245,7 @@ Public Class ResponseWrapper
             Thread.Sleep(200)
             Return GetFaceRegisteredFromServer(request, client)
         Catch ex As Exception
+            _RetryTime = 0
             Result = Nothing
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
