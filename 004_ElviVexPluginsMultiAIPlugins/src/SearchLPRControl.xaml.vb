@@ -99,8 +99,8 @@ Public Class SearchLPRControl : Implements IDisposable
             Dim scale = Utilities.GetScale()
 
             'PopupHeight
-            Dim lprVM = CType(Me.DataContext, LPRSearchViewModel)
-            Dim isBaseAttribute = lprVM.LPRParam.IsVisibleCountry AndAlso lprVM.LPRParam.IsVisibleDirection _
+            Dim lprVM = TryCast(Me.DataContext, LPRSearchViewModel)
+            Dim isBaseAttribute = lprVM IsNot Nothing AndAlso lprVM.LPRParam.IsVisibleCountry AndAlso lprVM.LPRParam.IsVisibleDirection _
                 AndAlso lprVM.LPRParam.IsVisibleSpeed AndAlso lprVM.LPRParam.IsVisibleVehicleType AndAlso lprVM.LPRParam.IsVisibleVehicleColor _
                 AndAlso lprVM.LPRParam.IsVisibleBrandModel
 
@@ -108,7 +108,7 @@ Public Class SearchLPRControl : Implements IDisposable
             ' attributes.
             Dim popupHeight = 584
 
-            If lprVM.LPRParam IsNot Nothing Then
+            If lprVM IsNot Nothing AndAlso lprVM.LPRParam IsNot Nothing Then
                 If isBaseAttribute Then
                     If lprVM.LPRParam.IsShowState AndAlso
                         lprVM.LPRParam.IsShowVehicleModel Then
