@@ -160,10 +160,10 @@ Public Class SearchPeopleControl
                     Else
                         _vm.ClearFeatureItemSelected(filterItem)
                     End If
-                    ' Once the list is empty the clicked button is gone, so focus moves back to
+                    ' Once no item is selected the clicked button is gone, so focus moves back to
                     ' the panel button.
                     If _vm.PeopleFeatureItemList Is Nothing OrElse
-                       _vm.PeopleFeatureItemList.Count = 0 Then
+                       Not _vm.PeopleFeatureItemList.Any(Function(a) a.Selected) Then
                         BtnShowAppearance.Focus()
                     End If
                 End If
@@ -272,6 +272,7 @@ Public Class SearchPeopleControl
             ' The people popup is closed while the upload window tracks the chosen image.
             viewModel.IsOpenPeoplePopup = False
             UploadImageViewModel.TrackingImage(imageFile, imageCanvas, imageRectangle)
+            RemoveHandler UploadImageViewModel.OnPhotoSimilarityValueChanged, AddressOf PhotoSimilarityValueChange
             AddHandler UploadImageViewModel.OnPhotoSimilarityValueChanged, AddressOf PhotoSimilarityValueChange
         End If
     End Sub
@@ -410,10 +411,10 @@ Public Class SearchPeopleControl
         Dim isDisableText As Boolean = False
         If Not String.IsNullOrWhiteSpace(e.Text) AndAlso Not String.IsNullOrWhiteSpace(thresholedItem.Text) Then
             Dim _value As Integer
-            Integer.TryParse(thresholedItem.Text + e.Text, _value)
+            Integer.TryParse(thresholedItem.Text.Remove(thresholedItem.SelectionStart, thresholedItem.SelectionLength).Insert(thresholedItem.SelectionStart, e.Text), _value)
             isDisableText = IIf(_value <= 100, False, True)
         End If
-        e.Handled = Regex.IsMatch(e.Text, "[^0-9]+") And isDisableText
+        e.Handled = Regex.IsMatch(e.Text, "[^0-9]+") Or isDisableText
     End Sub
 
     Private Sub ArrowUp_Click(sender As Object, e As System.Windows.RoutedEventArgs)
