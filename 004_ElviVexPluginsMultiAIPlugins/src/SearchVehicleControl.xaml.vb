@@ -179,7 +179,7 @@ Public Class SearchVehicleControl
 
                     ' Removing the last chip removes the button that had focus, so focus is moved
                     ' back to the main button.
-                    If (FilterPluginVM.VehicleFeatureItemList Is Nothing OrElse FilterPluginVM.VehicleFeatureItemList.Count = 0) Then
+                    If (FilterPluginVM.VehicleFeatureItemList Is Nothing OrElse Not FilterPluginVM.VehicleFeatureItemList.Any(Function(a) a.Selected)) Then
                         BtnShowApearance.Focus()
                     End If
                 End If
@@ -351,6 +351,7 @@ Public Class SearchVehicleControl
             ' reopens it.
             CType(DataContext, VehicleSearchViewModel).IsOpenVehiclePopup = False
             UploadImageViewModel.TrackingImage(imageFile, imageCanvas, imageRectangle)
+            RemoveHandler UploadImageViewModel.OnPhotoSimilarityValueChanged, AddressOf PhotoSimilarityValueChange
             AddHandler UploadImageViewModel.OnPhotoSimilarityValueChanged, AddressOf PhotoSimilarityValueChange
         End If
     End Sub
