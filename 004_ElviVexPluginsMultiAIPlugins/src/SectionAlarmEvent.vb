@@ -365,7 +365,7 @@ Public Class SectionAlarmEvent
         ' The event fires only when the number of selected items differs from the snapshot.
         ' Going from 2 selected to 3 raises it, but swapping 2 selected items for 2 others
         ' does not.
-        If SelectedFilterItemCount <> FilterDataAlarmList.Where(Function(a) a.Selected).Count Then AddOrRemoveFilterDataItem()
+        If FilterDataAlarmList IsNot Nothing AndAlso SelectedFilterItemCount <> FilterDataAlarmList.Where(Function(a) a.Selected).Count Then AddOrRemoveFilterDataItem()
 
     End Sub
 
@@ -433,7 +433,7 @@ Public Class SectionAlarmEvent
         ' The count is taken after the new selection is applied, so the check in
         ' OnChangeFilterDataItemList sees no difference. Only the display flag and the border
         ' refresh follow, not OnHandleFilterControlChanged.
-        SelectedFilterItemCount = FilterDataAlarmList.Where(Function(a) a.Selected).Count
+        If FilterDataAlarmList IsNot Nothing Then SelectedFilterItemCount = FilterDataAlarmList.Where(Function(a) a.Selected).Count
 
         OnChangeFilterDataItemList()
     End Sub
