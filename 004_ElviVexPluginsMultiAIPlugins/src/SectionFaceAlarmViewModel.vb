@@ -77,14 +77,15 @@ Public Class SectionFaceAlarmViewModel : Implements INotifyPropertyChanged : Imp
     ''' unchanged, even when the result is Nothing.
     ''' </summary>
     Private Sub OnSearchResultCompleted(ByVal error_info As String, ByVal result_info As ObservableCollection(Of FilterDataItem))
-        Me.FilterDataAlarmList = result_info
+        Me.FilterDataAlarmList = If(result_info, New ObservableCollection(Of FilterDataItem)())
+        RaisePropertyChanged("FilterDataAlarmList")
         ' A Nothing result is treated like an empty one: the no-data message shows and the line
         ' hides.
         If Me.FilterDataAlarmList Is Nothing OrElse Me.FilterDataAlarmList.Count = 0 Then
-            Me.NoDataVisibility = Visibility.Visible
+            Me.IsVisibiliyNoData = Visibility.Visible
             IsShowLine = False
         Else
-            Me.NoDataVisibility = Visibility.Collapsed
+            Me.IsVisibiliyNoData = Visibility.Collapsed
             IsShowLine = True
         End If
         RaiseEvent SearchResultCompleted(error_info, result_info)
