@@ -300,9 +300,9 @@ Public Class FaceItemThumbnailResponse
   Public Property YMax As Integer
 
   ''' <summary>
-  ''' No JsonProperty here, so the member name is the JSON key. Newtonsoft matches it
-  ''' case-insensitively when reading and writes "UpshotScore" when serializing.
+  ''' Filled from the JSON key "upshot_score", the score of the second box.
   ''' </summary>
+  <JsonProperty(PropertyName:="upshot_score")> _
   Public Property UpshotScore As Double
   <JsonProperty(PropertyName:="upshot_xmin")> _
   Public Property UpShotXMin As Integer
