@@ -100,7 +100,7 @@ Public Class SectionPeopleAlarmViewModel
                     _PeopleAlarmEventItem.ItemContentTooltips = GetDetailPeopleMatching(_PeopleMatching)
                     ' The tooltip is enabled when there is at least one detail row or a watchlist
                     ' bitmap.
-                    If _PeopleAlarmEventItem.ItemContentTooltips.Count > 0 OrElse _PeopleAlarmEventItem.BitmapWatchlistItem IsNot Nothing Then
+                    If (_PeopleAlarmEventItem.ItemContentTooltips IsNot Nothing AndAlso _PeopleAlarmEventItem.ItemContentTooltips.Count > 0) OrElse _PeopleAlarmEventItem.BitmapWatchlistItem IsNot Nothing Then
                         _PeopleAlarmEventItem.IsShowTooltip = True
                     End If
                     AlarmEventList.Add(_PeopleAlarmEventItem)
@@ -191,10 +191,8 @@ Public Class SectionPeopleAlarmViewModel
 
                     Using hairParam As New HairParam
                         Dim hairTypeItems = New List(Of HairTypeItem)(hairParam.HairTypeList)
-                        ' The style must exist in HairTypeList. Otherwise FirstOrDefault yields
-                        ' Nothing, the ToolTipText read throws, and the whole method returns
-                        ' Nothing.
-                        hair.Content = hairTypeItems.FirstOrDefault(Function(x) x.HairType.Equals(item.HairStyle)).ToolTipText
+                        ' A style missing from HairTypeList leaves Content as Nothing.
+                        hair.Content = hairTypeItems.FirstOrDefault(Function(x) x.HairType.Equals(item.HairStyle))?.ToolTipText
                         hair.Attributes.Add("hair_style")
                     End Using
                 End If
@@ -228,9 +226,9 @@ Public Class SectionPeopleAlarmViewModel
 
                     Using upperParam As New UpperParam
                         Dim upperTypeItems = New List(Of UpperTypeItem)(upperParam.UpperTypeList)
-                        ' As with hair, a garment value missing from UpperTypeList makes this
-                        ' lookup throw.
-                        top.Content = upperTypeItems.FirstOrDefault(Function(x) x.UpperType.Equals(item.UpperGarment)).ToolTipText
+                        ' As with hair, a garment value missing from UpperTypeList leaves
+                        ' Content as Nothing.
+                        top.Content = upperTypeItems.FirstOrDefault(Function(x) x.UpperType.Equals(item.UpperGarment))?.ToolTipText
                         top.Attributes.Add("upper_garment")
                     End Using
                 End If
@@ -268,9 +266,9 @@ Public Class SectionPeopleAlarmViewModel
 
                     Using lowerParam As New LowerParam
                         Dim lowerTypeItems = New List(Of LowerTypeItem)(lowerParam.LowerTypeList)
-                        ' As with hair, a garment value missing from LowerTypeList makes this
-                        ' lookup throw.
-                        lower.Content = lowerTypeItems.FirstOrDefault(Function(x) x.LowerType.Equals(item.LowerGarment)).ToolTipText
+                        ' As with hair, a garment value missing from LowerTypeList leaves
+                        ' Content as Nothing.
+                        lower.Content = lowerTypeItems.FirstOrDefault(Function(x) x.LowerType.Equals(item.LowerGarment))?.ToolTipText
                         lower.Attributes.Add("lower_garment")
                     End Using
                 End If
