@@ -48,7 +48,7 @@ Public Class SectionVehicleAlarmViewModel
 
         If Me.AlarmEventList IsNot Nothing Then
             For Each item As AlarmEventItem In Me.AlarmEventList
-                If String.IsNullOrEmpty(item.base64Watchlist) AndAlso item.BitmapWatchlistItem Is Nothing Then
+                If Not String.IsNullOrEmpty(item.base64Watchlist) AndAlso item.BitmapWatchlistItem Is Nothing Then
                     item.BitmapWatchlistItem = BaseViewModel.Base64ToImage(item.base64Watchlist)
                 End If
             Next
@@ -95,7 +95,7 @@ Public Class SectionVehicleAlarmViewModel
                             ' Build the tooltip rows from the server item itself: matching
                             ' status, type and color.
                             watchListItem.ItemContentTooltips = Me.GetDetaiVehicleMatching(item)
-                            If watchListItem.ItemContentTooltips.Count > 0 OrElse Not watchListItem.BitmapWatchlistItem Is Nothing Then
+                            If (watchListItem.ItemContentTooltips IsNot Nothing AndAlso watchListItem.ItemContentTooltips.Count > 0) OrElse Not watchListItem.BitmapWatchlistItem Is Nothing Then
                                 watchListItem.IsShowTooltip = True
                             End If
                             AlarmEventList.Add(watchListItem)
@@ -148,9 +148,8 @@ Public Class SectionVehicleAlarmViewModel
                     Using param As VehicleParam = New VehicleParam()
                         Dim vehicleTypeList As List(Of VehicleTypeItem) = New List(Of VehicleTypeItem)(param.VehicleTypeList)
                         ' The type is looked up in VehicleTypeList before it is translated. A
-                        ' type not in that list fails here, and the whole method returns
-                        ' Nothing.
-                        detailVehicleMatchingItem.Content = ConvertLanguageForVehicleType(vehicleTypeList.FirstOrDefault(Function(a) a.VehicleType.Equals(item.VehicleType)).VehicleType)
+                        ' type not in that list gives an empty content.
+                        detailVehicleMatchingItem.Content = ConvertLanguageForVehicleType(vehicleTypeList.FirstOrDefault(Function(a) a.VehicleType.Equals(item.VehicleType))?.VehicleType)
                         detailVehicleMatchingItem.Attributes.Add("vehicle_type")
                     End Using
                 End If
