@@ -140,6 +140,9 @@ Public Class ServerSearchViewModel
         ' later does not move them.
         SelectedItems = (New CollectionViewSource() With {.Source = ServerConnections}).View
         SelectedItems.Filter = Function(o) CType(o, AIServerConnection).IsSelected
+        For Each item As AIServerConnection In ServerConnections
+            AddHandler item.PropertyChanged, AddressOf ItemChanged
+        Next
     End Sub
 
     Private Sub Servers_CollectionChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
@@ -167,6 +170,9 @@ Public Class ServerSearchViewModel
     Private _DisposedValue As Boolean
     Private Sub ReleaseMemoryProperties()
         If (ServerConnections IsNot Nothing) Then
+            For Each item As AIServerConnection In ServerConnections
+                RemoveHandler item.PropertyChanged, AddressOf ItemChanged
+            Next
             ServerConnections = Nothing
         End If
     End Sub
