@@ -144,7 +144,7 @@ Public Class ServerSelectViewModel
             If cameraInfos Is Nothing OrElse cameraInfos.ResultBody Is Nothing OrElse cameraInfos.ResultBody.SystemTypeList Is Nothing OrElse cameraInfos.ResultBody.SystemTypeList.Count < 0 Then
                 Return serverInfos
             End If
-            ' The field keeps the last server built so Dispose can release it.
+            ' The field keeps the last server built and not returned so Dispose can release it.
             _ServerItemModel = Nothing
             For Each ItemServerInfor As ServerInfoResult In ServerInfoResultList
                 For Each item As ServerItemResult In ItemServerInfor.SrvIdList
@@ -157,6 +157,7 @@ Public Class ServerSelectViewModel
                         HandleServerConnected(item, cameraInfos, _ServerItemModel)
                         If _ServerItemModel.CameraInfo IsNot Nothing AndAlso _ServerItemModel.CameraInfo.Count > 0 Then
                             serverInfos.Add(_ServerItemModel)
+                            _ServerItemModel = Nothing
                         End If
                     End If
                 Next
@@ -178,7 +179,7 @@ Public Class ServerSelectViewModel
             ' matching system type wins.
             If Not SrvIdItemList Is Nothing AndAlso SrvIdItemList.Count > 0 Then
                 Dim CamerasInfoItemList As New List(Of CameraViewModel)
-                CamerasInfoItemList.AddRange(CreateCameraListByServerConnected(ItemCameraSystemType.SrvIdList, serverItemResult))
+                CamerasInfoItemList.AddRange(CreateCameraListByServerConnected(SrvIdItemList, serverItemResult))
                 serverItemModel.CameraInfo = New ObservableCollection(Of CameraViewModel)(CamerasInfoItemList)
             End If
         Next
