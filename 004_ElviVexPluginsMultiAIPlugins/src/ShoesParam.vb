@@ -197,10 +197,12 @@ Public Class ShoesParam
                         colorItem.IsSelectSimilarColor = False
                     Else
                         shoesColor = colorItem
-                        FilterDataItemList.Add(New FilterDataItem() With {
+                        If Not FilterDataItemList.Any(Function(a) colorItem.DisplayStr.Equals(a.DisplayText)) Then
+                            FilterDataItemList.Add(New FilterDataItem() With {
                                                .DisplayText = colorItem.DisplayStr,
                                                .ValueText = colorItem.ValueRequest,
                                                .Category = Constants.FeatureCategory.Shoes})
+                        End If
                     End If
                 Next
                 If shoesColor IsNot Nothing Then
