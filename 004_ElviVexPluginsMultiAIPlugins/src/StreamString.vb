@@ -20,6 +20,15 @@ Public Class StreamString
         streamEncoding = New UnicodeEncoding()
     End Sub
 
+    Private Sub ReadFully(ByVal buffer As Byte(), ByVal count As Integer)
+        Dim offset As Integer = 0
+        While offset < count
+            Dim n As Integer = ioStream.Read(buffer, offset, count - offset)
+            If n <= 0 Then Throw New EndOfStreamException()
+            offset += n
+        End While
+    End Sub
+
     ''' <summary>
     ''' データの受信
     ''' </summary>
@@ -29,10 +38,12 @@ Public Class StreamString
 
         ' Length is the high byte times 256 plus the low byte; for example, bytes 1 and 4 give
         ' 260.
-        len = ioStream.ReadByte() * 256
-        len += ioStream.ReadByte()
+        Dim hi As Integer = ioStream.ReadByte()
+        Dim lo As Integer = ioStream.ReadByte()
+        If hi < 0 OrElse lo < 0 Then Throw New EndOfStreamException()
+        len = hi * 256 + lo
         Dim inBuffer As Byte() = New Byte(len - 1) {}
-        ioStream.Read(inBuffer, 0, len)
+        ReadFully(inBuffer, len)
 
         ' UnicodeEncoding with default settings decodes the bytes as little-endian UTF-16.
         Return streamEncoding.GetString(inBuffer)
@@ -71,6 +82,7 @@ Public Class StreamString
 
         len = ioStream.ReadByte() * 256
         len += ioStream.ReadByte()
+        If len < 0 Then Throw New EndOfStreamException()
         Dim inBuffer As Byte() = New Byte(len - 1) {}
         ioStream.Read(inBuffer, 0, len)
         Dim convertResult = enc.GetString(inBuffer)
