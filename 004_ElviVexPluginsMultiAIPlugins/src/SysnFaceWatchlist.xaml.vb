@@ -193,10 +193,10 @@ Partial Public Class SysnFaceWatchlist
     ''' </summary> 
     Private Sub buttonAgeFilter_Click(sender As Object, e As RoutedEventArgs)
         Try
-            ' The order check runs only when both ends are set ("-" means no bound) and From is
-            ' not "100+". An invalid range shows the message and leaves the popup open so the
-            ' values can be corrected.
-            If Not _ViewModel.SearchItem.AgeFromItem.Equals("-") AndAlso Not _ViewModel.SearchItem.AgeToItem.Equals("-") AndAlso Not _ViewModel.SearchItem.AgeFromItem.Equals("100+") AndAlso _ViewModel.SearchItem.AgeFromItem > _ViewModel.SearchItem.AgeToItem Then
+            ' The order check runs only when both ends are set ("-" means no bound) and neither
+            ' is "100+"; the bounds are compared as numbers. An invalid range shows the message
+            ' and leaves the popup open so the values can be corrected.
+            If Not _ViewModel.SearchItem.AgeFromItem.Equals("-") AndAlso Not _ViewModel.SearchItem.AgeToItem.Equals("-") AndAlso Not _ViewModel.SearchItem.AgeFromItem.Equals("100+") AndAlso Not _ViewModel.SearchItem.AgeToItem.Equals("100+") AndAlso CInt(_ViewModel.SearchItem.AgeFromItem) > CInt(_ViewModel.SearchItem.AgeToItem) Then
                 _ViewModel.UIHasError = True
                 Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.Resources.InvalidAgeRangeMessage, String.Empty, MessageLayoutType.OKLayout, Nothing, True), False, True, 1)
             Else
@@ -524,7 +524,7 @@ Partial Public Class SysnFaceWatchlist
 
     <DllImport("kernel32.dll", EntryPoint:="SetProcessWorkingSetSize",
      CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)>
-    Private Shared Function SetProcessWorkingSetSize(ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As Int32, ByVal dwMaximumWorkingSetSize As Int32) As Int32
+    Private Shared Function SetProcessWorkingSetSize(ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As IntPtr, ByVal dwMaximumWorkingSetSize As IntPtr) As Int32
     End Function
 
     ''' <summary>
@@ -542,7 +542,7 @@ Partial Public Class SysnFaceWatchlist
                 ' Passing -1 for both sizes asks Windows to trim the process working set. The
                 ' forced collection and finalizer wait come first so the freed memory can be
                 ' released.
-                SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, -1, -1)
+                SetProcessWorkingSetSize(Process.GetCurrentProcess().Handle, New IntPtr(-1), New IntPtr(-1))
             End If
         End If
         _Disposing = True
@@ -570,12 +570,13 @@ Partial Public Class SysnFaceWatchlist
                 ' do not mix with the new ones.
                 _ViewModel.ListFaceRegistered.Clear()
                 _CancelGetFaceTokenSource = New CancellationTokenSource()
+                Dim getFaceToken As CancellationToken = _CancelGetFaceTokenSource.Token
                 Dim TestResult = Await _ViewModel.CheckSeverAIComunicate(_ViewModel.ServerSourceSelected.AIServer, _CancelGetFaceTokenSource.Token)
                 ' The server counts as reachable only when the test returns a non-empty result
                 ' that differs from the numeric text of WebExceptionStatus.ConnectFailure. For
                 ' example, "2" means the connection failed.
                 If TestResult IsNot Nothing AndAlso Not String.IsNullOrEmpty(TestResult.Result) AndAlso Not TestResult.Result.Equals(CInt(WebExceptionStatus.ConnectFailure).ToString()) Then
-                    Await _ViewModel.GetMatchingFaceByServer(_CancelGetFaceTokenSource.Token)
+                    Await _ViewModel.GetMatchingFaceByServer(getFaceToken)
                     If Utilities.HasInternalServerError Then
                         _ViewModel.IsShowProcessGet = True
                         _ViewModel.ResultDisplay = My.Resources.Resources.ConnectToServerErrorMessage
@@ -586,7 +587,7 @@ Partial Public Class SysnFaceWatchlist
                     ' A cancelled load returns without cleanup because the cancel branch below has
                     ' already reset the button and source selector. The filter lists are rebuilt
                     ' only after a complete, uncancelled load.
-                    If _CancelGetFaceTokenSource.Token.IsCancellationRequested Then
+                    If getFaceToken.IsCancellationRequested Then
                         Return
                     End If
                     _ViewModel.GetGenderFilterList()
