@@ -610,16 +610,16 @@ Public Class SysnFaceWatchlistViewModel
                             FaceRegisteredListFilter = ListFaceRegisteredFromServer.ToList()
                         End If
                         If SearchItem.AgeFromItem.Equals("-") AndAlso Not SearchItem.AgeToItem.Equals("-") Then
-                            FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) x.Age IsNot Nothing AndAlso CInt(x.Age) <= CInt(SearchItem.AgeToItem)).ToList()
+                            FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) Not String.IsNullOrEmpty(x.Age) AndAlso CInt(x.Age) <= CInt(SearchItem.AgeToItem)).ToList()
                         End If
                         If Not SearchItem.AgeFromItem.Equals("-") AndAlso SearchItem.AgeToItem.Equals("-") Then
-                            FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) x.Age IsNot Nothing AndAlso CInt(x.Age) >= CInt(SearchItem.AgeFromItem)).ToList()
+                            FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) Not String.IsNullOrEmpty(x.Age) AndAlso CInt(x.Age) >= CInt(SearchItem.AgeFromItem.TrimEnd("+"c))).ToList()
                         End If
                         If Not SearchItem.AgeFromItem.Equals("-") AndAlso Not SearchItem.AgeToItem.Equals("-") Then
-                            FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) x.Age IsNot Nothing AndAlso CInt(x.Age) >= CInt(SearchItem.AgeFromItem) AndAlso CInt(x.Age) <= CInt(SearchItem.AgeToItem)).ToList()
+                            FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) Not String.IsNullOrEmpty(x.Age) AndAlso CInt(x.Age) >= CInt(SearchItem.AgeFromItem.TrimEnd("+"c)) AndAlso CInt(x.Age) <= CInt(SearchItem.AgeToItem)).ToList()
                         End If
                         If SearchItem.AgeToItem.Equals("100+") Then
-                            FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) x.Age IsNot Nothing AndAlso CInt(x.Age) >= CInt(100)).ToList()
+                            FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) Not String.IsNullOrEmpty(x.Age) AndAlso CInt(x.Age) >= CInt(100)).ToList()
                         End If
                     End If
 
@@ -740,7 +740,7 @@ Public Class SysnFaceWatchlistViewModel
                             ' True as soon as any camera lists the lowercase "face" capability. No
                             ' such camera, or any exception, gives False. The camera list comes
                             ' from the RequestAPI singleton, not from the selected servers.
-                            If camerasInfo.AICapability.Contains(Constants.SystemType.Face.ToString().ToLower()) Then
+                            If camerasInfo.AICapability IsNot Nothing AndAlso camerasInfo.AICapability.Contains(Constants.SystemType.Face.ToString().ToLower()) Then
                                 Return True
                             End If
                         Next
@@ -947,7 +947,9 @@ Public Class SysnFaceWatchlistViewModel
         Try
             Dim protocol As String = If(serverItem.HttpCheck, "http", "https")
             Dim port As String = If(serverItem.HttpCheck, (If(serverItem.HttpPort, "8090")), (If(serverItem.HttpsPort, "8091")))
-            retObj.Url = New System.Text.StringBuilder().Append(protocol).Append(":").Append("//").Append(serverItem.IPAddress).Append(":").Append(port)
+            Dim hostAI As IPAddress = Nothing
+            Dim hostText As String = If(IPAddress.TryParse(serverItem.IPAddress, hostAI) AndAlso hostAI.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 AndAlso Not serverItem.IPAddress.StartsWith("["), "[" & serverItem.IPAddress & "]", serverItem.IPAddress)
+            retObj.Url = New System.Text.StringBuilder().Append(protocol).Append(":").Append("//").Append(hostText).Append(":").Append(port)
             retObj.Url.Append("/ai/")
             Dim httpRequest As System.Net.HttpWebRequest = CType(WebRequest.Create(retObj.Url.ToString() & "system/info"), System.Net.HttpWebRequest)
             httpRequest.AutomaticDecompression = DecompressionMethods.GZip Or DecompressionMethods.Deflate
