@@ -120,7 +120,7 @@ Public Class UploadPictureControl
             ' number above 100.
             result = IIf(newValue <= 100, False, True)
         End If
-        e.Handled = System.Text.RegularExpressions.Regex.IsMatch(e.Text, "[^0-9]+") And result
+        e.Handled = System.Text.RegularExpressions.Regex.IsMatch(e.Text, "[^0-9]+") Or result
     End Sub
 
     Private Sub CancelClicked(sender As Object, e As RoutedEventArgs)
