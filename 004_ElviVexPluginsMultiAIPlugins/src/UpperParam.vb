@@ -232,7 +232,9 @@ Public Class UpperParam : Inherits FeatureParam
                         it.IsSelectSimilarColor = False
                     Else
                         itUpper = it
-                        FilterDataItemList.Add(New FilterDataItem With {.DisplayText = it.DisplayStr, .ValueText = it.ValueRequest, .Category = Constants.FeatureCategory.Top})
+                        If Not FilterDataItemList.Any(Function(a) String.Equals(a.DisplayText, it.DisplayStr)) Then
+                            FilterDataItemList.Add(New FilterDataItem With {.DisplayText = it.DisplayStr, .ValueText = it.ValueRequest, .Category = Constants.FeatureCategory.Top})
+                        End If
                     End If
                 Next
                 ' Each similar colour is switched to the Nothing state, not True. That keeps
