@@ -20,7 +20,7 @@ Public Class UserManagementViewModel
         End Get
         Set(value As ObjectModel.ObservableCollection(Of ModuleLevel))
             _ModuleLevelList = value
-            OnPropertyChanged("ModuleLevel")
+            OnPropertyChanged("ModuleLevelList")
         End Set
     End Property
 
