@@ -63,7 +63,7 @@ Public Class VCAEventSearchViewModel
         End Get
         Set(ByVal Value As ObservableCollection(Of FilterDataItem))
             Me._VCAFilterData = Value
-            Me.OnPropertyChanged("FilterDataAlarmListByModel")
+            Me.OnPropertyChanged("VCAFilterData")
         End Set
     End Property
 
