@@ -122,9 +122,20 @@ Public Class PlaybackFullScreenAction
 		GetPlaybackVideoPlayer(cameras, playbackPannel, aiCameraInfo, graphObjectId)
 		' Nothing here means the player could not be created, so no tab is opened.
 		If playbackPannel IsNot Nothing Then
-			_MultiPlayviewControl = New PlaybackWindowExtend(playbackPannel, aiCameraInfo)
+			Dim multiPlayviewControl As New PlaybackWindowExtend(playbackPannel, aiCameraInfo)
+			_MultiPlayviewControl = multiPlayviewControl
 			AddHandler _MultiPlayviewControl.OnHandleRequestGetPlaybackVideo, AddressOf GetPlaybackVideoPlayer
-			AddHandler _MultiPlayviewControl.OnHandleReleaseMultiPlaybackView, AddressOf ReleaseMemoryMultiPlaybackView
+			Dim released As Boolean = False
+			AddHandler multiPlayviewControl.OnHandleReleaseMultiPlaybackView,
+				Sub()
+					If released Then Return
+					released = True
+					If _MultiPlayviewControl Is multiPlayviewControl Then
+						ReleaseMemoryMultiPlaybackView()
+					Else
+						multiPlayviewControl.Dispose()
+					End If
+				End Sub
 
 			Dim appWindowController = ClientPlugin.GetWindowController()
 			If appWindowController IsNot Nothing Then
