@@ -261,7 +261,9 @@ Public Class VehicleParam
                         item.IsSelectSimilarColor = False
                     Else
                         lastSelectColor = item
-                        filterList.Add(New FilterDataItem() With {.DisplayText = item.DisplayStr, .ValueText = item.ValueRequest})
+                        If Not filterList.Any(Function(a) a.DisplayText.Equals(item.DisplayStr)) Then
+                            filterList.Add(New FilterDataItem() With {.DisplayText = item.DisplayStr, .ValueText = item.ValueRequest})
+                        End If
                     End If
                 Next
 
