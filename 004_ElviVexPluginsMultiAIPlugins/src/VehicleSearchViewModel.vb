@@ -347,7 +347,9 @@ Public Class VehicleSearchViewModel
                 Dim isIncludeSimilar As Boolean = IIf("yes".Equals(vehiclePreset.IncludeSimilarSelect), True, False)
                 If isIncludeSimilar Then
                     Dim colorSelected = Me.VehicleParam.VehicleColorList.FirstOrDefault(Function(a) (If(a.IsSelect, False)))
-                    Utilities.CurrentTag = colorSelected.DisplayStr
+                    If colorSelected IsNot Nothing Then
+                        Utilities.CurrentTag = colorSelected.DisplayStr
+                    End If
                 End If
                 Me.VehicleParam.IsIncludeSimilar = isIncludeSimilar
             End If
