@@ -77,6 +77,9 @@ Public Class VehicleWatchlistControl
                                               TaskCreationOptions.None,
                                               TaskScheduler.Current). _
                                               ContinueWith(Sub(t As Task)
+                                                               If t.IsFaulted Then
+                                                                   Logger.WriteException(t.Exception, "InitializeScreen")
+                                                               End If
                                                                Me.Dispatcher.Invoke(New Action(Sub()
                                                                                                    gridBody.Opacity = 1
                                                                                                    gridBody.IsEnabled = True
@@ -168,8 +171,8 @@ Public Class VehicleWatchlistControl
                 If DirectCast(sender, ScrollViewer) IsNot Nothing Then
                     ' If any of the three flags is False, the outer viewer does not scroll. A copy
                     ' of the wheel input is raised as the bubbling MouseWheelEvent on each
-                    ' embedded list whose flag is False, and the same args instance is reused for
-                    ' up to three targets.
+                    ' embedded list whose flag is False, and each target gets its own args
+                    ' instance.
                     If Not DirectCast(Me.DataContext, VehiclewatchlistViewModel).StopParentScrollMapContainer OrElse Not DirectCast(Me.DataContext, VehiclewatchlistViewModel).StopParentScrollCameraList OrElse Not DirectCast(Me.DataContext, VehiclewatchlistViewModel).StopParentScrollMapList Then
                         e.Handled = True
                         Dim eventArg As MouseWheelEventArgs = New MouseWheelEventArgs(e.MouseDevice, e.Timestamp, e.Delta)
@@ -183,14 +186,14 @@ Public Class VehicleWatchlistControl
                             'Scroll camera list
                             Dim svCameraSideCameraSearchControl = Utilities.FindVisualChild(Of ScrollViewer)(CameraSearchVehicleWatchlist.CameraSideList)
                             If svCameraSideCameraSearchControl IsNot Nothing Then
-                                svCameraSideCameraSearchControl.RaiseEvent(eventArg)
+                                svCameraSideCameraSearchControl.RaiseEvent(New MouseWheelEventArgs(e.MouseDevice, e.Timestamp, e.Delta) With {.RoutedEvent = MouseWheelEvent, .Source = sender})
                             End If
                         End If
                         If Not DirectCast(Me.DataContext, VehiclewatchlistViewModel).StopParentScrollMapList Then
                             'Scroll map location list
                             Dim svMapLocationListSideCameraSearchControl = Utilities.FindVisualChild(Of ScrollViewer)(CameraSearchVehicleWatchlist.MapContainerList)
                             If svMapLocationListSideCameraSearchControl IsNot Nothing Then
-                                svMapLocationListSideCameraSearchControl.RaiseEvent(eventArg)
+                                svMapLocationListSideCameraSearchControl.RaiseEvent(New MouseWheelEventArgs(e.MouseDevice, e.Timestamp, e.Delta) With {.RoutedEvent = MouseWheelEvent, .Source = sender})
                             End If
                         End If
                     Else
@@ -280,7 +283,7 @@ Public Class VehicleWatchlistControl
             Dim showUploadForm As Boolean = True
             If vehicleWatchlistViewModel.VehicleItemSelected IsNot Nothing Then
                 With vehicleWatchlistViewModel.VehicleItemSelected
-                    If (.MatchingListId IsNot Nothing) Then
+                    If Not String.IsNullOrEmpty(.MatchingListId) Then
                         Return
                     End If
                     If (.VehicleColor IsNot Nothing AndAlso .VehicleColor.Trim <> "") OrElse (.VehicleType IsNot Nothing AndAlso .VehicleType.Trim <> "") Then
