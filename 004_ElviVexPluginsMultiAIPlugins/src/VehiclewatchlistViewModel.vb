@@ -225,10 +225,10 @@ Public Class VehiclewatchlistViewModel
                 Dim origimage As Byte() = Utilities.ToBytes(BaseViewModel.BitmapToImageSource(My.Resources.Resources.VehicleRegisterRev))
                 Dim newimage As Byte() = Utilities.ToBytes(CType(value, BitmapImage))
                 Dim origimage1 As Byte() = Utilities.ToBytes(BaseViewModel.BitmapToImageSource(My.Resources.Resources.VehicleRegister))
-                ' The clear menu appears only for a real sample on an item whose MatchingListId is
-                ' Nothing. A saved item, or a copy carrying an empty id, keeps it hidden.
+                ' The clear menu appears only for a real sample on an item with no MatchingListId
+                ' (never saved, or a copy carrying an empty id). A saved item keeps it hidden.
                 If Not Enumerable.SequenceEqual(origimage, newimage) AndAlso Not Enumerable.SequenceEqual(origimage1, newimage) AndAlso
-                    (VehicleItemSelected Is Nothing OrElse VehicleItemSelected.MatchingListId Is Nothing) Then
+                    (VehicleItemSelected Is Nothing OrElse String.IsNullOrEmpty(VehicleItemSelected.MatchingListId)) Then
                     VisibilityClearMenu = Visibility.Visible
                 Else
                     VisibilityClearMenu = Visibility.Collapsed
@@ -489,6 +489,7 @@ Public Class VehiclewatchlistViewModel
                 Dim cameraItem As CameraViewModel = lstCameraInfo.FirstOrDefault(Function(a) a.CameraId.Equals(mapCameraItem.CameraId))
                 If cameraItem IsNot Nothing Then
                     lstMap.Add(mapItem)
+                    Exit For
                 End If
             Next
         Next
@@ -756,7 +757,7 @@ Public Class VehiclewatchlistViewModel
                 VehicleItems.Add(peopleMatchingItem)
             Next
         Catch ex As Exception
-
+            Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
 
     End Sub
@@ -928,9 +929,9 @@ Public Class VehiclewatchlistViewModel
             Remarks = String.Empty
             VehicleAttributes = Nothing
             IsHasVehicleAttribute = True
-            ' An item whose id is Nothing gets the VehicleRegisterRev placeholder. Every other
-            ' case, including no item, gets VehicleRegister.
-            If itemSelected IsNot Nothing AndAlso itemSelected.MatchingListId Is Nothing Then
+            ' An item with no id gets the VehicleRegisterRev placeholder. Every other case,
+            ' including no item, gets VehicleRegister.
+            If itemSelected IsNot Nothing AndAlso String.IsNullOrEmpty(itemSelected.MatchingListId) Then
                 ImageVehicleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.Resources.VehicleRegisterRev)
             Else
                 ImageVehicleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.Resources.VehicleRegister)
@@ -982,8 +983,7 @@ Public Class VehiclewatchlistViewModel
                 vehicleItem = CType(Utilities.DeepCopy(watchistItem), VehicleWatchlistItem)
                 vehicleItem.MatchingListName = newWatchlistName
                 vehicleItem.VehicleWatchlistName = newWatchlistName
-                ' An empty id makes SaveDataChanged post the copy as a new list. The Is Nothing
-                ' checks for the placeholder image still treat it as saved.
+                ' An empty id makes SaveDataChanged post the copy as a new list.
                 vehicleItem.MatchingListId = String.Empty
             Else
                 ' Do action add new item
@@ -1092,10 +1092,10 @@ Public Class VehiclewatchlistViewModel
                                     intAddSuccess = intAddSuccess + 1 ' Add Success
                                     VisibilityClearMenu = Visibility.Collapsed
                                 Else
-                                    ' A failed add is still cleared to None, so it is not retried
-                                    ' on the next save. A failed update keeps its mark and is sent
+                                    ' A failed add keeps its Add mark, so it is sent again on the
+                                    ' next save. A failed update keeps its mark and is sent
                                     ' again next time.
-                                    item.ModifiedTextType = Constants.ModifiedType.None
+                                    item.ModifiedTextType = Constants.ModifiedType.Add
                                     intAddFailure = intAddFailure + 1 ' Add Failure
                                 End If
                             Else
@@ -1114,7 +1114,7 @@ Public Class VehiclewatchlistViewModel
                 Next
                 ' A saved item with no sample image switches to the saved-item placeholder.
                 ' Through the ImageVehicleThumbnail setter, that hides the clear menu.
-                If (VehicleItemSelected IsNot Nothing AndAlso VehicleItemSelected.MatchingListId IsNot Nothing AndAlso VehicleItemSelected.Base64ItemVehicleWatchlist Is Nothing) Then
+                If (VehicleItemSelected IsNot Nothing AndAlso Not String.IsNullOrEmpty(VehicleItemSelected.MatchingListId) AndAlso VehicleItemSelected.Base64ItemVehicleWatchlist Is Nothing) Then
                     ImageVehicleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.Resources.VehicleRegister)
                 Else
                     VisibilityClearMenu = Visibility.Collapsed
@@ -1214,7 +1214,7 @@ Public Class VehiclewatchlistViewModel
                 Else
                     ' VehicleRegisterRev is for items never saved and VehicleRegister for saved
                     ' ones. The thumbnail setter keys the clear menu on the same distinction.
-                    If item.MatchingListId Is Nothing Then
+                    If String.IsNullOrEmpty(item.MatchingListId) Then
                         ImageVehicleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.Resources.VehicleRegisterRev)
                     Else
                         ImageVehicleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.Resources.VehicleRegister)
@@ -1480,7 +1480,7 @@ Public Class VehiclewatchlistViewModel
 
             VehicleItemSelected.VehicleImageList = Nothing
             VehicleItemSelected.VehicleAttributes = Nothing
-            If VehicleItemSelected.MatchingListId Is Nothing Then
+            If String.IsNullOrEmpty(VehicleItemSelected.MatchingListId) Then
                 ImageVehicleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.Resources.VehicleRegisterRev)
             Else
                 ImageVehicleThumbnail = BaseViewModel.BitmapToImageSource(My.Resources.Resources.VehicleRegister)
