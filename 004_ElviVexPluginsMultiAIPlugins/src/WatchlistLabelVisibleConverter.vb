@@ -10,7 +10,7 @@ Public Class WatchlistLabelVisibleConverter
     ' Visible only when the first value equals the parameter ignoring case and the second value is
     ' true. Fewer than two values collapse the label.
     If values IsNot Nothing AndAlso values.Length > 1 Then
-      If values(0).ToString().ToLower.Equals(parameter.ToString().ToLower()) AndAlso CBool(values(1)) Then
+      If values(0).ToString().ToLower.Equals(parameter.ToString().ToLower()) AndAlso values(1) IsNot DependencyProperty.UnsetValue AndAlso CBool(values(1)) Then
         Return Visibility.Visible
       End If
     End If
@@ -19,6 +19,6 @@ Public Class WatchlistLabelVisibleConverter
   End Function
 
   Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-    Return CType(System.Windows.Data.Binding.DoNothing, Object())
+    Return Enumerable.Repeat(System.Windows.Data.Binding.DoNothing, targetTypes.Length).ToArray()
   End Function
 End Class
