@@ -230,6 +230,11 @@ Public Class WindowsFormHostEx
 
         ' Looked up again on every source change because the ancestor chain may differ in the new
         ' source.
+        If ParentScrollViewer IsNot Nothing Then
+            RemoveHandler ParentScrollViewer.ScrollChanged, AddressOf ParentScrollViewer_ScrollChanged
+            RemoveHandler ParentScrollViewer.SizeChanged, AddressOf ParentScrollViewer_SizeChanged
+            RemoveHandler ParentScrollViewer.Loaded, AddressOf ParentScrollViewer_Loaded
+        End If
         ParentScrollViewer = FindParentScrollViewer()
         If ParentScrollViewer IsNot Nothing Then
             AddHandler ParentScrollViewer.ScrollChanged, AddressOf ParentScrollViewer_ScrollChanged
@@ -311,6 +316,7 @@ Public Class WindowsFormHostEx
                     Exit While
                 End If
             End If
+            _ParentFound = Nothing
 
             _Parent = Utilities.FindVisualParent(Of System.Windows.Controls.Grid)(_Parent, Nothing)
         End While
