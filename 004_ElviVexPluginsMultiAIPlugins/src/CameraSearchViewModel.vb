@@ -532,7 +532,7 @@ Public Class CameraSearchViewModel
             If CameraInfoList Is Nothing Then Return
 
             For Each cameraTreeviewItem As CameraViewModel In CameraInfoList
-                If cameraTreeviewItem.Capability.ConvertAll(Function(d) d.ToLower).Contains(supportedValueItem) Then
+                If cameraTreeviewItem.Capability IsNot Nothing AndAlso cameraTreeviewItem.Capability.ConvertAll(Function(d) d.ToLower).Contains(supportedValueItem) Then
                     Dim listSelectedSupportCamerasExceptTypeChecked As List(Of SupportedCameraItem) = SupportedCameraList.Where(Function(a) cameraTreeviewItem.Capability.ConvertAll(Function(d) d.ToLower).Contains(a.SupportedValue) AndAlso
                         Not a.SupportedValue.Equals(supportedValueItem)).ToList()
 
@@ -611,8 +611,8 @@ Public Class CameraSearchViewModel
     Private Sub SupportedCameraChecked(ByVal ai_capability As List(Of String), ByVal status As Boolean)
         If Me IsNot Nothing Then
             For Each supportedType In SupportedCameraList
-                If ai_capability.ConvertAll(Function(d) d.ToLower).Contains(supportedType.SupportedValue) Then
-                    Dim listCameraViewModelSelected = _CameraAvailableList.Where(Function(x) x.Capability.ConvertAll(Function(d) d.ToLower).Contains(supportedType.SupportedValue)).ToList
+                If ai_capability IsNot Nothing AndAlso ai_capability.ConvertAll(Function(d) d.ToLower).Contains(supportedType.SupportedValue) Then
+                    Dim listCameraViewModelSelected = _CameraAvailableList.Where(Function(x) x.Capability IsNot Nothing AndAlso x.Capability.ConvertAll(Function(d) d.ToLower).Contains(supportedType.SupportedValue)).ToList
                     If listCameraViewModelSelected IsNot Nothing Then
                         supportedType.IsUpdateSupportCameraItem = True
                         If listCameraViewModelSelected.Where(Function(a) a.IsChecked.Value).Count = listCameraViewModelSelected.Count Then
