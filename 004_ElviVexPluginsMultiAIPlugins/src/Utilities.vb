@@ -711,7 +711,7 @@ Public Module Utilities
     End Sub
 
     <DllImport("kernel32.dll")>
-    Public Function SetProcessWorkingSetSize(hProcess As IntPtr, dwMinimumWorkingSetSize As Integer, dwMaximumWorkingSetSize As Integer) As Boolean
+    Public Function SetProcessWorkingSetSize(hProcess As IntPtr, dwMinimumWorkingSetSize As IntPtr, dwMaximumWorkingSetSize As IntPtr) As Boolean
     End Function
 
     <DllImport("kernel32.dll")>
