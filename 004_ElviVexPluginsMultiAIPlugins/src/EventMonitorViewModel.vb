@@ -429,7 +429,7 @@ Partial Public Class EventMonitorViewModel
     ''' minimum and maximum working-set size for the process handle given and returns zero on
     ''' failure.
     ''' </summary>
-    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As Integer, ByVal dwMaximumWorkingSetSize As Integer) As Integer
+    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As IntPtr, ByVal dwMaximumWorkingSetSize As IntPtr) As Integer
 
 #Region "LiveEventFilter"
 
