@@ -12,7 +12,7 @@ Partial Public Class ThumbnailDetailControl
     ''' <summary>
     ''' Passing -1 for both sizes asks Windows to trim the process working set.
     ''' </summary>
-    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As Integer, ByVal dwMaximumWorkingSetSize As Integer) As Integer
+    Private Declare Function SetProcessWorkingSetSize Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByVal dwMinimumWorkingSetSize As IntPtr, ByVal dwMaximumWorkingSetSize As IntPtr) As Integer
     ''' <summary>
     ''' The close button raises this with False, after the window has already closed.
     ''' </summary>
