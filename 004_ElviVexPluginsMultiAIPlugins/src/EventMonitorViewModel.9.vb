@@ -33,11 +33,10 @@ Partial Public Class EventMonitorViewModel
                                        SearchTimePastEventModel.DateFrom.ToString(datetimeFilterFormat),
                                        SearchTimePastEventModel.DateTo.ToString(datetimeFilterFormat)))
 
-            ' IsChecked must be set on every camera; an unset value throws, and the whole summary
-            ' then comes back Nothing. With no camera checked, the line shows the label with no
-            ' count.
+            ' A camera whose IsChecked is unset counts as unchecked. With no camera checked, the
+            ' line shows the label with no count.
             Dim nCameras As Integer = CameraServerItem.CameraInfoList.Where(
-                                          Function(a As CameraViewModel) a.IsChecked.Value).Count()
+                                          Function(a As CameraViewModel) a.IsChecked.GetValueOrDefault()).Count()
             If nCameras > 0 Then
                 listInfo.Add(String.Format("{0}: {1} {2}", My.Resources.Cameras, nCameras, My.Resources.Cameras))
             Else
