@@ -345,8 +345,9 @@ Public Class SearchFaceControl
     End Sub
 
     ''' <summary>
-    ''' Only digits are accepted, and the text as it would read with the new character appended must
-    ''' not exceed 100. Example: "10" plus "5" gives 105 and is rejected, while "9" plus "9" passes.
+    ''' Only digits are accepted, and the text as it would read with the new character typed in place
+    ''' of the selection must not exceed 100. Example: "10" plus "5" typed at the end gives 105 and is
+    ''' rejected, while "9" plus "9" passes.
     ''' An empty box or an unparsable result skips the range check.
     ''' </summary>
     Private Sub TextBox_PreviewTextInput(sender As Object, e As Input.TextCompositionEventArgs)
@@ -356,7 +357,7 @@ Public Class SearchFaceControl
         If Not String.IsNullOrWhiteSpace(e.Text) AndAlso
            Not String.IsNullOrWhiteSpace(inputTextBox.Text) Then
             Dim oldValue As Integer
-            Integer.TryParse(inputTextBox.Text & e.Text, oldValue)
+            Integer.TryParse(inputTextBox.Text.Remove(inputTextBox.SelectionStart, inputTextBox.SelectionLength).Insert(inputTextBox.SelectionStart, e.Text), oldValue)
             invalidToNumber = IIf(oldValue <= 100, False, True)
         End If
         e.Handled = Regex.IsMatch(e.Text, "[^0-9]+") Or invalidToNumber
