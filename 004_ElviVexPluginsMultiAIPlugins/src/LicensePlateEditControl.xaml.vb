@@ -402,7 +402,6 @@ Partial Public Class LicensePlateEditControl
                 popup.Owner = Application.Current.MainWindow
             End If
 
-            popup.Owner = Application.Current.MainWindow
             popup.ShowInTaskbar = False
             popup.Topmost = True
             popup.WindowStartupLocation = WindowStartupLocation.CenterOwner
@@ -478,7 +477,6 @@ Partial Public Class LicensePlateEditControl
             Else
                 popup.Owner = Application.Current.MainWindow
             End If
-            popup.Owner = Application.Current.MainWindow
             popup.ShowInTaskbar = False
             popup.Topmost = True
             popup.WindowStartupLocation = WindowStartupLocation.CenterOwner
