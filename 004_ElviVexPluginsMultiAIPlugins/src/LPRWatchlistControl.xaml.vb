@@ -59,6 +59,9 @@ Public Class LPRWatchlistControl
                                       _ViewModel.AddHandleFeatureItem()
                                       Me.AddHandlerForCameraLayout()
                                   End Sub, CancellationTokenSource.Token, TaskCreationOptions.None, TaskScheduler.Current).ContinueWith(Sub(t)
+                                                                                                                                            If t.IsFaulted Then
+                                                                                                                                                Logger.WriteException(t.Exception, "InitializeScreen")
+                                                                                                                                            End If
                                                                                                                                             Me.Dispatcher.Invoke(Sub()
                                                                                                                                                                      gridBody.Opacity = 1
                                                                                                                                                                      gridBody.IsEnabled = True
@@ -173,13 +176,13 @@ Public Class LPRWatchlistControl
                 If CType(Me.DataContext, LPRWatchlistViewModel).StopParentScrollCameraList = False Then
                     Dim itemSearchDataGridheaderScrollViewer = Utilities.FindVisualChild(Of ScrollViewer)(CameraSearchLPRWatchlist.CameraSideList)
                     If itemSearchDataGridheaderScrollViewer IsNot Nothing Then
-                        itemSearchDataGridheaderScrollViewer.RaiseEvent(eventForChild)
+                        itemSearchDataGridheaderScrollViewer.RaiseEvent(New MouseWheelEventArgs(e.MouseDevice, e.Timestamp, e.Delta) With {.RoutedEvent = MouseWheelEvent, .Source = sender})
                     End If
                 End If
                 If CType(Me.DataContext, LPRWatchlistViewModel).StopParentScrollMapList = False Then
                     Dim scrollMapList = Utilities.FindVisualChild(Of ScrollViewer)(CameraSearchLPRWatchlist.MapContainerList)
                     If scrollMapList IsNot Nothing Then
-                        scrollMapList.RaiseEvent(eventForChild)
+                        scrollMapList.RaiseEvent(New MouseWheelEventArgs(e.MouseDevice, e.Timestamp, e.Delta) With {.RoutedEvent = MouseWheelEvent, .Source = sender})
                     End If
                 End If
 
