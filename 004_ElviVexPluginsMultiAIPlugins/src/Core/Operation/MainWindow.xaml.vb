@@ -10,8 +10,8 @@ Namespace Core.Operation
         ''' Instance Constructors.
         ''' </summary>
         Public Sub New()
-            ' Every step shares one Try, so a failure is only logged and the steps after it are
-            ' skipped, leaving a partly set-up window.
+            ' Every step shares one Try; a failure is logged and thrown on, so the caller gets no
+            ' partly set-up window.
             Try
 
                 ' Plugin.PluginSDK is shared, so only the first window built creates it, named
@@ -58,6 +58,7 @@ Namespace Core.Operation
                 FaceMatching.Common.BridgeX86Server.StartProcess()
             Catch ex As Exception
                 Logger.WriteException(ex, Reflection.MethodBase.GetCurrentMethod().Name)
+                Throw
             End Try
         End Sub
 
