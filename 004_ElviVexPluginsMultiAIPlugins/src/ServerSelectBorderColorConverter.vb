@@ -14,7 +14,7 @@ Public Class ServerSelectBorderColorConverter
   Public Function Convert(values() As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IMultiValueConverter.Convert
 
     If values IsNot Nothing Then
-      If CBool(values(1)) Then
+      If TypeOf values(1) Is Boolean AndAlso CBool(values(1)) Then
         Return CType(New BrushConverter().ConvertFrom("#525252"), Brush)
       Else
         ' When not selected, Forensic and PlugIn get #373737. Other workspaces and a null array
@@ -33,7 +33,7 @@ Public Class ServerSelectBorderColorConverter
   End Function
 
   Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-    Return CType(System.Windows.Data.Binding.DoNothing, Object())
+    Return Enumerable.Repeat(System.Windows.Data.Binding.DoNothing, targetTypes.Length).ToArray()
   End Function
 
 #End Region
