@@ -21,10 +21,10 @@ Public Class MinHeightConverter
                 Case Else
             End Select
         End If
-        Return 190
+        Return 190.0
     End Function
 
     Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-        Return Binding.DoNothing
+        Return Enumerable.Repeat(Binding.DoNothing, targetTypes.Length).ToArray()
     End Function
 End Class
