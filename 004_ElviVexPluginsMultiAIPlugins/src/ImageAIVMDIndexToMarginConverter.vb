@@ -44,7 +44,7 @@ Public Class AnalysisIndexToMarginConverter
     End Function
 
     Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-        Return Binding.DoNothing
+        Return Enumerable.Repeat(Binding.DoNothing, targetTypes.Length).ToArray()
     End Function
 End Class
 
@@ -78,7 +78,7 @@ Public Class TabItemSelectedConverter
     End Function
 
     Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-        Return Binding.DoNothing
+        Return Enumerable.Repeat(Binding.DoNothing, targetTypes.Length).ToArray()
     End Function
 End Class
 
@@ -93,6 +93,6 @@ Public Class TabItemMergeBorderConverter
     End Function
 
     Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-        Return Binding.DoNothing
+        Return Enumerable.Repeat(Binding.DoNothing, targetTypes.Length).ToArray()
     End Function
 End Class
