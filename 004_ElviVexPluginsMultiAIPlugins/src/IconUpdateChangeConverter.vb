@@ -60,6 +60,6 @@ Public Class IconUpdateChangeConverter
     End Function
 
     Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-        Return Binding.DoNothing
+        Return Enumerable.Repeat(Binding.DoNothing, targetTypes.Length).ToArray()
     End Function
 End Class
