@@ -87,7 +87,7 @@ Public Class ToolTipHorizontalOffsetConverter
     End Function
 
     Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
-        Return Binding.DoNothing
+        Return Enumerable.Repeat(Binding.DoNothing, targetTypes.Length).ToArray()
     End Function
 End Class
 ''' <summary>
@@ -183,17 +183,17 @@ Public Class AlarmTypeToHeightConverter
             Dim t = CType(value, ObservableCollection(Of AlarmEventItem))
 
             If t.Any(Function(x) x.AlarmType.Equals(Constants.SystemType.OtherLabel)) Then
-                Return 430
+                Return 430.0
             Else
                 Dim a = CType(value, ObservableCollection(Of AlarmEventItem))
 
                 If a.Any(Function(x) x.AlarmType.Equals(Constants.SystemType.ObjectType)) Then
-                    Return 360
+                    Return 360.0
                 End If
             End If
         End If
 
-        Return 230
+        Return 230.0
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
