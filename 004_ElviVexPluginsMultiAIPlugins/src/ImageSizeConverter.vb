@@ -11,9 +11,9 @@ Public Class ImageSizeConverter
     ' Only an explicit false gives the smaller size of 88. True and null both give 98, a
     ' difference of 10 units.
     If value IsNot Nothing AndAlso Not CBool(value) Then
-      Return 88
+      Return 88.0
     Else
-      Return 98
+      Return 98.0
     End If
 
   End Function
