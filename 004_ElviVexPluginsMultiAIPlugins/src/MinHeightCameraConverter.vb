@@ -14,11 +14,11 @@ Public Class MinHeightCameraConverter
             Dim workspaceType As Constants.PluginWorkspaceType = value
             Select Case workspaceType
                 Case Constants.PluginWorkspaceType.CameraInfo, Constants.PluginWorkspaceType.EventMonitor
-                    Return 30
+                    Return 30.0
                 Case Else
             End Select
         End If
-        Return 60
+        Return 60.0
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
