@@ -31,21 +31,24 @@ Partial Public Class EventMonitorViewModel
                     'Find camera selected of Preset in server item
                     Dim camerasOfServer = cameras.Where(Function(c) c.ServerID = serviceItem.ServerId).ToList()
                     If camerasOfServer IsNot Nothing Then
+                        Dim serverCameraNames = String.Empty
                         For Each camItem In camerasOfServer
                             Dim camera = CameraServerItem.CameraInfoList.FirstOrDefault(Function(c) c.CameraId = camItem.CameraID)
                             If camera Is Nothing Then
-                                ' Names accumulate across all servers and are separated by two
-                                ' spaces. For example, missing A then B gives "A  B".
-                                strCameraNames += IIf(Not String.IsNullOrEmpty(strCameraNames), String.Format("  {0}", camItem.CameraName), camItem.CameraName)
+                                ' A server's names are separated by two spaces. For example,
+                                ' missing A then B gives "A  B".
+                                serverCameraNames += IIf(Not String.IsNullOrEmpty(serverCameraNames), String.Format("  {0}", camItem.CameraName), camItem.CameraName)
                                 ' Only set when a camera is missing, so it stays empty if every
                                 ' preset camera is found.
                                 strServerNames = serviceItem.ServerName & Environment.NewLine
                             End If
                         Next
-                        ' A server line and a camera line are added for every server, whether or
-                        ' not that server had a missing camera.
-                        listResult.Add(strServerNames)
-                        listResult.Add(strCameraNames)
+                        ' Only a server with a missing camera adds its server line and camera line.
+                        If Not String.IsNullOrEmpty(serverCameraNames) Then
+                            strCameraNames = serverCameraNames
+                            listResult.Add(strServerNames)
+                            listResult.Add(serverCameraNames)
+                        End If
                     End If
                 Next
             Else
@@ -53,6 +56,7 @@ Partial Public Class EventMonitorViewModel
                 If camerasOfServer IsNot Nothing Then
                     For Each serverGroup In camerasOfServer
                         Dim camList = serverGroup.AsEnumerable.ToList
+                        strCameraNames = String.Empty
                         If camList IsNot Nothing Then
                             For Each cam In camList
                                 ' This branch separates names with a single space, unlike the two
