@@ -194,7 +194,7 @@ Public Class AIPluginViewModel
         If AlarmTypes IsNot Nothing Then
             For Each alarm In AlarmTypes
                 If (alarm.Section.Equals(Constants.SystemType.Face.ToString().ToLower())) Then
-                    For Each category In alarm.dbv
+                    For Each category In alarm.AlarmTypeNames
                         If Not String.IsNullOrEmpty(category) Then
                             FaceCategorys.Add(category)
                         End If

@@ -415,7 +415,7 @@ Public Class SectionFaceAlarmViewModel
                         If item.Section.Equals(Constants.SystemType.Face.ToString().ToLower()) Then
                             ' Empty and Nothing values are dropped. Values from several face
                             ' sections are all appended, and duplicates are kept.
-                            Dim filterItemValueList = item.dbv.Where(Function(x) Not String.IsNullOrEmpty(x)).ToList()
+                            Dim filterItemValueList = item.AlarmTypeNames.Where(Function(x) Not String.IsNullOrEmpty(x)).ToList()
                             If filterItemValueList IsNot Nothing AndAlso filterItemValueList.Any() Then
                                 alarmEventTypes.AddRange(filterItemValueList)
                             End If

@@ -286,7 +286,7 @@ Partial Public Class EventMonitorViewModel
                     If _FaceLiveEventModel Is Nothing Then
                         _FaceLiveEventModel = New SectionFaceAlarmViewModel()
                     End If
-                    _FaceLiveEventModel.CreateCategoryTypeFaceAlarmEvent(systemAlarmType.dbv)
+                    _FaceLiveEventModel.CreateCategoryTypeFaceAlarmEvent(systemAlarmType.AlarmTypeNames)
                     ' People alarm
                 ElseIf sectionName = SystemType.People.ToString.ToLower Then
                     If _PeopleLiveEventModel Is Nothing Then
@@ -298,19 +298,19 @@ Partial Public Class EventMonitorViewModel
                     If _AIVMDLiveEventModel Is Nothing Then
                         _AIVMDLiveEventModel = New SectionAIVMDAlarmViewModel()
                     End If
-                    _AIVMDLiveEventModel.CreateAIVMDAlarmEvent(systemAlarmType.dbv)
+                    _AIVMDLiveEventModel.CreateAIVMDAlarmEvent(systemAlarmType.AlarmTypeNames)
                     'Sound alarm
                 ElseIf sectionName = SystemType.Sound.ToString.ToLower Then
                     If _SoundLiveEventModel Is Nothing Then
                         _SoundLiveEventModel = New SectionSoundAlarmViewModel()
                     End If
-                    _SoundLiveEventModel.CreateSoundAlarmEvent(systemAlarmType.dbv)
+                    _SoundLiveEventModel.CreateSoundAlarmEvent(systemAlarmType.AlarmTypeNames)
                     'PeopleCount alarm
                 ElseIf sectionName = SystemType.PeopleCount.ToString.ToLower Then
                     If _OccupancyLiveEventModel Is Nothing Then
                         _OccupancyLiveEventModel = New SectionOccupancyAlarmViewModel()
                     End If
-                    _OccupancyLiveEventModel.CreateOccupancyAlarmEvent(systemAlarmType.dbv)
+                    _OccupancyLiveEventModel.CreateOccupancyAlarmEvent(systemAlarmType.AlarmTypeNames)
                     'Vehicle alarm
                 ElseIf sectionName = SystemType.Vehicle.ToString.ToLower Then
                     If _VehicleLiveEventModel Is Nothing Then
@@ -320,7 +320,7 @@ Partial Public Class EventMonitorViewModel
                     'Anomaly alarm
                 ElseIf sectionName = SystemType.Anomaly.ToString.ToLower Then
                     ' The anomaly model is only created here; no create step is called with
-                    ' the section's dbv values.
+                    ' the section's AlarmTypeNames values.
                     If _AnomalyLiveEventModel Is Nothing Then
                         _AnomalyLiveEventModel = New SectionAnomalyAlarmViewModel()
                     End If
@@ -329,10 +329,10 @@ Partial Public Class EventMonitorViewModel
                     If _OtherLiveEventModel Is Nothing Then
                         _OtherLiveEventModel = New SectionOtherAlarmViewModel()
                     End If
-                    ' Each dbv string becomes one Other event, checked by default, with the
+                    ' Each AlarmTypeNames string becomes one Other event, checked by default, with the
                     ' same text as name and value. Entries are appended to whatever the list
                     ' already holds.
-                    For Each Item As String In systemAlarmType.dbv
+                    For Each Item As String In systemAlarmType.AlarmTypeNames
                         OtherLiveEventModel.AlarmEventList.Add(New AlarmEventItem With {.AlarmType = SystemType.Other, .IsCheckedEvent = True, .EventItemName = Item, .EventItemValue = Item})
                     Next
                 End If

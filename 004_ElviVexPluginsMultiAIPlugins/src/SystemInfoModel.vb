@@ -39,10 +39,10 @@ Public Class AlarmType
     <JsonProperty(PropertyName:="section")>
     Public Property Section As String
     ''' <summary>
-    ''' The JSON key alarm_type lands in dbv; keep the attribute if renaming.
+    ''' The JSON key alarm_type lands in AlarmTypeNames through the attribute.
     ''' </summary>
     <JsonProperty(PropertyName:="alarm_type")>
-    Public Property dbv As List(Of String)
+    Public Property AlarmTypeNames As List(Of String)
 End Class
 
 Public Class OSInfo
