@@ -323,11 +323,11 @@ Partial Public Class GenetecVideoTimeline
         Return BeginTime + New TimeSpan(0, 0, 0, 0, CInt(from * totalTime.TotalMilliseconds / InternalWidth))
     End Function
 
-    Private Function GetVerticalFromPos(ByVal fromDate As DateTime) As Double
-        Return GetVerticalFromPos(fromDate, BeginTime, EndTime, InternalWidth)
+    Private Function GetXFromTime(ByVal fromDate As DateTime) As Double
+        Return GetXFromTime(fromDate, BeginTime, EndTime, InternalWidth)
     End Function
 
-    Private Function GetVerticalFromPos(ByVal fromDate As DateTime, ByVal beginTime As DateTime, ByVal endTime As DateTime,
+    Private Function GetXFromTime(ByVal fromDate As DateTime, ByVal beginTime As DateTime, ByVal endTime As DateTime,
                                            ByVal width As Double) As Double
         ' An empty range maps every time to x=0.
         If endTime = beginTime Then
@@ -357,7 +357,7 @@ Partial Public Class GenetecVideoTimeline
 
         ' DateTime.UtcNow is compared with the provider range, so that range must be in UTC. This
         ' is redrawn every 3 s so the boundary keeps moving.
-        Dim startFuture As Integer = CInt(Math.Round(GetVerticalFromPos(DateTime.UtcNow)))
+        Dim startFuture As Integer = CInt(Math.Round(GetXFromTime(DateTime.UtcNow)))
         If startFuture < 0 Then
             startFuture = 0
         End If
@@ -405,7 +405,7 @@ Partial Public Class GenetecVideoTimeline
     End Sub
 
     Private Sub UpdateCursorPosition()
-        Dim posX As Double = GetVerticalFromPos(CursorTime)
+        Dim posX As Double = GetXFromTime(CursorTime)
         ' Subtracting half the thumb width centres the 10 px thumb on the time.
         TimelineThumb.SetValue(Canvas.LeftProperty, posX - (TimelineThumb.ActualWidth / 2))
     End Sub
@@ -418,12 +418,12 @@ Partial Public Class GenetecVideoTimeline
         Dim fHighlight As New DrawingVisual()
         Dim ctx As DrawingContext = fHighlight.RenderOpen()
 
-        Dim startFiredEvent As Integer = CInt(Math.Round(GetVerticalFromPos(_FiredEventTime)))
+        Dim startFiredEvent As Integer = CInt(Math.Round(GetXFromTime(_FiredEventTime)))
         If startFiredEvent < 0 Then
             startFiredEvent = 0
         End If
         ' The marked event spans 5 s. At 500 ms per pixel it is 10 px wide.
-        Dim widthFiredEvent As Integer = CInt(Math.Round(GetVerticalFromPos(_FiredEventTime.AddSeconds(5)))) - startFiredEvent
+        Dim widthFiredEvent As Integer = CInt(Math.Round(GetXFromTime(_FiredEventTime.AddSeconds(5)))) - startFiredEvent
         If widthFiredEvent < 0 Then
             widthFiredEvent = 0
         End If
@@ -440,11 +440,11 @@ Partial Public Class GenetecVideoTimeline
         Dim fHighlight As New DrawingVisual()
         Dim ctx As DrawingContext = fHighlight.RenderOpen()
 
-        Dim startFiredEvent As Integer = CInt(Math.Round(GetVerticalFromPos(_FiredEventTime)))
+        Dim startFiredEvent As Integer = CInt(Math.Round(GetXFromTime(_FiredEventTime)))
         If startFiredEvent < 0 Then
             startFiredEvent = 0
         End If
-        Dim endFiredEvent As Integer = CInt(Math.Round(GetVerticalFromPos(_FiredEventTime.AddSeconds(5))))
+        Dim endFiredEvent As Integer = CInt(Math.Round(GetXFromTime(_FiredEventTime.AddSeconds(5))))
         If endFiredEvent < 0 Then
             endFiredEvent = 0
         End If
@@ -480,12 +480,12 @@ Partial Public Class GenetecVideoTimeline
 
         ' Example: with 10 s pre and 20 s post, everything before event-10 s and after event+20 s
         ' is shaded.
-        Dim preHeight As Integer = CInt(Math.Round(GetVerticalFromPos(prePlayBeginTime)))
+        Dim preHeight As Integer = CInt(Math.Round(GetXFromTime(prePlayBeginTime)))
         If preHeight < 0 Then
             preHeight = 0
         End If
 
-        Dim postHeight As Integer = CInt(Math.Round(GetVerticalFromPos(postPlayBeginTime)))
+        Dim postHeight As Integer = CInt(Math.Round(GetXFromTime(postPlayBeginTime)))
         If postHeight < 0 Then
             postHeight = 0
         End If
@@ -612,7 +612,7 @@ Partial Public Class GenetecVideoTimeline
         Dim posTime As DateTime = GetPosFromVertical(ptMouse.X)
 
         If e.Delta > 0 Then
-            Dim dRatio As Double = GetVerticalFromPos(posTime) / InternalWidth
+            Dim dRatio As Double = GetXFromTime(posTime) / InternalWidth
             Dim dtTotalRange As TimeSpan = EndTime - BeginTime
 
             'don't zoom in if already maxed out
