@@ -316,7 +316,7 @@ Partial Public Class GenetecVideoTimeline
 
 #Region "Functions"
 
-    Private Function GetPosFromVertical(ByVal from As Double) As DateTime
+    Private Function GetTimeFromX(ByVal from As Double) As DateTime
         Dim totalTime As TimeSpan = EndTime - BeginTime
         ' Maps an x coordinate to a time. Example: x=300 of 1200 px over 600 s gives BeginTime+150
         ' s. Milliseconds go through CInt, which fits the 86400 s maximum range.
@@ -609,7 +609,7 @@ Partial Public Class GenetecVideoTimeline
 
         Dim ptMouse As Point = e.GetPosition(TimelineLayer)
 
-        Dim posTime As DateTime = GetPosFromVertical(ptMouse.X)
+        Dim posTime As DateTime = GetTimeFromX(ptMouse.X)
 
         If e.Delta > 0 Then
             Dim dRatio As Double = GetXFromTime(posTime) / InternalWidth
@@ -677,8 +677,8 @@ Partial Public Class GenetecVideoTimeline
             Mouse.OverrideCursor = Cursors.SizeWE
 
             Dim ptCurrent As Point = e.GetPosition(TimelineLayer)
-            Dim dtCurrent As DateTime = GetPosFromVertical(ptCurrent.X)
-            Dim dtLast As DateTime = GetPosFromVertical(_OldPtMoving.X)
+            Dim dtCurrent As DateTime = GetTimeFromX(ptCurrent.X)
+            Dim dtLast As DateTime = GetTimeFromX(_OldPtMoving.X)
 
             ' Panning turns snapping off so that AutoScroll does not pull the view back to the
             ' cursor.
@@ -708,7 +708,7 @@ Partial Public Class GenetecVideoTimeline
         If Not point = _OldPtClicked Then Return
         ' Setting the field directly skips the CursorTime setter, so a click neither auto-scrolls
         ' nor turns snapping on.
-        _CursorTime = GetPosFromVertical(point.X)
+        _CursorTime = GetTimeFromX(point.X)
         ' The cursor can never be placed after the current UTC time.
         If _CursorTime.CompareTo(DateTime.UtcNow) > 0 Then
             _CursorTime = DateTime.UtcNow
@@ -734,7 +734,7 @@ Partial Public Class GenetecVideoTimeline
         Application.Current.Dispatcher.BeginInvoke(DispatcherPriority.Normal,
                                            New Action(
                                                Sub()
-                                                   Dim timePoint As DateTime = GetPosFromVertical(mPoint.X)
+                                                   Dim timePoint As DateTime = GetTimeFromX(mPoint.X)
                                                    ' 38 is about half the 75 px popup width, so the
                                                    ' popup is centred on the mouse.
                                                    playTimePopup.HorizontalOffset = mPoint.X - 38
