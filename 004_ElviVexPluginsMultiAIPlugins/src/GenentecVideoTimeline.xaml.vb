@@ -480,47 +480,47 @@ Partial Public Class GenetecVideoTimeline
 
         ' Example: with 10 s pre and 20 s post, everything before event-10 s and after event+20 s
         ' is shaded.
-        Dim preHeight As Integer = CInt(Math.Round(GetXFromTime(prePlayBeginTime)))
-        If preHeight < 0 Then
-            preHeight = 0
+        Dim preX As Integer = CInt(Math.Round(GetXFromTime(prePlayBeginTime)))
+        If preX < 0 Then
+            preX = 0
         End If
 
-        Dim postHeight As Integer = CInt(Math.Round(GetXFromTime(postPlayBeginTime)))
-        If postHeight < 0 Then
-            postHeight = 0
+        Dim postX As Integer = CInt(Math.Round(GetXFromTime(postPlayBeginTime)))
+        If postX < 0 Then
+            postX = 0
         End If
 
         ' The opacity only applies until Pop, so the shading is translucent and the brackets are
         ' drawn fully opaque.
         ctx.PushOpacity(0.4)
 
-        Dim topHeight As Integer = preHeight
-        If topHeight < 0 Then
-            topHeight = 0
+        Dim leftWidth As Integer = preX
+        If leftWidth < 0 Then
+            leftWidth = 0
         End If
         ' Height 40 matches the event row height.
-        ctx.DrawRectangle(Brushes.Black, Nothing, New Rect(0, 0, topHeight, 40))
+        ctx.DrawRectangle(Brushes.Black, Nothing, New Rect(0, 0, leftWidth, 40))
 
-        Dim bottomHeight As Integer = CInt(Math.Round(InternalWidth)) - postHeight
-        If bottomHeight < 0 Then
-            bottomHeight = 0
+        Dim rightWidth As Integer = CInt(Math.Round(InternalWidth)) - postX
+        If rightWidth < 0 Then
+            rightWidth = 0
         End If
-        ctx.DrawRectangle(Brushes.Black, Nothing, New Rect(postHeight, 0, bottomHeight, 40))
+        ctx.DrawRectangle(Brushes.Black, Nothing, New Rect(postX, 0, rightWidth, 40))
 
         ctx.Pop()
 
         'pre bracket
-        Dim preRect As New Rect(preHeight, 0, 10, 40)
+        Dim preRect As New Rect(preX, 0, 10, 40)
         ' Cutting an ellipse out of each 10 px rectangle leaves a curved bracket facing the kept
         ' area.
         Dim preGeo As New CombinedGeometry(GeometryCombineMode.Exclude, New RectangleGeometry(preRect),
-                                           New EllipseGeometry(New Point(preHeight + 10, 20), 6, 16))
+                                           New EllipseGeometry(New Point(preX + 10, 20), 6, 16))
         ctx.DrawGeometry(_BracketColor, New Pen(Brushes.Black, 1.5), preGeo)
 
         'post bracket
-        Dim postRect As New Rect(postHeight - 10, 0, 10, 40)
+        Dim postRect As New Rect(postX - 10, 0, 10, 40)
         Dim postGeo As New CombinedGeometry(GeometryCombineMode.Exclude, New RectangleGeometry(postRect),
-                                            New EllipseGeometry(New Point(postHeight - 10, 20), 6, 16))
+                                            New EllipseGeometry(New Point(postX - 10, 20), 6, 16))
         ctx.DrawGeometry(_BracketColor, New Pen(Brushes.Black, 1.5), postGeo)
 
         ctx.Close()
