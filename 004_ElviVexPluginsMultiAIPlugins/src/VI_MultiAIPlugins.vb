@@ -139,8 +139,8 @@ Public Class VI_MultiAIPlugins
                     'send to Event windows
                     SendToEventWindow(alarmEvent)
                 Case Elvivex.LIB.ServerEventItem.EventType.LPREvent
-                    Dim server_id As Integer = seiEx.ServerItem.iData2
-                    If Utilities.HasPlaybackPermission(server_id) OrElse Utilities.HasLivePermission(server_id) Then
+                    Dim cameraId As Integer = seiEx.ServerItem.iData2
+                    If Utilities.HasPlaybackPermission(cameraId) OrElse Utilities.HasLivePermission(cameraId) Then
                         Dim newLPREvent = ConvertServerItemToLPREvent(seiEx)
                         SendLPREventToWindow(newLPREvent)
                     End If
@@ -155,8 +155,8 @@ Public Class VI_MultiAIPlugins
                     If values.Count <= 0 OrElse Not values(0).Contains("VCA detected") Then
                         Exit Select
                     End If
-                    Dim server_id As Integer = seiEx.ServerItem.iData1
-                    If Utilities.HasPlaybackPermission(server_id) OrElse Utilities.HasLivePermission(server_id) Then
+                    Dim cameraId As Integer = seiEx.ServerItem.iData1
+                    If Utilities.HasPlaybackPermission(cameraId) OrElse Utilities.HasLivePermission(cameraId) Then
                         Dim vcaEvent = ConvertServerItemToVCAEvent(seiEx)
                         SendVCAEventToWindow(vcaEvent)
                     End If
