@@ -124,8 +124,8 @@ Public Class VI_MultiAIPlugins
                     ' Each branch checks permission on the same field that the converter stores as
                     ' CameraId: iData1 here and for VCA, iData2 for LPR. Keep the two in step if a
                     ' field mapping changes.
-                    Dim acr As Integer = seiEx.ServerItem.iData1
-                    If Utilities.HasPlaybackPermission(acr) OrElse Utilities.HasLivePermission(acr) Then
+                    Dim cameraId As Integer = seiEx.ServerItem.iData1
+                    If Utilities.HasPlaybackPermission(cameraId) OrElse Utilities.HasLivePermission(cameraId) Then
                         Dim acsEvent = ConvertServerItemToAccessControlEvent(seiEx)
                         SendAccessControlEventToWindow(acsEvent)
                     End If
