@@ -257,7 +257,7 @@ Public Class VI_MultiAIPlugins
         Try
 
             Dim plate As String
-            Dim environment = seiEx.ServerItem.iData1
+            Dim serverId = seiEx.ServerItem.iData1
             Dim cam_id = seiEx.ServerItem.iData2
             Dim cam = Utilities.GetCameraByID(cam_id)
             Dim server_plateinfo = seiEx.ServerItem.strData1
@@ -274,11 +274,11 @@ Public Class VI_MultiAIPlugins
             plate = LPR_Functions.GetLicensePlateFromUnicodeInText(plateinfo_array(0).ToString())
             ' The match ignores case through ToLower, and the first matching plate wins. Plates
             ' are looked up in the store for iData1, the same value used as ServerId.
-            Dim aPlate As LPRPlate = PluginSDK.ClientPlugin.GetDataStore.GetLPRPlates(environment).FirstOrDefault(Function(v) v.LicensePlate.ToLower() = plate.ToLower())
+            Dim aPlate As LPRPlate = PluginSDK.ClientPlugin.GetDataStore.GetLPRPlates(serverId).FirstOrDefault(Function(v) v.LicensePlate.ToLower() = plate.ToLower())
 
             lprEvent = New Elvivex.LIB.LPREvent(seiEx.ServerItem.EventID(), seiEx.TimeCreated)
             With lprEvent
-                .ServerId = environment
+                .ServerId = serverId
                 .CameraId = cam_id
                 If cam IsNot Nothing Then
                     .CameraName = cam.CameraName
