@@ -210,7 +210,7 @@ Public Class VI_MultiAIPlugins
             ' never sent.
             Dim alarmRef As Integer = CInt(seiEx.ServerItem.ServerUniqueID)
             Dim server_id = seiEx.ServerItem.iData1
-            Dim CameraId As Integer = seiEx.ServerItem.iData2
+            Dim iData2Value As Integer = seiEx.ServerItem.iData2
             Dim cam = Utilities.GetCameraByID(server_id)
             Dim alarm_start_date_as_string = seiEx.ServerItem.strData1
             Dim xmlString = seiEx.ServerItem.strData2
