@@ -209,9 +209,9 @@ Public Class VI_MultiAIPlugins
             ' CInt throws on overflow. The event is then logged and dropped, because Nothing is
             ' never sent.
             Dim alarmRef As Integer = CInt(seiEx.ServerItem.ServerUniqueID)
-            Dim server_id = seiEx.ServerItem.iData1
+            Dim cameraId = seiEx.ServerItem.iData1
             Dim iData2Value As Integer = seiEx.ServerItem.iData2
-            Dim cam = Utilities.GetCameraByID(server_id)
+            Dim cam = Utilities.GetCameraByID(cameraId)
             Dim alarm_start_date_as_string = seiEx.ServerItem.strData1
             Dim xmlString = seiEx.ServerItem.strData2
 
@@ -219,7 +219,7 @@ Public Class VI_MultiAIPlugins
             With vcaEvent
                 .EventTime = seiEx.TimeCreated
                 .ServerID = alarmRef
-                .CameraID = server_id
+                .CameraID = cameraId
                 If cam IsNot Nothing Then
                     .CameraName = cam.CameraName
                 End If
