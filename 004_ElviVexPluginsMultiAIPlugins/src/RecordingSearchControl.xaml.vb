@@ -1847,11 +1847,11 @@ ContinueAddThumb:
     Private Sub WatchlistSetUpButton_Click(sender As Object, e As RoutedEventArgs)
         If Me.DataContext IsNot Nothing AndAlso Me.DataContext.GetType Is GetType(RecordingSearchViewModel) Then
             If Not Utilities.IsWindowActivated(Of WatchlistSetupWindow)() Then
-                Dim watchdogViewModel = CType(Me.DataContext, RecordingSearchViewModel)
-                Dim cameraList = watchdogViewModel.CameraServerItem.CameraInfoList.ToList()
+                Dim searchViewModel = CType(Me.DataContext, RecordingSearchViewModel)
+                Dim cameraList = searchViewModel.CameraServerItem.CameraInfoList.ToList()
                 Dim d As Rect = Utilities.GetAbsolutePlacement(BorderParent, True)
-                Dim window As New WatchlistSetupWindow(watchdogViewModel.HasFacewatchlistPermission, watchdogViewModel.HasPeoplewatchlistPermission, watchdogViewModel.HasVehiclewatchlistPermission, d, Constants.PluginWorkspaceType.RecordingSearch)
-                window.CreateTabItemControl(watchdogViewModel.CameraServerItem)
+                Dim window As New WatchlistSetupWindow(searchViewModel.HasFacewatchlistPermission, searchViewModel.HasPeoplewatchlistPermission, searchViewModel.HasVehiclewatchlistPermission, d, Constants.PluginWorkspaceType.RecordingSearch)
+                window.CreateTabItemControl(searchViewModel.CameraServerItem)
                 Utilities.OpenWindowDialog(window)
             End If
         End If
