@@ -107,64 +107,64 @@ Public Class LiveEventResultViewModel
     Public Sub HandleReceiveAlarmPopup(ByVal alarm As AlarmItemViewModel, ByVal showMultiServerLiveAlarm As Boolean, ByVal isCameraOtherServer As Boolean, Optional faceRegisteredItem As SectionFaceGetResponseItem = Nothing)
         Try
             If _ShowPopupAlarm Then
-                Dim cei As AlarmDataModel
+                Dim popupAlarm As AlarmDataModel
                 Dim detectImg As String = String.Empty
                 Dim registedImg As String = String.Empty
                 GetImageAlarmPopup(alarm, detectImg, registedImg)
-                cei = New AlarmDataModel
-                cei.Title = alarm.EventName
-                cei.GMT = Utilities.ConvertLocalToUTCTime2(alarm.DateItem)
+                popupAlarm = New AlarmDataModel
+                popupAlarm.Title = alarm.EventName
+                popupAlarm.GMT = Utilities.ConvertLocalToUTCTime2(alarm.DateItem)
                 ' Daylight saving is evaluated for the current moment, not for the alarm's own
                 ' time.
-                cei.SummerTime = TimeZoneInfo.Local.IsDaylightSavingTime(DateTime.Now)
+                popupAlarm.SummerTime = TimeZoneInfo.Local.IsDaylightSavingTime(DateTime.Now)
                 ' BaseUtcOffset excludes daylight saving, so daylight saving is sent separately in
                 ' SummerTime. For example, UTC+09:00 gives 540 and UTC-05:00 gives -300.
-                cei.TimeZone = TimeZoneInfo.Local.BaseUtcOffset.TotalMinutes
+                popupAlarm.TimeZone = TimeZoneInfo.Local.BaseUtcOffset.TotalMinutes
                 ' For a camera on another server, the host camera id is parsed from CameraID. For
                 ' a local camera, the handler maps it, and CameraId stays 0 if no handler sets it.
                 If isCameraOtherServer Then
                     If alarm.CameraInfo IsNot Nothing Then
-                        cei.EquipmentId = alarm.CameraInfo.EquipmentID
-                        cei.CameraId = Utilities.ConverToInteger(alarm.CameraInfo.CameraID)
+                        popupAlarm.EquipmentId = alarm.CameraInfo.EquipmentID
+                        popupAlarm.CameraId = Utilities.ConverToInteger(alarm.CameraInfo.CameraID)
                     End If
                 Else
                     If alarm.CameraInfo IsNot Nothing Then
-                        cei.EquipmentId = alarm.CameraInfo.EquipmentID
+                        popupAlarm.EquipmentId = alarm.CameraInfo.EquipmentID
                         Dim camId As Integer
                         RaiseEvent OnHandleGetCameraID(camId, alarm.CameraInfo.CameraID)
-                        cei.CameraId = camId
+                        popupAlarm.CameraId = camId
                     End If
                 End If
 
                 Select Case alarm.EventType
                     Case Constants.SystemType.Face
-                        cei.InfoTitle1 = My.Resources.Resources.DisplayDetectedFaceText
-                        cei.InfoImageUrl1 = detectImg
+                        popupAlarm.InfoTitle1 = My.Resources.Resources.DisplayDetectedFaceText
+                        popupAlarm.InfoImageUrl1 = detectImg
                         If faceRegisteredItem IsNot Nothing Then
-                            cei.SourceName = String.Format("{0} {1}", faceRegisteredItem.FirstName, faceRegisteredItem.LastName)
+                            popupAlarm.SourceName = String.Format("{0} {1}", faceRegisteredItem.FirstName, faceRegisteredItem.LastName)
                         End If
                         If Not String.IsNullOrEmpty(registedImg) Then
-                            cei.InfoTitle2 = My.Resources.Resources.DisplayRegisteredFaceText
-                            cei.InfoImageUrl2 = registedImg
+                            popupAlarm.InfoTitle2 = My.Resources.Resources.DisplayRegisteredFaceText
+                            popupAlarm.InfoImageUrl2 = registedImg
                         End If
                     Case Constants.SystemType.People
-                        cei.InfoTitle1 = My.Resources.Resources.DisplayDetectedPeopleText
-                        cei.InfoImageUrl1 = detectImg
-                        cei.SourceName = alarm.RegisteredText
+                        popupAlarm.InfoTitle1 = My.Resources.Resources.DisplayDetectedPeopleText
+                        popupAlarm.InfoImageUrl1 = detectImg
+                        popupAlarm.SourceName = alarm.RegisteredText
                     Case Constants.SystemType.Aivmd, Constants.SystemType.Sound
 
-                        cei.InfoTitle1 = My.Resources.Resources.DisplayDetectedSceneText
-                        cei.InfoImageUrl1 = detectImg
+                        popupAlarm.InfoTitle1 = My.Resources.Resources.DisplayDetectedSceneText
+                        popupAlarm.InfoImageUrl1 = detectImg
                     Case Constants.SystemType.PeopleCount
-                        cei.InfoTitle1 = My.Resources.Resources.DisplayDetectedSceneText
-                        cei.InfoImageUrl1 = detectImg
+                        popupAlarm.InfoTitle1 = My.Resources.Resources.DisplayDetectedSceneText
+                        popupAlarm.InfoImageUrl1 = detectImg
                     Case Constants.SystemType.Vehicle
-                        cei.InfoTitle1 = My.Resources.Resources.DisplayDetectedVehicleText
-                        cei.InfoImageUrl1 = detectImg
-                        cei.SourceName = alarm.RegisteredText
+                        popupAlarm.InfoTitle1 = My.Resources.Resources.DisplayDetectedVehicleText
+                        popupAlarm.InfoImageUrl1 = detectImg
+                        popupAlarm.SourceName = alarm.RegisteredText
                     Case Constants.SystemType.Anomaly
-                        cei.InfoTitle1 = My.Resources.Resources.DisplayDetectedSceneText
-                        cei.InfoImageUrl1 = detectImg
+                        popupAlarm.InfoTitle1 = My.Resources.Resources.DisplayDetectedSceneText
+                        popupAlarm.InfoImageUrl1 = detectImg
                 End Select
                 ' The host SDK is created lazily on the UI thread if it does not exist yet, using
                 ' the plugin's vendor name and name joined by an underscore. Invoke blocks until
@@ -174,7 +174,7 @@ Public Class LiveEventResultViewModel
                                                                                             Dim plg As Plugin = New Plugin
                                                                                             Plugin.PluginSDK = New ASM300PluginSDK.PluginSDKAPI($"{plg.VendorName}_{plg.Name}", plg.VendorName)
                                                                                         End If
-                                                                                        Plugin.PluginSDK.PopupAlarm(cei)
+                                                                                        Plugin.PluginSDK.PopupAlarm(popupAlarm)
                                                                                     End Sub)
                 If Not _OldDetectedImageUrl.Equals(detectImg) Then
                     DeleteDetectTempFile()
