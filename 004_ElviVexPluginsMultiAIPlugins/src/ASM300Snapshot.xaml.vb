@@ -255,8 +255,7 @@ Public Class ASM300Snapshot
     Private Function GetImageFromArray(inputArray As Byte()) As System.Drawing.Image
         ' Not disposed: GDI+ needs the source stream open for the image's lifetime.
         Dim stream = New MemoryStream(inputArray)
-        Dim emp = System.Drawing.Image.FromStream(stream)
-        Return emp
+        Return System.Drawing.Image.FromStream(stream)
     End Function
 
     Private Function ConvertImageToBitmapImage(img As System.Drawing.Image) As BitmapImage
