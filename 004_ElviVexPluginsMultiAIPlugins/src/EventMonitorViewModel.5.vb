@@ -45,12 +45,12 @@ Partial Public Class EventMonitorViewModel
                 End If
 
                 If Not String.IsNullOrEmpty(_SearchSessionID) Then
-                    'ADD: Sleep a quite long time to make sure the backend can prepare data
+                    ' Waits 2 s so the server can prepare the results.
                     Thread.Sleep(2000)
                     Dim totalRs As Integer = 0
                     Dim alarmResultResponse = SearchResultAlarmRequest(token, New AlarmSearchResultRequest)
 
-                    'CHG: only counting registered face detection event
+                    ' Only registered face detection events are counted.
                     If alarmResultResponse IsNot Nothing AndAlso alarmResultResponse.StatusBody IsNot Nothing _
                         AndAlso "true".Equals(alarmResultResponse.StatusBody.Status) AndAlso alarmResultResponse.ResultBody IsNot Nothing Then
                         If IsOnlyFaceFiltered() Then
@@ -111,7 +111,6 @@ Partial Public Class EventMonitorViewModel
     End Function
 
 #Region "Search alarm request"
-    'CHG: Separated function, single responsibility
     Private Function SearchResultAlarmRequest(token As CancellationToken, request As AlarmSearchResultRequest, Optional scrollFlag As Boolean = False, Optional searchLatestSessionID As String = Nothing) As AlarmsResultResponse
         Try
             If token.IsCancellationRequested Then Return Nothing
@@ -126,7 +125,6 @@ Partial Public Class EventMonitorViewModel
                 End If
             End If
 
-            ''CHG: it will be better if supported 2 search session
             Dim sessionID As String = IIf(String.IsNullOrEmpty(searchLatestSessionID) = False, searchLatestSessionID, _SearchSessionID)
 
             Dim alarmResultResponse = RequestAPI.GetInstance.GetAlarmSearchResult(request, sessionID)
@@ -442,7 +440,7 @@ Partial Public Class EventMonitorViewModel
                 PastEventResultModel.ListCamera = GetFaceSupportedCamera()
                 For Each item In alarmSorted
                     If item.BitmapDetection IsNot Nothing Then
-                        TimelineItemVM = New TimeHeader() With {.Id = id, .DateItem = item.DateItem} 'CHG property DateItem to type DateTime
+                        TimelineItemVM = New TimeHeader() With {.Id = id, .DateItem = item.DateItem}
                         ' The slot of a header runs from the previous header's time to its own.
                         TimelineItemVM.DateTimeMin = If(PastEventResultModel.ListTimeHeader.Count > 0, PastEventResultModel.ListTimeHeader.Last().DateItem, Date.MinValue)
                         TimelineItemVM.DateTimeMax = item.DateItem

@@ -243,7 +243,6 @@ Partial Public Class LicensePlateEditControl
         ' After Freeze the bitmap is read-only and can be shared across threads.
         bitmapImg.Freeze()
         _CurrenRotation = rotation
-        'fix bug 27122
         base64ImageString = BaseViewModel.ToBase64String(BaseViewModel.BitmapToImageSource(BaseViewModel.BitmapFromSource(bitmapImg)), ImageFormat.Jpeg)
         ' The preview is the resized copy, while the base64 string above keeps the full-size
         ' image.

@@ -6,9 +6,6 @@ Imports System.Runtime.Serialization.Formatters.Binary
 
 
 ''' <summary>
-''' ##1) repository: CurrentSetting->GetMappingDataSerialize,SaveMappingData
-''' </summary>
-''' <summary>
 ''' Both properties are Shared, so they hold one process-wide state, and serializing an instance
 ''' of this class stores neither of them.
 ''' </summary>

@@ -94,7 +94,7 @@ Public Class VehiclewatchlistViewModel
             Return _WatchListName
         End Get
         Set(value As String)
-            ' Add condition to fix bug TFS-2892 Show Message Limit 64
+            ' Names longer than 64 characters show the limit message and are cut to 64.
             If Not String.IsNullOrEmpty(value) AndAlso value.Length > 64 Then
                 Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.Resources.PeopleWatchlistRemarkExceedMessage, My.Resources.Resources.MenuPluginSetup, Constants.MessageLayoutType.OKLayout), False, True)
                 value = value.Substring(0, 64)
