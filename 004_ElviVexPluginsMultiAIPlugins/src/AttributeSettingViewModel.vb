@@ -525,16 +525,16 @@ Public Class AttributeSettingViewModel
             ' Each of People, Vehicle and LPR needs at least one checked item besides the
             ' excluded one; "direction" alone does not count for People. The message names the
             ' excluded attribute. Face is not checked.
-            If Not PeopleAttributeSettings.Any(Function(x) CBool(x.IsChecked) AndAlso Not "direction".Equals(x.Name)) Then
+            If Not PeopleAttributeSettings.Any(Function(x) x.IsChecked AndAlso Not "direction".Equals(x.Name)) Then
                 Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.DisplayTextPeople, String.Empty, Constants.MessageLayoutType.OKLayout, $"{String.Format(My.Resources.AttributeSettingMessage, My.Resources.MovingDirectionText)}", True), False, True, 1.0)
                 Return False
             End If
-            If Not VehicleAttributeSettings.Any(Function(x) CBool(x.IsChecked) AndAlso Not "direction".Equals(x.Name)) Then
+            If Not VehicleAttributeSettings.Any(Function(x) x.IsChecked AndAlso Not "direction".Equals(x.Name)) Then
                 Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.VehicleWatchlistsTabTitle, String.Empty, Constants.MessageLayoutType.OKLayout, $"{String.Format(My.Resources.AttributeSettingMessage, My.Resources.MovingDirectionText)}", True), False, True, 1.0)
                 Return False
             End If
             ' For LPR the excluded item is "owner".
-            If Not LPRAttributeSettings.Any(Function(x) CBool(x.IsChecked) AndAlso Not "owner".Equals(x.Name)) Then
+            If Not LPRAttributeSettings.Any(Function(x) x.IsChecked AndAlso Not "owner".Equals(x.Name)) Then
                 Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.LPRTitle, String.Empty, Constants.MessageLayoutType.OKLayout, $"{String.Format(My.Resources.AttributeSettingMessage, My.Resources.OwnerLabel)}", True), False, True, 1.0)
                 Return False
             End If
@@ -618,7 +618,7 @@ Public Class AttributeSettingViewModel
             ' Guid.ToString() yields lowercase hyphenated text, so this literal must stay in
             ' that form to match. It must also equal the identifier removed and written back
             ' in SaveData.
-            Dim info As SettingInfo = settingInfos.FirstOrDefault(Function(x) x.SettingID.ToString() = "1a37bee0-ff50-4234-adf4-9ca5c7c607ab".ToString())
+            Dim info As SettingInfo = settingInfos.FirstOrDefault(Function(x) x.SettingID.ToString() = "1a37bee0-ff50-4234-adf4-9ca5c7c607ab")
             If info IsNot Nothing Then
                 AttributeSettings = JsonConvert.DeserializeObject(Of List(Of AttributeSettingItem))(info.CharData)
             End If
@@ -777,7 +777,7 @@ Public Class AttributeSettingViewModel
                 If allSettings IsNot Nothing And lstSetting IsNot Nothing Then
                     ' Drops the old entry for this identifier and appends the new one, keeping
                     ' every other stored attribute setting as it is.
-                    lstSetting = lstSetting.Where(Function(x) x.SettingID.ToString() <> "1a37bee0-ff50-4234-adf4-9ca5c7c607ab".ToString()).ToList()
+                    lstSetting = lstSetting.Where(Function(x) x.SettingID.ToString() <> "1a37bee0-ff50-4234-adf4-9ca5c7c607ab").ToList()
                     lstSetting.Add(New SettingInfo() With {
                         .SettingID = New Guid("1a37bee0-ff50-4234-adf4-9ca5c7c607ab"),
                         .PluginID = PluginDefinitions.PluginID,

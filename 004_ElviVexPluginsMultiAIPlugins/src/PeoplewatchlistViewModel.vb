@@ -993,7 +993,7 @@ Public Class PeoplewatchlistViewModel
                 ' Sent in UTC as "yyyy-MM-dd HH:mm" with en-US formatting, so the text does not
                 ' follow the user's culture. For example, 09:30 local time at UTC+7 is sent as
                 ' 02:30.
-                body.SectionPeople.ExpireDate = CDate(convertValueTime).ToUniversalTime().ToString("yyyy-MM-dd HH:mm", New System.Globalization.CultureInfo("en-US"))
+                body.SectionPeople.ExpireDate = convertValueTime.ToUniversalTime().ToString("yyyy-MM-dd HH:mm", New System.Globalization.CultureInfo("en-US"))
             End If
             body.SectionPeople.DeleteType = item.DeleteType
             body.SectionPeople.MatchingStatus = item.MatchingStatus

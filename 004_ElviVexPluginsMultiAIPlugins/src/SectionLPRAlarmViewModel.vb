@@ -74,33 +74,33 @@ Public Class SectionLPRAlarmViewModel
                                 ' Attributes whose setting is unchecked are not copied and keep
                                 ' their default values.
                                 If easyThirdPartyAttributeSettings.Any(Function(x) "countrystate".Equals(x.Name) AndAlso x.IsChecked) Then
-                                    CType(lprAlarmEventItem, LPRAlarmEventItem).CountryCode = item.CountryCode
-                                    CType(lprAlarmEventItem, LPRAlarmEventItem).StateCode = item.IssuingEntity
+                                    lprAlarmEventItem.CountryCode = item.CountryCode
+                                    lprAlarmEventItem.StateCode = item.IssuingEntity
                                 End If
 
                                 If easyThirdPartyAttributeSettings.Any(Function(x) "direction".Equals(x.Name) AndAlso x.IsChecked) Then
-                                    CType(lprAlarmEventItem, LPRAlarmEventItem).Diretion = item.Direction
+                                    lprAlarmEventItem.Diretion = item.Direction
                                 End If
 
                                 If easyThirdPartyAttributeSettings.Any(Function(x) "vehiclespeed".Equals(x.Name) AndAlso x.IsChecked) Then
-                                    CType(lprAlarmEventItem, LPRAlarmEventItem).Speed = item.Speed
+                                    lprAlarmEventItem.Speed = item.Speed
                                 End If
 
                                 If easyThirdPartyAttributeSettings.Any(Function(x) "vehicletype".Equals(x.Name) AndAlso x.IsChecked) Then
-                                    CType(lprAlarmEventItem, LPRAlarmEventItem).VehicleType = item.VehicleType
+                                    lprAlarmEventItem.VehicleType = item.VehicleType
                                 End If
 
                                 If easyThirdPartyAttributeSettings.Any(Function(x) "vehiclecolor".Equals(x.Name) AndAlso x.IsChecked) Then
-                                    CType(lprAlarmEventItem, LPRAlarmEventItem).VehicleColor = item.VehicleColor
+                                    lprAlarmEventItem.VehicleColor = item.VehicleColor
                                 End If
 
                                 If easyThirdPartyAttributeSettings.Any(Function(x) "brandmodel".Equals(x.Name) AndAlso x.IsChecked) Then
-                                    CType(lprAlarmEventItem, LPRAlarmEventItem).VehicleBrand = item.VehicleBrand
-                                    CType(lprAlarmEventItem, LPRAlarmEventItem).VehicleModel = item.VehicleModel
+                                    lprAlarmEventItem.VehicleBrand = item.VehicleBrand
+                                    lprAlarmEventItem.VehicleModel = item.VehicleModel
                                 End If
 
                                 ' DayNight is copied whatever the attribute settings are.
-                                CType(lprAlarmEventItem, LPRAlarmEventItem).DayNight = item.DayNight
+                                lprAlarmEventItem.DayNight = item.DayNight
 
 
                                 ' CDate parses with the current culture. If a date cannot be
@@ -108,7 +108,7 @@ Public Class SectionLPRAlarmViewModel
                                 ' Items already added stay in the list, but the cache and
                                 ' AIPluginViewModel.LPRAlarmEventItems are not updated.
                                 If Not String.IsNullOrEmpty(item.ExpireDate) Then
-                                    CType(lprAlarmEventItem, LPRAlarmEventItem).ExpiredDate = CDate(item.ExpireDate)
+                                    lprAlarmEventItem.ExpiredDate = CDate(item.ExpireDate)
                                 End If
 
                                 lprAlarmEventItem.ItemContentTooltips = GetDetaiLPRMatching(item, PluginConfigUtils.AIConnectionSetting.ServerName, easyThirdPartyAttributeSettings)

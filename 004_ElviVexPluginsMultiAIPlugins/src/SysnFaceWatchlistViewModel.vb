@@ -619,7 +619,7 @@ Public Class SysnFaceWatchlistViewModel
                             FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) Not String.IsNullOrEmpty(x.Age) AndAlso CInt(x.Age) >= CInt(SearchItem.AgeFromItem.TrimEnd("+"c)) AndAlso CInt(x.Age) <= CInt(SearchItem.AgeToItem)).ToList()
                         End If
                         If SearchItem.AgeToItem.Equals("100+") Then
-                            FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) Not String.IsNullOrEmpty(x.Age) AndAlso CInt(x.Age) >= CInt(100)).ToList()
+                            FaceRegisteredListFilter = ListFaceRegistered.Where(Function(x) Not String.IsNullOrEmpty(x.Age) AndAlso CInt(x.Age) >= 100).ToList()
                         End If
                     End If
 
