@@ -185,9 +185,9 @@ Public Class ASM300ImageAnalytic
         Dim dataPath = String.Empty
 
         If "EventMonitorPlugin" = Plugin.PluginName Then
-            dataPath = String.Format("{0}{1}", directoryPath.Replace(String.Format("{0}", "\SubPlugins\EventMonitorPlugin"), String.Empty), ColorSettingDataPath)
+            dataPath = String.Format("{0}{1}", directoryPath.Replace("\SubPlugins\EventMonitorPlugin", String.Empty), ColorSettingDataPath)
         ElseIf "RecordingSearchPlugin" = Plugin.PluginName Then
-            dataPath = String.Format("{0}{1}", directoryPath.Replace(String.Format("{0}", "\SubPlugins\RecordingSearchPlugin"), String.Empty), ColorSettingDataPath)
+            dataPath = String.Format("{0}{1}", directoryPath.Replace("\SubPlugins\RecordingSearchPlugin", String.Empty), ColorSettingDataPath)
         Else
             dataPath = String.Format("{0}{1}", directoryPath, ColorSettingDataPath)
         End If

@@ -25,11 +25,11 @@ Public Class ASMPluginSetting
 
         ' The name must match exactly. Any other plugin uses its own folder as it is.
         If (Plugin.PluginName = "EventMonitorPlugin") Then
-            _PluginSettingFilePath = String.Format("{0}{1}", dllPath.Replace(String.Format("{0}", "\SubPlugins\EventMonitorPlugin"), String.Empty), "\PluginData\PluginSetting.xml")
-            _PresetSettingFilePath = String.Format("{0}{1}", dllPath.Replace(String.Format("{0}", "\SubPlugins\EventMonitorPlugin"), String.Empty), "\PluginData\PresetSetting.xml")
+            _PluginSettingFilePath = String.Format("{0}{1}", dllPath.Replace("\SubPlugins\EventMonitorPlugin", String.Empty), "\PluginData\PluginSetting.xml")
+            _PresetSettingFilePath = String.Format("{0}{1}", dllPath.Replace("\SubPlugins\EventMonitorPlugin", String.Empty), "\PluginData\PresetSetting.xml")
         ElseIf (Plugin.PluginName = "RecordingSearchPlugin") Then
-            _PluginSettingFilePath = String.Format("{0}{1}", dllPath.Replace(String.Format("{0}", "\SubPlugins\RecordingSearchPlugin"), String.Empty), "\PluginData\PluginSetting.xml")
-            _PresetSettingFilePath = String.Format("{0}{1}", dllPath.Replace(String.Format("{0}", "\SubPlugins\RecordingSearchPlugin"), String.Empty), "\PluginData\PresetSetting.xml")
+            _PluginSettingFilePath = String.Format("{0}{1}", dllPath.Replace("\SubPlugins\RecordingSearchPlugin", String.Empty), "\PluginData\PluginSetting.xml")
+            _PresetSettingFilePath = String.Format("{0}{1}", dllPath.Replace("\SubPlugins\RecordingSearchPlugin", String.Empty), "\PluginData\PresetSetting.xml")
         Else
             _PluginSettingFilePath = String.Format("{0}{1}", dllPath, "\PluginData\PluginSetting.xml")
             _PresetSettingFilePath = String.Format("{0}{1}", dllPath, "\PluginData\PresetSetting.xml")

@@ -27,7 +27,7 @@ Public Class FaceAlarmViewModel
             faceAlarmItem.MatchingListId = alarmResponse.MatchingListID
             faceAlarmItem.ConfirmedStatus = alarmResponse.NotificationConfirmedFlag
             ' An empty similarity is shown as "-" rather than left blank.
-            faceAlarmItem.Similarity = IIf(String.IsNullOrEmpty(faceAlarmItem.Similarity), String.Format("{0}", "-"), faceAlarmItem.Similarity)
+            faceAlarmItem.Similarity = IIf(String.IsNullOrEmpty(faceAlarmItem.Similarity), "-", faceAlarmItem.Similarity)
             ' This first Comment assignment sets AllowUpdateAlarm to True without sending
             ' anything to the server. Only later assignments send an update.
             faceAlarmItem.Comment = alarmResponse.Comment

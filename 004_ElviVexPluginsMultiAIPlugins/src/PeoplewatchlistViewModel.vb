@@ -657,7 +657,7 @@ Public Class PeoplewatchlistViewModel
                 Case 0 'IsEnableMatching
                     PeopleItemSelected.MatchingStatus = IIf(_IsEnableMatching, "enable", "disable")
                 Case 1 'IsColorImageOnly
-                    PeopleItemSelected.DayNight = IIf(_IsColorImageOnly, String.Format("{0}", Constants.ColorImageOnlyParameter.monochrome.ToString), String.Format("{0}", Constants.ColorImageOnlyParameter.color.ToString))
+                    PeopleItemSelected.DayNight = IIf(_IsColorImageOnly, Constants.ColorImageOnlyParameter.monochrome.ToString(), Constants.ColorImageOnlyParameter.color.ToString())
                 Case 2 'AlarmSensitivityValue
                     PeopleItemSelected.Similarity = _AlarmSensitivityValue
                 Case 3 'IsCheckedExpiredDate

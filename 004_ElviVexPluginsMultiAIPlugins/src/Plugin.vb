@@ -55,9 +55,9 @@ Public Class Plugin
             ' For the two known roles the name equals PluginName. Any other value falls back to a
             ' fixed name.
             If PluginName = "RecordingSearchPlugin" Then
-                Return String.Format("{0}", "RecordingSearchPlugin")
+                Return "RecordingSearchPlugin"
             ElseIf PluginName = "EventMonitorPlugin" Then
-                Return String.Format("{0}", "EventMonitorPlugin")
+                Return "EventMonitorPlugin"
             End If
 
             Return "ActiveGuard"
@@ -115,9 +115,9 @@ Public Class Plugin
     Public ReadOnly Property ProductName As String Implements IASM300Plugin2.ProductName
         Get
             If PluginName = "RecordingSearchPlugin" Then
-                Return String.Format("{0}", "RecordingSearchPlugin")
+                Return "RecordingSearchPlugin"
             ElseIf PluginName = "EventMonitorPlugin" Then
-                Return String.Format("{0}", "EventMonitorPlugin")
+                Return "EventMonitorPlugin"
             End If
             Return "i-PRO Active Guard plug-in"
         End Get

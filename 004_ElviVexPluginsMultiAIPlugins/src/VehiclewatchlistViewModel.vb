@@ -572,7 +572,7 @@ Public Class VehiclewatchlistViewModel
                 Case Constants.WatchListPropertiesChange.Color
                     ' Checked means monochrome and unchecked means color. On load, any DayNight
                     ' other than the exact color text reads back as checked.
-                    VehicleItemSelected.DayNight = IIf(_IsColorImageOnly, String.Format("{0}", Constants.ColorImageOnlyParameter.monochrome.ToString), String.Format("{0}", Constants.ColorImageOnlyParameter.color.ToString))
+                    VehicleItemSelected.DayNight = IIf(_IsColorImageOnly, Constants.ColorImageOnlyParameter.monochrome.ToString(), Constants.ColorImageOnlyParameter.color.ToString())
                 Case Constants.WatchListPropertiesChange.Similarity
                     VehicleItemSelected.Similarity = _AlarmSensitivityValue
                 Case Constants.WatchListPropertiesChange.IsCheckExpiredDate
