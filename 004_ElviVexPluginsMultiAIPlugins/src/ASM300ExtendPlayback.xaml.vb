@@ -227,8 +227,7 @@ Partial Public Class ASM300ExtendPlayback
 
         Try
             If Not capability Is Nothing Then
-                Dim ret = capability.Contains(Constants.SystemType.PeopleCount.ToString.ToLower, StringComparer.OrdinalIgnoreCase)
-                Return ret
+                Return capability.Contains(Constants.SystemType.PeopleCount.ToString.ToLower, StringComparer.OrdinalIgnoreCase)
             End If
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod.Name)

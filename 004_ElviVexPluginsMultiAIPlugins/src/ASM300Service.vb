@@ -220,8 +220,7 @@ Public Class ASM300Service
             Dim data = PluginSDK.GetUserList()
             If data IsNot Nothing Then
                 ' UserId becomes the user name and AdminFlag becomes IsAdmin.
-                Dim users = data.Select(Function(c) New ASM300UserInfo(Nothing) With {.UserName = c.UserId, .IsAdmin = c.AdminFlag}).ToList
-                Return users
+                Return data.Select(Function(c) New ASM300UserInfo(Nothing) With {.UserName = c.UserId, .IsAdmin = c.AdminFlag}).ToList
             End If
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod.Name)

@@ -831,8 +831,7 @@ Public Class ASM300VideoPlayer
 
     Public Shared Function GetScreenFrom(window As Window) As System.Windows.Forms.Screen
         Dim windowInteropHelper = New Interop.WindowInteropHelper(window)
-        Dim screen = System.Windows.Forms.Screen.FromHandle(windowInteropHelper.Handle)
-        Return screen
+        Return System.Windows.Forms.Screen.FromHandle(windowInteropHelper.Handle)
     End Function
 
     ''' <summary>

@@ -136,8 +136,7 @@ Public Class AdminSetupViewModel
             savedSettings.AddRange(Me._PluginSetup.CreateSettings)
             savedSettings.AddRange(Me._UserManagement.CreateSettings)
 
-            Dim isSucess As Boolean = Await ASMPluginSetting.SaveSettingsAsync(savedSettings, False)
-            Return isSucess
+            Return Await ASMPluginSetting.SaveSettingsAsync(savedSettings, False)
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodInfo.GetCurrentMethod().Name)
         End Try

@@ -409,8 +409,7 @@ Public Class AlarmParam
         If parentGrid IsNot Nothing Then
             Dim playbackGrid As DockPanel = Utilities.FindChild(Of DockPanel)(parentGrid, "VideoWorkspaceGrid")
             If playbackGrid IsNot Nothing Then
-                Dim info As Rect = Utilities.GetAbsolutePlacement(playbackGrid, True)
-                Return info
+                Return Utilities.GetAbsolutePlacement(playbackGrid, True)
             End If
         End If
         Return Nothing

@@ -5,9 +5,7 @@ Public Class CameraLocationWindow
     ''' </summary>
     Public Shared Function CreateCameraLocation(ByVal m As Object) As System.Windows.Controls.UserControl
 
-        Dim temp = New VICameraLocationWindow()
-
-        Return temp
+        Return New VICameraLocationWindow()
 
     End Function
 

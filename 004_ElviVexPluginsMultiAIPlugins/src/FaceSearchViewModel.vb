@@ -295,8 +295,7 @@ Public Class FaceSearchViewModel
     Public Function ConvertBitmapToBase64(bmp As Bitmap) As String
         Using stream = New MemoryStream()
             bmp.Save(stream, ImageFormat.Jpeg)
-            Dim asBase64String As String = Convert.ToBase64String(stream.ToArray())
-            Return asBase64String
+            Return Convert.ToBase64String(stream.ToArray())
         End Using
     End Function
 

@@ -25,9 +25,7 @@ Imports System.Drawing
                     Return Nothing
                 End If
 
-                Dim img As Image = New Bitmap(New IO.MemoryStream(MapData))
-
-                Return img
+                Return New Bitmap(New IO.MemoryStream(MapData))
             Catch ex As Exception
                 Return Nothing
             End Try

@@ -94,8 +94,7 @@ Public Class LiveEventResultControl
     ''' current sort order.
     ''' </summary>
     Public Function GetCurrentViewData() As List(Of AlarmItemViewModel)
-        Dim currentData = Me.gridLiveResult.Items.OfType(Of AlarmItemViewModel)().ToList()
-        Return currentData
+        Return Me.gridLiveResult.Items.OfType(Of AlarmItemViewModel)().ToList()
     End Function
 
     Private Sub GetCurrentDatetime()

@@ -373,8 +373,7 @@ Public Class MapContainer
 
 
     Private Function GetMapCamera(facilityMapItem As FacilityMapItemInfo, startPoint As Point, ByRef itemSize As Size) As UIElement
-        Dim newItemBorder = GetBaseMapItem(facilityMapItem, startPoint, itemSize)
-        Return newItemBorder
+        Return GetBaseMapItem(facilityMapItem, startPoint, itemSize)
 
     End Function
 

@@ -744,8 +744,7 @@ Public Class PluginSetupViewModel
     ''' </summary>
     Private Function IsValidIPv4(ipv4 As String) As Boolean
         Dim hostServer As IPAddress = Nothing
-        Dim isValid As Boolean = IPAddress.TryParse(ipv4, hostServer)
-        Return isValid
+        Return IPAddress.TryParse(ipv4, hostServer)
     End Function
 
 
@@ -765,8 +764,7 @@ Public Class PluginSetupViewModel
         ' The whole name is 1 to 253 characters. It is either a single label of 1 to 63 letters,
         ' digits or hyphens that does not start or end with a hyphen, or dotted labels ending in a
         ' 2 to 63 letter top-level label. "ai-srv" and "ai.example" pass; "-ai" and "ai.123" fail.
-        Dim isValid As Boolean = Regex.IsMatch(domainNameInput.ToLower(), "(?=^.{1,253}$)(^(((?!-)[a-zA-Z0-9-]{1,63}(?<!-))|((?!-)[a-zA-Z0-9-]{1,63}(?<!-)\.)+[a-zA-Z]{2,63})$)")
-        Return isValid
+        Return Regex.IsMatch(domainNameInput.ToLower(), "(?=^.{1,253}$)(^(((?!-)[a-zA-Z0-9-]{1,63}(?<!-))|((?!-)[a-zA-Z0-9-]{1,63}(?<!-)\.)+[a-zA-Z]{2,63})$)")
     End Function
 
     ''' <summary>

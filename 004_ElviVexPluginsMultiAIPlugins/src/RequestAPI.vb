@@ -981,8 +981,7 @@ Public Class RequestAPI
 			Dim url As String = client.GetInterfaceUrl($"matchinglist/{section}/{"9999"}/{matchingListID}", True, False, "")
 			Dim responseContent As String = Await client.DeleteMethodAsync(url)
 			If Not String.IsNullOrEmpty(responseContent) Then
-				Dim matchingDeleteResponse As DeleteMatchingResponse = JsonConvert.DeserializeObject(Of DeleteMatchingResponse)(responseContent)
-				Return matchingDeleteResponse
+				Return JsonConvert.DeserializeObject(Of DeleteMatchingResponse)(responseContent)
 			End If
 		Catch ex As Exception
 			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
@@ -999,8 +998,7 @@ Public Class RequestAPI
 			itemRequest.SrvID = "9999"
 			Dim responseContent As String = Await client.PutMethodRequestAsync(url, itemRequest.ToJson())
 			If Not String.IsNullOrEmpty(responseContent) Then
-				Dim result As SetMatchingResponse = JsonConvert.DeserializeObject(Of SetMatchingResponse)(responseContent)
-				Return result
+				Return JsonConvert.DeserializeObject(Of SetMatchingResponse)(responseContent)
 			End If
 		Catch ex As Exception
 			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
@@ -1017,8 +1015,7 @@ Public Class RequestAPI
 			itemRequest.SrvID = "9999"
 			Dim responseContent As String = Await client.PostMethodRequestAsync(url, itemRequest.ToJson())
 			If Not String.IsNullOrEmpty(responseContent) Then
-				Dim result As SetMatchingResponse = JsonConvert.DeserializeObject(Of SetMatchingResponse)(responseContent)
-				Return result
+				Return JsonConvert.DeserializeObject(Of SetMatchingResponse)(responseContent)
 			End If
 		Catch ex As Exception
 			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
@@ -1033,8 +1030,7 @@ Public Class RequestAPI
 			Dim url As String = ClientAPI.GetInterfaceUrl("alarm/check", True, False, "v1.1")
 			Dim responseContent As String = Await ClientAPI.PostMethodRequestAsync(url, alarmActionRequest.ToJson())
 			If Not String.IsNullOrEmpty(responseContent) Then
-				Dim result As AlarmActionResponse = JsonConvert.DeserializeObject(Of AlarmActionResponse)(responseContent)
-				Return result
+				Return JsonConvert.DeserializeObject(Of AlarmActionResponse)(responseContent)
 			End If
 		Catch ex As Exception
 			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
@@ -1051,8 +1047,7 @@ Public Class RequestAPI
 			Dim cameraServerActionURL = $"{url}/{"ai/v1.1/notification"}"
 			Dim responseContent = Await client.PostMethodRequestAsync(cameraServerActionURL, alarmActionRequest.ToJson())
 			If Not String.IsNullOrEmpty(responseContent) Then
-				Dim result As AlarmNotificationResponse = JsonConvert.DeserializeObject(Of AlarmNotificationResponse)(responseContent)
-				Return result
+				Return JsonConvert.DeserializeObject(Of AlarmNotificationResponse)(responseContent)
 			End If
 		Catch ex As Exception
 			Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)

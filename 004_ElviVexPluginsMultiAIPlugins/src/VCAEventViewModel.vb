@@ -57,8 +57,7 @@ Public Class VCAEventViewModel
     End Function
 
     Private Shared Function CreateDetails(ByVal message As String) As String
-        Dim txtDetail = $"{My.Resources.VCAAnalyticRuleTitle}: {message}"
-        Return txtDetail
+        Return $"{My.Resources.VCAAnalyticRuleTitle}: {message}"
     End Function
 
 End Class
