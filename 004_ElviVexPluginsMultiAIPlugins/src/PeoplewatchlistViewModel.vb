@@ -142,7 +142,7 @@ Public Class PeoplewatchlistViewModel
         Set(value As Boolean)
             _IsEnableMatching = value
             OnPropertyChanged("IsEnableMatching")
-            SetPropertiesChangeForItemSelected(0)
+            SetPropertiesChangeForItemSelected(Constants.WatchListPropertiesChange.IsEnableMatching)
         End Set
     End Property
 
@@ -162,7 +162,7 @@ Public Class PeoplewatchlistViewModel
             End If
             _WatchListName = value
             OnPropertyChanged("WatchListName")
-            SetPropertiesChangeForItemSelected(8)
+            SetPropertiesChangeForItemSelected(Constants.WatchListPropertiesChange.WatchListName)
         End Set
     End Property
 
@@ -174,7 +174,7 @@ Public Class PeoplewatchlistViewModel
         Set(value As Boolean)
             _IsColorImageOnly = value
             OnPropertyChanged("IsColorImageOnly")
-            SetPropertiesChangeForItemSelected(1)
+            SetPropertiesChangeForItemSelected(Constants.WatchListPropertiesChange.Color)
         End Set
     End Property
 
@@ -189,7 +189,7 @@ Public Class PeoplewatchlistViewModel
         Set(value As Integer)
             _AlarmSensitivityValue = value
             OnPropertyChanged("AlarmSensitivityValue")
-            SetPropertiesChangeForItemSelected(2)
+            SetPropertiesChangeForItemSelected(Constants.WatchListPropertiesChange.Similarity)
         End Set
     End Property
 
@@ -208,7 +208,7 @@ Public Class PeoplewatchlistViewModel
                 End If
             End If
             OnPropertyChanged("IsCheckedExpiredDate")
-            SetPropertiesChangeForItemSelected(3)
+            SetPropertiesChangeForItemSelected(Constants.WatchListPropertiesChange.IsCheckExpiredDate)
         End Set
     End Property
 
@@ -223,7 +223,7 @@ Public Class PeoplewatchlistViewModel
         Set(value As DateTime?)
             _ExpiredDate = value
             OnPropertyChanged("ExpiredDate")
-            SetPropertiesChangeForItemSelected(4)
+            SetPropertiesChangeForItemSelected(Constants.WatchListPropertiesChange.ExpiredDate)
         End Set
     End Property
 
@@ -239,7 +239,7 @@ Public Class PeoplewatchlistViewModel
         Set(value As Boolean)
             _IsDisableMatching = value
             OnPropertyChanged("IsDisableMatching")
-            SetPropertiesChangeForItemSelected(5)
+            SetPropertiesChangeForItemSelected(Constants.WatchListPropertiesChange.IsDisableMatching)
         End Set
     End Property
 
@@ -251,7 +251,7 @@ Public Class PeoplewatchlistViewModel
         Set(value As Boolean)
             _IsDeleteRegistration = value
             OnPropertyChanged("IsDeleteRegistration")
-            SetPropertiesChangeForItemSelected(6)
+            SetPropertiesChangeForItemSelected(Constants.WatchListPropertiesChange.IsDeleteRegis)
         End Set
     End Property
 
@@ -293,7 +293,7 @@ Public Class PeoplewatchlistViewModel
             End If
             _Remarks = value
             OnPropertyChanged("Remarks")
-            SetPropertiesChangeForItemSelected(7)
+            SetPropertiesChangeForItemSelected(Constants.WatchListPropertiesChange.Remarks)
         End Set
     End Property
 
@@ -642,37 +642,37 @@ Public Class PeoplewatchlistViewModel
         End Try
     End Sub
     ''' <summary>
-    ''' Each setter passes its own code: 0 enable matching, 1 colour-only, 2 sensitivity, 3 expiry
-    ''' check, 4 expiry date, 5 disable matching, 6 delete registration, 7 remarks, 8 name. Codes 3
-    ''' to 6 also recompute DeleteType. The codes arrive as strings and are matched to the integer
-    ''' Case values through VB's implicit conversion.
+    ''' Each setter passes its own WatchListPropertiesChange member. IsCheckExpiredDate,
+    ''' ExpiredDate, IsDisableMatching and IsDeleteRegis also recompute DeleteType. The member
+    ''' arrives as its number in a string ("0" to "8") and is matched to the Case values through
+    ''' VB's implicit conversion.
     ''' </summary>
     Private Sub SetPropertiesChangeForItemSelected(properties As String)
         If PeopleItemSelected Is Nothing = False Then
             Dim isCheckDeleteType As Boolean = False
             Select Case properties
-                Case 8 'PeopleWatchlist name
+                Case Constants.WatchListPropertiesChange.WatchListName
                     PeopleItemSelected.MatchingListName = _WatchListName
                     PeopleItemSelected.PeopleWatchlistName = _WatchListName
-                Case 0 'IsEnableMatching
+                Case Constants.WatchListPropertiesChange.IsEnableMatching
                     PeopleItemSelected.MatchingStatus = IIf(_IsEnableMatching, "enable", "disable")
-                Case 1 'IsColorImageOnly
+                Case Constants.WatchListPropertiesChange.Color
                     PeopleItemSelected.DayNight = IIf(_IsColorImageOnly, Constants.ColorImageOnlyParameter.monochrome.ToString(), Constants.ColorImageOnlyParameter.color.ToString())
-                Case 2 'AlarmSensitivityValue
+                Case Constants.WatchListPropertiesChange.Similarity
                     PeopleItemSelected.Similarity = _AlarmSensitivityValue
-                Case 3 'IsCheckedExpiredDate
+                Case Constants.WatchListPropertiesChange.IsCheckExpiredDate
                     PeopleItemSelected.IsExpiredDateItem = _IsCheckedExpiredDate
                     isCheckDeleteType = True
-                Case 4 'ExpiredDate
+                Case Constants.WatchListPropertiesChange.ExpiredDate
                     PeopleItemSelected.ExpireDate = IIf(_ExpiredDate.HasValue = False, Nothing, _ExpiredDate)
                     isCheckDeleteType = True
-                Case 5 'IsDisableMatching 
+                Case Constants.WatchListPropertiesChange.IsDisableMatching
                     PeopleItemSelected.IsDisableMatchingItem = _IsDisableMatching
                     isCheckDeleteType = True
-                Case 6 'IsDeleteRegistration
+                Case Constants.WatchListPropertiesChange.IsDeleteRegis
                     PeopleItemSelected.IsDeleteRegistrationItem = _IsDeleteRegistration
                     isCheckDeleteType = True
-                Case 7 'remark
+                Case Constants.WatchListPropertiesChange.Remarks
                     PeopleItemSelected.Remarks = _Remarks
             End Select
             If isCheckDeleteType Then
