@@ -250,9 +250,9 @@ Partial Public Class EventMonitorViewModel
         ' Only PastEventTab opens the past-event tab (index 1); any other value opens the live
         ' tab (index 0).
         If Not String.IsNullOrEmpty(eventMonitor) AndAlso eventMonitor = Constants.EventMonitorTabSelected.PastEventTab Then
-            SelectedTab = 1
+            SelectedTab = Constants.EventMonitorTabSelected.PastEventTab
         Else
-            SelectedTab = 0
+            SelectedTab = Constants.EventMonitorTabSelected.LiveEventTab
         End If
 
         CameraServerItem = New CameraSearchViewModel()

@@ -20,9 +20,9 @@ Partial Public Class EventMonitorViewModel
         Try
             If IsInitializeModel Then
                 Select Case _SelectedTab
-                    Case 0
+                    Case Constants.EventMonitorTabSelected.LiveEventTab
                         IsFilterDataApplyChanged = True
-                    Case 1
+                    Case Constants.EventMonitorTabSelected.PastEventTab
                         IsFilterDataSearchChanged = True
                 End Select
             End If
@@ -122,7 +122,7 @@ Partial Public Class EventMonitorViewModel
             Select Case SelectedTab
                 ' The live tab checks the applied snapshot, not the setup the user is still
                 ' editing.
-                Case 0 'Live event
+                Case Constants.EventMonitorTabSelected.LiveEventTab
                     If CameraLiveModelApplied IsNot Nothing Then
                         Dim cameraItem = CameraLiveModelApplied.CameraInfoList.FirstOrDefault(Function(a) a.CameraId = cameraId)
                         If cameraItem IsNot Nothing AndAlso cameraItem.IsChecked.GetValueOrDefault() Then
@@ -135,7 +135,7 @@ Partial Public Class EventMonitorViewModel
                             End If
                         End If
                     End If
-                Case 1 'Past event
+                Case Constants.EventMonitorTabSelected.PastEventTab
                     If CameraServerItem IsNot Nothing Then
                         Dim cameraItem = CameraServerItem.CameraInfoList.FirstOrDefault(Function(a) a.CameraId = cameraId)
                         If cameraItem IsNot Nothing AndAlso cameraItem.IsChecked.GetValueOrDefault() Then
@@ -160,7 +160,7 @@ Partial Public Class EventMonitorViewModel
     Public Function ValidApplyFilterAlarm() As Boolean
         Try
             Select Case SelectedTab
-                Case 0
+                Case Constants.EventMonitorTabSelected.LiveEventTab
 
                     Dim validSystemAlarm = False
                     Dim noCamSelectMess = String.Empty
@@ -282,12 +282,12 @@ Partial Public Class EventMonitorViewModel
         Try
             Dim watchlistWindow As WatchlistSetupWindow = Nothing
             Select Case SelectedTab
-                Case 0 'Live Event
+                Case Constants.EventMonitorTabSelected.LiveEventTab
                     If CameraServerItemLiveModel IsNot Nothing Then
                         watchlistWindow = New WatchlistSetupWindow(HasFacewatchlistPermission, HasPeoplewatchlistPermission, HasVehiclewatchlistPermission, rectPosition, Constants.PluginWorkspaceType.EventMonitor)
                         watchlistWindow.CreateTabItemControl(CameraServerItemLiveModel)
                     End If
-                Case 1 'pass Event
+                Case Constants.EventMonitorTabSelected.PastEventTab
                     If CameraServerItem IsNot Nothing Then
                         watchlistWindow = New WatchlistSetupWindow(HasFacewatchlistPermission, HasPeoplewatchlistPermission, HasVehiclewatchlistPermission, rectPosition, Constants.PluginWorkspaceType.EventMonitor)
                         watchlistWindow.CreateTabItemControl(CameraServerItem)

@@ -288,7 +288,7 @@ Partial Public Class EventMonitorViewModel
             ' its cameras only. Occupancy has no criteria step here, so it always carries cameras
             ' only.
             Select Case SelectedTab
-                Case 1
+                Case Constants.EventMonitorTabSelected.PastEventTab
                     If request.SectionFace IsNot Nothing Then
                         CreateFaceSearchRequest(request.SectionFace)
                     End If

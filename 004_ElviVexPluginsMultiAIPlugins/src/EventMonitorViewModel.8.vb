@@ -136,7 +136,7 @@ Partial Public Class EventMonitorViewModel
             ' Tab 0 reads the live camera list and tab 1 reads CameraServerItem. Any other tab
             ' gives an empty list.
             Select Case SelectedTab
-                Case 0
+                Case Constants.EventMonitorTabSelected.LiveEventTab
                     For Each cameraItem As CameraViewModel In CameraServerItemLiveModel.CameraInfoList
                         ' A camera counts only if SupportedCameraList has this system type
                         ' and that entry's IsCheckedSupported is not False. Duplicates are not
@@ -164,7 +164,7 @@ Partial Public Class EventMonitorViewModel
                             End If
                         End If
                     Next
-                Case 1
+                Case Constants.EventMonitorTabSelected.PastEventTab
                     If CameraServerItem IsNot Nothing AndAlso CameraServerItem.CameraInfoList IsNot Nothing Then
                         For Each cameraItem As CameraViewModel In CameraServerItem.CameraInfoList
                             Dim supportedCameraItem As SupportedCameraItem = CameraServerItem.SupportedCameraList.FirstOrDefault(Function(itemSupported) itemSupported.SupportedValue.Equals(systemType.ToString.ToLower()))
