@@ -595,7 +595,7 @@ Public Class SectionFaceAlarmViewModel
             ' tab 0 (picture). Setting the tab also raises OnHandleFilterEvent.
             Me.SelectedFaceAlarmTab = IIf(presetData.FacePreset.ItemSelectList.Count > 0, 1, 0)
             Select Case Me.SelectedFaceAlarmTab
-                Case 0
+                Case SectionFaceAlarmTab.WatchlistAlarmTab
                     Me.IsDisplayFacePicture = True
                     Me.IsDisplayFaceCategory = False
                     If presetData.FacePreset.MatchingListId IsNot Nothing Then
@@ -621,7 +621,7 @@ Public Class SectionFaceAlarmViewModel
                         End If
                         WatchlistItem.MatchingListId = String.Empty
                     End If
-                Case 1
+                Case SectionFaceAlarmTab.GeneralAlarmTab
                     Me.IsDisplayFacePicture = False
                     Me.IsDisplayFaceCategory = True
                     If presetData.FacePreset.ItemSelectList IsNot Nothing AndAlso presetData.FacePreset.ItemSelectList.Count > 0 Then

@@ -395,11 +395,11 @@ Partial Public Class EventMonitorViewModel
                 Dim AlarmControlSelectedIndex As Integer = -1
                 GetFaceControlTabSelected(AlarmControlSelectedIndex)
                 Select Case AlarmControlSelectedIndex
-                    Case 0 ' WatchlistAlarm
+                    Case SectionFaceAlarmTab.WatchlistAlarmTab
                         If FacePastEventModel.WatchlistItem IsNot Nothing AndAlso Not String.IsNullOrEmpty(FacePastEventModel.WatchlistItem.MatchingListId) Then
                             request.MatchingListID = FacePastEventModel.WatchlistItem.MatchingListId
                         End If
-                    Case 1 ' Event Alarm
+                    Case SectionFaceAlarmTab.GeneralAlarmTab
                         Dim listEvent As List(Of String) = New List(Of String)
                         ' AlarmType is already set at this point, so a null AlarmEventList
                         ' leaves a request with "listed-alarm" and no category once the

@@ -50,7 +50,7 @@ Partial Public Class EventMonitorViewModel
                 ' Tab 0 summarizes the watchlist match as an image, and tab 1 lists the checked
                 ' face alarm events. Other tab values add only the on line.
                 Select Case FacePastEventModel.SelectedFaceAlarmTab
-                    Case 0
+                    Case SectionFaceAlarmTab.WatchlistAlarmTab
                         If FacePastEventModel.WatchlistItem IsNot Nothing _
                             AndAlso Not String.IsNullOrEmpty(FacePastEventModel.WatchlistItem.MatchingListId) Then
                             Dim imgHtmlFormat As String = "<img src=""{0}"" width=""120"" height=""120"">"
@@ -85,7 +85,7 @@ Partial Public Class EventMonitorViewModel
 
                             listInfo.Add(String.Format(imgHtmlFormat, strImageMatchingItem))
                         End If
-                    Case 1
+                    Case SectionFaceAlarmTab.GeneralAlarmTab
                         Dim lstTypes As New List(Of String)
                         For Each item As AlarmEventItem In FacePastEventModel.AlarmEventList
                             If item.IsCheckedEvent Then

@@ -50,7 +50,7 @@ Partial Public Class SectionFaceAlarmControl : Inherits System.Windows.Controls.
                     .IsDisplayFaceCategory = False
                     ' Set before OpenFaceFilterPopup, which picks size, title and body from this
                     ' value.
-                    .SelectedFaceAlarmTab = 0
+                    .SelectedFaceAlarmTab = SectionFaceAlarmTab.WatchlistAlarmTab
 
                     ' The active tab is drawn in #4DA69A and the other in white. The constructor
                     ' uses the watchlist colours to match the default tab 0.
@@ -71,7 +71,7 @@ Partial Public Class SectionFaceAlarmControl : Inherits System.Windows.Controls.
                 With CType(Me.DataContext, SectionFaceAlarmViewModel)
                     .IsDisplayFacePicture = False
                     .IsDisplayFaceCategory = True
-                    .SelectedFaceAlarmTab = 1
+                    .SelectedFaceAlarmTab = SectionFaceAlarmTab.GeneralAlarmTab
 
                     btnFaceWatchlist.Foreground = New BrushConverter().ConvertFrom("#FFFFFF")
                     btnFaceCategory.Foreground = New BrushConverter().ConvertFrom("#4DA69A")
@@ -109,7 +109,7 @@ Partial Public Class SectionFaceAlarmControl : Inherits System.Windows.Controls.
                 End If
 
                 Select Case _viewModel.SelectedFaceAlarmTab
-                    Case 0
+                    Case SectionFaceAlarmTab.WatchlistAlarmTab
                         ' Width stays auto-sized. Height is set again to 463 by
                         ' UpdateBorderBushColor below.
                         FaceDetectionPopup.Width = Double.NaN
@@ -126,7 +126,7 @@ Partial Public Class SectionFaceAlarmControl : Inherits System.Windows.Controls.
                             _viewModel.ConditionSearchModel.RefreshFaceCategoryList()
                             FaceRegisteredControl.SearchFaceRegistered(True)
                         End If
-                    Case 1
+                    Case SectionFaceAlarmTab.GeneralAlarmTab
                         _viewModel.IsBodyContentWatchlist = False
                         _viewModel.IsBodyContentCategoryType = True
                         ' Height is set again from IsBodyContentCategoryType in
@@ -179,7 +179,7 @@ Partial Public Class SectionFaceAlarmControl : Inherits System.Windows.Controls.
 
             FaceDetectionPopup.Height = _popupHeight
             svFaceRegisteredControl.Height = _popupHeight
-            If _viewModel.SelectedFaceAlarmTab = 0 Then
+            If _viewModel.SelectedFaceAlarmTab = SectionFaceAlarmTab.WatchlistAlarmTab Then
                 FaceCategoryList.Height = FaceDetectionPopup.Height - 110
             Else
                 FaceCategoryList.Height = FaceDetectionPopup.Height - 80
