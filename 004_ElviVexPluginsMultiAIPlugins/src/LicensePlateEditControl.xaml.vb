@@ -187,7 +187,7 @@ Partial Public Class LicensePlateEditControl
                     _ViewModel.IsLoadingPhoto = False
                     ' Rotation 0 loads the file as stored. Passing the property ByRef writes the
                     ' full-size base64 string back into Base64Image.
-                    _ViewModel.PreviewImage = LoadImageFile(filename, CInt(0), imageCanvas, _ViewModel.Base64Image)
+                    _ViewModel.PreviewImage = LoadImageFile(filename, Rotation.Rotate0, imageCanvas, _ViewModel.Base64Image)
                     SelectedImage.Visibility = Windows.Visibility.Visible
                     spUploadFile.Visibility = Windows.Visibility.Collapsed
                     ' Collapses the selection rectangle to zero size at the canvas origin for the
@@ -219,7 +219,7 @@ Partial Public Class LicensePlateEditControl
                 _ViewModel.IsLoadingPhoto = True
                 If (_ViewModel IsNot Nothing) Then
                     _ViewModel.IsLoadingPhoto = False
-                    _ViewModel.PreviewImage = LoadImageFile(fileChosen.FileName, CInt(0), imageCanvas, _ViewModel.Base64Image)
+                    _ViewModel.PreviewImage = LoadImageFile(fileChosen.FileName, Rotation.Rotate0, imageCanvas, _ViewModel.Base64Image)
                     SelectedImage.Visibility = Windows.Visibility.Visible
                     spUploadFile.Visibility = Windows.Visibility.Collapsed
                 End If
