@@ -36,7 +36,7 @@ Public Class HttpWebRequestV2
         req.CachePolicy = New RequestCachePolicy(RequestCacheLevel.BypassCache)
         ' Value is in milliseconds, so 10000 ms is 10 s. GetResponse throws a WebException
         ' when this runs out.
-        req.Timeout = 10000 '10s
+        req.Timeout = AppConstant.RequestTimeOut
         req.Credentials = CredentialCache.DefaultNetworkCredentials
 
         Return req
