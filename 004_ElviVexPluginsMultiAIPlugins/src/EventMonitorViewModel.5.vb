@@ -162,7 +162,7 @@ Partial Public Class EventMonitorViewModel
                 ' Each failed attempt waits 2 seconds and recurses. The third failure shows the
                 ' timeout message, resets the counter and returns the failing response.
                 _RetryTime = _RetryTime + 1
-                If _RetryTime = 3 Then
+                If _RetryTime = AppConstant.SearchRetryTime Then
                     Application.Current.Dispatcher.Invoke(Sub()
                                                               Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.SearchCommandTimeoutMessage, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1)
                                                           End Sub)
