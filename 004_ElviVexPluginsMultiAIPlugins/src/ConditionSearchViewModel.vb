@@ -211,7 +211,7 @@ Public Class ConditionSearchViewModel
     ''' </summary>
     Public Function CreateFaceRegisteredRequest() As GetMatchingRequest
         Dim request As New GetMatchingRequest()
-        request.SrvId = "9999"
+        request.SrvId = AppConstant.AIServerID
         request.SectionFace = New SectionFaceGetRequest()
         request.SectionFace.SearchType = "list"
         request.SectionFace.Cond = New List(Of SectionFaceItemGetRequest)()
@@ -355,7 +355,7 @@ Public Class ConditionSearchViewModel
     ''' <summary>The categories of all registered faces, plus those added since.</summary>
     Public Sub RefreshFaceCategoryList()
         Try
-            Dim request As New GetMatchingRequest() With {.SrvId = "9999", .SectionFace = New SectionFaceGetRequest() With {.SearchType = "list", .Cond = New List(Of SectionFaceItemGetRequest)()}}
+            Dim request As New GetMatchingRequest() With {.SrvId = AppConstant.AIServerID, .SectionFace = New SectionFaceGetRequest() With {.SearchType = "list", .Cond = New List(Of SectionFaceItemGetRequest)()}}
             Dim response As SectionFaceGetResponse = ReadFaceRegistered(request, ClientToSysnFace)
             If response IsNot Nothing AndAlso response.ResultBody IsNot Nothing AndAlso response.ResultBody.MatchingList IsNot Nothing Then
                 For Each category As String In response.ResultBody.MatchingList.Select(Function(x) x.Category).Where(Function(x) Not String.IsNullOrEmpty(x)).Distinct()
@@ -376,7 +376,7 @@ Public Class ConditionSearchViewModel
     ''' <summary>Reads one face again after it was saved: the shown entry is replaced, or a new one added first.</summary>
     Public Sub GetFaceRegisteredByMatchingId(matchingListId As String)
         Try
-            Dim request As New GetMatchingRequest() With {.SrvId = "9999", .SectionFace = New SectionFaceGetRequest() With {.SearchType = "list", .Cond = New List(Of SectionFaceItemGetRequest)()}}
+            Dim request As New GetMatchingRequest() With {.SrvId = AppConstant.AIServerID, .SectionFace = New SectionFaceGetRequest() With {.SearchType = "list", .Cond = New List(Of SectionFaceItemGetRequest)()}}
             request.SectionFace.Cond.Add(New SectionFaceItemGetRequest() With {.ColumnSearch = "matching_list_id", .Comp = "equal", .OptionSearch = "and", .Value = matchingListId})
             Dim response As SectionFaceGetResponse = ReadFaceRegistered(request, ClientToSysnFace)
             If response Is Nothing OrElse response.ResultBody Is Nothing OrElse response.ResultBody.MatchingList Is Nothing OrElse response.ResultBody.MatchingList.Count = 0 Then

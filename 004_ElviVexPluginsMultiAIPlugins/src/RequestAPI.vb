@@ -299,7 +299,7 @@ Public Class RequestAPI
 			queryURL.Append(ClientAPI.GetInterfaceUrl("cameras/info", True, False, ""))
 			' This overload always sends srv_id=9999. The client overload below builds the filter
 			' from itemRequest.SrvId instead.
-			queryURL.Append("?srv_id=9999")
+			queryURL.Append("?srv_id=" & AppConstant.AIServerID)
 			Dim responseContent As String = ClientAPI.GetMethodWithQueryParameter(queryURL.ToString())
 			If Not String.IsNullOrEmpty(responseContent) Then
 				Dim result As CameraInfoResponse = JsonConvert.DeserializeObject(Of CameraInfoResponse)(responseContent)
@@ -507,7 +507,7 @@ Public Class RequestAPI
 			itemRequest.SectionPeople = New SectionPeopleGetRequest()
 
 			Dim url As String = client.GetInterfaceUrl("matchinglist/list", True, False, "")
-			itemRequest.SrvId = "9999"
+			itemRequest.SrvId = AppConstant.AIServerID
 			Dim responseContent As String = client.PostMethodWithBodyRequest(url, itemRequest.ToJson())
 			Utilities.HasInternalServerError = False
 			If responseContent.Contains("S0001") Then
@@ -536,7 +536,7 @@ Public Class RequestAPI
 			' caller's request object is changed.
 			itemRequest.SectionVehicle = New SectionVehicleGetRequest()
 			Dim url As String = client.GetInterfaceUrl("matchinglist/list", True, False, "")
-			itemRequest.SrvId = "9999"
+			itemRequest.SrvId = AppConstant.AIServerID
 			Dim responseContent As String = client.PostMethodWithBodyRequest(url, itemRequest.ToJson())
 			Utilities.HasInternalServerError = False
 			If responseContent.Contains("S0001") Then
@@ -567,7 +567,7 @@ Public Class RequestAPI
 			End If
 			itemRequest.SectionLPR = New SectionLPRGetRequest()
 			Dim url As String = client.GetInterfaceUrl("matchinglist/list", True, False, "")
-			itemRequest.SrvId = "9999"
+			itemRequest.SrvId = AppConstant.AIServerID
 			Dim responseContent As String = client.PostMethodWithBodyRequest(url, itemRequest.ToJson())
 			Utilities.HasInternalServerError = False
 			If responseContent.Contains("S0001") Then
@@ -595,7 +595,7 @@ Public Class RequestAPI
 
 			Dim url As String = ClientAPI.GetInterfaceUrl("matchinglist/list", True, False, "")
 			' This overwrites the caller's SrvId, so every list query targets server id 9999.
-			itemRequest.SrvId = "9999"
+			itemRequest.SrvId = AppConstant.AIServerID
 			Dim responseContent As String = ClientAPI.PostMethodWithBodyRequest(url, itemRequest.ToJson())
 			Utilities.HasInternalServerError = False
 			If responseContent.Contains("S0001") Then
@@ -619,7 +619,7 @@ Public Class RequestAPI
 		Try
 			' The server id in the path is always 9999. For example, section "face" with id "12"
 			' gives "matchinglist/face/9999/12".
-			Dim url As String = ClientAPI.GetInterfaceUrl($"matchinglist/{section}/{"9999"}/{matchingListID}", True, False, "")
+			Dim url As String = ClientAPI.GetInterfaceUrl($"matchinglist/{section}/{AppConstant.AIServerID}/{matchingListID}", True, False, "")
 			Dim responseContent As String = ClientAPI.DeleteMethodWithQueryParameter(url)
 			If Not String.IsNullOrEmpty(responseContent) Then
 				Dim result As DeleteMatchingResponse = JsonConvert.DeserializeObject(Of DeleteMatchingResponse)(responseContent)
@@ -644,7 +644,7 @@ Public Class RequestAPI
 			If client Is Nothing Then
 				client = ClientAPI
 			End If
-			Dim url As String = client.GetInterfaceUrl($"matchinglist/{section}/{"9999"}/{matchingListID}", True, False, "")
+			Dim url As String = client.GetInterfaceUrl($"matchinglist/{section}/{AppConstant.AIServerID}/{matchingListID}", True, False, "")
 			Dim responseContent As String = client.DeleteMethodWithQueryParameter(url)
 			If Not String.IsNullOrEmpty(responseContent) Then
 				Dim result As DeleteMatchingResponse = JsonConvert.DeserializeObject(Of DeleteMatchingResponse)(responseContent)
@@ -668,7 +668,7 @@ Public Class RequestAPI
 		Try
 			Dim url As String = ClientAPI.GetInterfaceUrl($"matchinglist/{matchingListID}", True, False, "")
 			' This overwrites the caller's SrvID before the request is serialized.
-			itemRequest.SrvID = "9999"
+			itemRequest.SrvID = AppConstant.AIServerID
 			Dim responseContent As String = ClientAPI.PutMethodWithBodyRequest(url, itemRequest.ToJson())
 			If Not String.IsNullOrEmpty(responseContent) Then
 				Dim result As SetMatchingResponse = JsonConvert.DeserializeObject(Of SetMatchingResponse)(responseContent)
@@ -686,7 +686,7 @@ Public Class RequestAPI
 	Public Function SetMatchingList(itemRequest As SetMatchingRequest) As SetMatchingResponse
 		Try
 			Dim url As String = ClientAPI.GetInterfaceUrl("matchinglist", True, False, "")
-			itemRequest.SrvID = "9999"
+			itemRequest.SrvID = AppConstant.AIServerID
 			Dim responseContent As String = ClientAPI.PostMethodWithBodyRequest(url, itemRequest.ToJson())
 			If Not String.IsNullOrEmpty(responseContent) Then
 				Dim result As SetMatchingResponse = JsonConvert.DeserializeObject(Of SetMatchingResponse)(responseContent)
@@ -924,7 +924,7 @@ Public Class RequestAPI
 			End If
 
 			Dim url As String = client.GetInterfaceUrl("matchinglist/list", True, False, "")
-			request.SrvId = "9999"
+			request.SrvId = AppConstant.AIServerID
 			Dim responseContent As String = client.PostMethodWithBodyRequest(url, request.ToJson())
 			If Not String.IsNullOrEmpty(responseContent) Then
 				Dim result As SectionFaceGetResponse = JsonConvert.DeserializeObject(Of SectionFaceGetResponse)(responseContent)
@@ -952,7 +952,7 @@ Public Class RequestAPI
 			End If
 
 			Dim url As String = client.GetInterfaceUrl("matchinglist/list", True, False, "")
-			itemRequest.SrvId = "9999"
+			itemRequest.SrvId = AppConstant.AIServerID
 			Dim responseContent As String = client.PostMethodWithBodyRequest(url, itemRequest.ToJson())
 			Utilities.HasInternalServerError = False
 			If responseContent.Contains("S0001") Then
@@ -978,7 +978,7 @@ Public Class RequestAPI
 	''' </summary>
 	Public Shared Async Function DeleteMatchingListAsync(client As DefaultClientApi, section As String, matchingListID As String) As Task(Of DeleteMatchingResponse)
 		Try
-			Dim url As String = client.GetInterfaceUrl($"matchinglist/{section}/{"9999"}/{matchingListID}", True, False, "")
+			Dim url As String = client.GetInterfaceUrl($"matchinglist/{section}/{AppConstant.AIServerID}/{matchingListID}", True, False, "")
 			Dim responseContent As String = Await client.DeleteMethodAsync(url)
 			If Not String.IsNullOrEmpty(responseContent) Then
 				Return JsonConvert.DeserializeObject(Of DeleteMatchingResponse)(responseContent)
@@ -995,7 +995,7 @@ Public Class RequestAPI
 	Public Shared Async Function UpdateMatchingListAsync(client As DefaultClientApi, itemRequest As SetMatchingRequest, matchingListID As String) As Task(Of SetMatchingResponse)
 		Try
 			Dim url As String = client.GetInterfaceUrl($"matchinglist/{matchingListID}", True, False, "")
-			itemRequest.SrvID = "9999"
+			itemRequest.SrvID = AppConstant.AIServerID
 			Dim responseContent As String = Await client.PutMethodRequestAsync(url, itemRequest.ToJson())
 			If Not String.IsNullOrEmpty(responseContent) Then
 				Return JsonConvert.DeserializeObject(Of SetMatchingResponse)(responseContent)
@@ -1012,7 +1012,7 @@ Public Class RequestAPI
 	Public Shared Async Function SetMatchingListAsync(client As DefaultClientApi, itemRequest As SetMatchingRequest) As Task(Of SetMatchingResponse)
 		Try
 			Dim url As String = client.GetInterfaceUrl("matchinglist", True, False, "")
-			itemRequest.SrvID = "9999"
+			itemRequest.SrvID = AppConstant.AIServerID
 			Dim responseContent As String = Await client.PostMethodRequestAsync(url, itemRequest.ToJson())
 			If Not String.IsNullOrEmpty(responseContent) Then
 				Return JsonConvert.DeserializeObject(Of SetMatchingResponse)(responseContent)
