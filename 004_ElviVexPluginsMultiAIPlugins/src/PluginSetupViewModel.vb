@@ -54,7 +54,7 @@ Public Class PluginSetupViewModel
         Get
             ' The getter falls back to 8090 while the field is Nothing, and the field itself stays
             ' Nothing. The same default is used when building the test URL.
-            Return If(_AIPortHttp, "8090")
+            Return If(_AIPortHttp, AppConstant.DefaultPortHttp)
         End Get
         Set
             _AIPortHttp = Value
@@ -65,7 +65,7 @@ Public Class PluginSetupViewModel
     Private _AIPortHttps As String
     Public Property AIPortHttps() As String
         Get
-            Return If(_AIPortHttps, "8091")
+            Return If(_AIPortHttps, AppConstant.DefaultPortHttps)
         End Get
         Set
             _AIPortHttps = Value
@@ -1001,7 +1001,7 @@ Public Class PluginSetupViewModel
 
 
             protocolAI = If(serverItem.HttpCheck, "http", "https")
-            portAI = If(serverItem.HttpCheck, If(serverItem.HttpPort, "8090"), If(serverItem.HttpsPort, "8091"))
+            portAI = If(serverItem.HttpCheck, If(serverItem.HttpPort, AppConstant.DefaultPortHttp), If(serverItem.HttpsPort, AppConstant.DefaultPortHttps))
 
             url.Append($"V{aiVersion}".ToLower() & "/servers/info")
             Dim result As ServerItemResult = GetWebAccessLink(url.ToString(), serverItem)
@@ -1418,8 +1418,8 @@ Public Class PluginSetupViewModel
             server.ServerName = newServerName
             server.IPAddress = String.Empty
             server.IsRecorderServer = False
-            server.HttpPort = "8090"
-            server.HttpsPort = "8091"
+            server.HttpPort = AppConstant.DefaultPortHttp
+            server.HttpsPort = AppConstant.DefaultPortHttps
             server.HttpCheck = True
             server.HttpsCheck = False
             server.Username = String.Empty
@@ -1467,7 +1467,7 @@ Public Class PluginSetupViewModel
         Dim testResult As TestServerResult = New TestServerResult()
         Try
             Dim protocolAI = If(serverItem.HttpCheck, "http", "https")
-            Dim portAI = If(serverItem.HttpCheck, If(serverItem.HttpPort, "8090"), If(serverItem.HttpsPort, "8091"))
+            Dim portAI = If(serverItem.HttpCheck, If(serverItem.HttpPort, AppConstant.DefaultPortHttp), If(serverItem.HttpsPort, AppConstant.DefaultPortHttps))
             ' The base URL ending in "/ai/" is kept in the result so UpdateServerConnectionData
             ' can append the versioned servers/info path.
             Dim hostAI As IPAddress = Nothing
