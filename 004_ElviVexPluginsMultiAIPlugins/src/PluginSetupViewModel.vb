@@ -278,7 +278,7 @@ Public Class PluginSetupViewModel
             ServerConnectionItemChanged(Constants.SetupType.AIIPAddress)
         End Set
     End Property
-    Private _RecorderPortHttp As String = "80"
+    Private _RecorderPortHttp As String = AppConstant.DefaultRecorderPortHttp
     Public Property RecorderPortHttp() As String
         Get
             Return _RecorderPortHttp
@@ -289,7 +289,7 @@ Public Class PluginSetupViewModel
             ServerConnectionItemChanged(Constants.SetupType.AIPortHttp)
         End Set
     End Property
-    Private _RecorderPortHttps As String = "443"
+    Private _RecorderPortHttps As String = AppConstant.DefaultRecorderPortHttps
     Public Property RecorderPortHttps() As String
         Get
             Return _RecorderPortHttps
@@ -554,8 +554,8 @@ Public Class PluginSetupViewModel
         With RecoderServerItemSelected
             .ServerName = "Recorder server"
             .IPAddress = String.Empty
-            .HttpPort = "80"
-            .HttpsPort = "443"
+            .HttpPort = AppConstant.DefaultRecorderPortHttp
+            .HttpsPort = AppConstant.DefaultRecorderPortHttps
             .IsRecorderServer = True
             .HttpCheck = True
             .HttpsCheck = False
