@@ -134,10 +134,10 @@ Partial Public Class EventMonitorViewModel
             If alarmResultResponse IsNot Nothing AndAlso alarmResultResponse.StatusBody IsNot Nothing AndAlso alarmResultResponse.StatusBody.Details IsNot Nothing Then
                 For Each item In alarmResultResponse.StatusBody.Details
                     Select Case item.Code
-                        Case "00002" 'Parameter is missing
+                        Case AppConstant.ResponseCode00002 'Parameter is missing
                             hasError = True
                             Exit For
-                        Case "00003" 'Wrong format date parameter
+                        Case AppConstant.ResponseCode00003 'Wrong format date parameter
                             hasError = True
                             Exit For
                         Case "S0001"

@@ -1051,10 +1051,10 @@ Public Class RecordingSearchControl
                 For Each item As ItemDetails In result.StatusBody.Details
                     Select Case item.Code
                         ' Codes "00002" and "00003" both lead to the sleep-and-retry path below.
-                        Case "00002"
+                        Case AppConstant.ResponseCode00002
                             sessionUpperLimit = True
                             Exit For
-                        Case "00003"
+                        Case AppConstant.ResponseCode00003
                             sessionUpperLimit = True
                             Exit For
                         ' "S0001" with this message only raises _SessionHasExceedLitmit.

@@ -82,10 +82,10 @@ Public Class ResponseWrapper
             If Result IsNot Nothing AndAlso Result.StatusBody IsNot Nothing AndAlso Result.StatusBody.Details IsNot Nothing Then
                 For Each item As ItemDetails In Result.StatusBody.Details
                     Select Case item.Code
-                        Case "00002"
+                        Case AppConstant.ResponseCode00002
                             isRetry = True
                             Exit For
-                        Case "00003"
+                        Case AppConstant.ResponseCode00003
                             isRetry = True
                             Exit For
                     End Select
@@ -224,10 +224,10 @@ Public Class ResponseWrapper
             If Result IsNot Nothing AndAlso Result.StatusBody IsNot Nothing AndAlso Result.StatusBody.Details IsNot Nothing Then
                 For Each item As ItemDetails In Result.StatusBody.Details
                     Select Case item.Code
-                        Case "00002"
+                        Case AppConstant.ResponseCode00002
                             isRetry = True
                             Exit For
-                        Case "00003"
+                        Case AppConstant.ResponseCode00003
                             isRetry = True
                             Exit For
                     End Select
