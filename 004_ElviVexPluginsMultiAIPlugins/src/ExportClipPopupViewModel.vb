@@ -34,12 +34,12 @@ Public Class ExportClipPopupViewModel
 		If percentComplete.Equals(0) = False Then
 			' The lookup is queued on the UI thread after the clip's add, so it finds the entry.
 			Application.Current.Dispatcher.BeginInvoke(Sub()
-			Dim cDownvm As VideoDownloadViewModel = CType(_Downloads.FirstOrDefault(Function(clip) clip.ID = clipID), VideoDownloadViewModel)
-			If cDownvm IsNot Nothing Then
-				Application.Current.Dispatcher.BeginInvoke(Sub()
-																 If cDownvm IsNot Nothing Then cDownvm.ProgressValue = percentComplete
-															 End Sub)
-			End If
+				Dim cDownvm As VideoDownloadViewModel = CType(_Downloads.FirstOrDefault(Function(clip) clip.ID = clipID), VideoDownloadViewModel)
+				If cDownvm IsNot Nothing Then
+					Application.Current.Dispatcher.BeginInvoke(Sub()
+																	 If cDownvm IsNot Nothing Then cDownvm.ProgressValue = percentComplete
+																 End Sub)
+				End If
 			End Sub)
 		End If
 	End Sub
@@ -47,29 +47,29 @@ Public Class ExportClipPopupViewModel
 	Public Sub DownloadProcessor_ClipFinished(clipID As Integer, fileName As String)
 		' Count converts to Boolean, so any nonzero count passes.
 		Application.Current.Dispatcher.BeginInvoke(Sub()
-		If _Downloads.Count Then
-			Dim cVideoDownload As VideoDownloadViewModel = CType(_Downloads.FirstOrDefault(Function(clip) clip.ID = clipID), VideoDownloadViewModel)
-			If cVideoDownload IsNot Nothing Then
-				Application.Current.Dispatcher.BeginInvoke(Sub()
+			If _Downloads.Count Then
+				Dim cVideoDownload As VideoDownloadViewModel = CType(_Downloads.FirstOrDefault(Function(clip) clip.ID = clipID), VideoDownloadViewModel)
+				If cVideoDownload IsNot Nothing Then
+					Application.Current.Dispatcher.BeginInvoke(Sub()
 
-																 cVideoDownload.IsComplete = True
-																 cVideoDownload.ProgressValue = 100
-																 cVideoDownload.FileName = fileName
-															 End Sub)
+																	 cVideoDownload.IsComplete = True
+																	 cVideoDownload.ProgressValue = 100
+																	 cVideoDownload.FileName = fileName
+																 End Sub)
+				End If
 			End If
-		End If
 		End Sub)
 	End Sub
 
 	Public Sub DownloadProcessor_ClipCancelled(clipID As Integer, fileName As String)
 		Application.Current.Dispatcher.BeginInvoke(Sub()
-		If _Downloads.Count Then
-			Dim cVideoDownload As VideoDownloadViewModel = CType(_Downloads.FirstOrDefault(Function(clip) clip.ID = clipID), VideoDownloadViewModel)
-			If cVideoDownload IsNot Nothing Then
-				' A cancelled clip is removed from the list rather than marked.
-				_Downloads.Remove(cVideoDownload)
+			If _Downloads.Count Then
+				Dim cVideoDownload As VideoDownloadViewModel = CType(_Downloads.FirstOrDefault(Function(clip) clip.ID = clipID), VideoDownloadViewModel)
+				If cVideoDownload IsNot Nothing Then
+					' A cancelled clip is removed from the list rather than marked.
+					_Downloads.Remove(cVideoDownload)
+				End If
 			End If
-		End If
 		End Sub)
 	End Sub
 End Class
