@@ -217,10 +217,10 @@ Public Class BaseViewModel
     Public Shared Function CropImage(imageSource As Bitmap, xCoordinate As Integer, yCoordinate As Integer, width As Integer, height As Integer) As String
         Dim sourceRectangle = New Rectangle(xCoordinate, yCoordinate, width, height) 'Create Rectangle, defining boundaries of the crop
         Using bitMapTarget As Bitmap = New Bitmap(sourceRectangle.Width, sourceRectangle.Height) 'Create new Bitmap, used as a target for the cropped image
-        Using targetGraphics = Graphics.FromImage(bitMapTarget) 'Cropping image
-            targetGraphics.DrawImage(imageSource, New Rectangle(0, 0, bitMapTarget.Width, bitMapTarget.Height), sourceRectangle, GraphicsUnit.Pixel)
-        End Using
-        Return ConvertBitmapToBase64(bitMapTarget) 'Return cropped image as Base 64 string
+            Using targetGraphics = Graphics.FromImage(bitMapTarget) 'Cropping image
+                targetGraphics.DrawImage(imageSource, New Rectangle(0, 0, bitMapTarget.Width, bitMapTarget.Height), sourceRectangle, GraphicsUnit.Pixel)
+            End Using
+            Return ConvertBitmapToBase64(bitMapTarget) 'Return cropped image as Base 64 string
         End Using
     End Function
     Public Shared Function GetThumnailImageByKey(ByVal thumnail_key As String) As BitmapSource

@@ -169,107 +169,107 @@ Public Class ReportEngine
             ' append:=False replaces any existing file. Encoding.UTF8 writes a byte-order mark,
             ' which helps spreadsheets detect UTF-8.
             Using csvStream As New StreamWriter(ReportPath, False, Encoding.UTF8)
-            Select Case reportType
-                Case Constants.ReportType.Common
-                    csvStream.Write(My.Resources.ReportCsvCommonHeader)
-                    csvStream.Write(csvStream.NewLine)
-                    For Each csvRecord In _ReportCsvSearch
-                        csvStream.Write(csvRecord.EventTime)
-                        csvStream.Write(",")
-                        csvStream.Write(csvRecord.CameraName)
-                        csvStream.Write(",")
-                        csvStream.Write(csvRecord.EventName)
-                        csvStream.Write(",")
-                        csvStream.Write(csvRecord.Similarity)
-                        csvStream.Write(",")
-                        csvStream.Write(csvRecord.Details)
+                Select Case reportType
+                    Case Constants.ReportType.Common
+                        csvStream.Write(My.Resources.ReportCsvCommonHeader)
                         csvStream.Write(csvStream.NewLine)
-                    Next
-                ' One row per registered person: name, total, then one count for each calendar
-                ' offset from DateFrom.
-                Case Constants.ReportType.PersonDate
-                    ' Calendar days only. Example: DateFrom the 1st 09:00 and DateTo the 3rd 23:00
-                    ' give 2, so the loop writes three date columns (offsets 0, 1 and 2).
-                    Dim totalMatchingDays = SearchTimePastEventModel.DateTo.Date.Subtract(SearchTimePastEventModel.DateFrom.Date).Days
-                    ' No line break follows this header resource, so the date columns continue the
-                    ' same header line.
-                    csvStream.Write(My.Resources.ReportCsvByPersonDateHeader)
-                    For i = 0 To totalMatchingDays
-                        Dim displayDate = SearchTimePastEventModel.DateFrom
-                        displayDate = displayDate.AddDays(i)
-                        Dim displayDateString = displayDate.ToString("yyyy/MM/dd")
-                        csvStream.Write(displayDateString)
-                        ' No separator after the last date, so the row does not end in an empty
-                        ' column.
-                        If i < totalMatchingDays Then
+                        For Each csvRecord In _ReportCsvSearch
+                            csvStream.Write(csvRecord.EventTime)
                             csvStream.Write(",")
-                        End If
-                    Next
-                    csvStream.Write(csvStream.NewLine)
+                            csvStream.Write(csvRecord.CameraName)
+                            csvStream.Write(",")
+                            csvStream.Write(csvRecord.EventName)
+                            csvStream.Write(",")
+                            csvStream.Write(csvRecord.Similarity)
+                            csvStream.Write(",")
+                            csvStream.Write(csvRecord.Details)
+                            csvStream.Write(csvStream.NewLine)
+                        Next
+                    ' One row per registered person: name, total, then one count for each calendar
+                    ' offset from DateFrom.
+                    Case Constants.ReportType.PersonDate
+                        ' Calendar days only. Example: DateFrom the 1st 09:00 and DateTo the 3rd 23:00
+                        ' give 2, so the loop writes three date columns (offsets 0, 1 and 2).
+                        Dim totalMatchingDays = SearchTimePastEventModel.DateTo.Date.Subtract(SearchTimePastEventModel.DateFrom.Date).Days
+                        ' No line break follows this header resource, so the date columns continue the
+                        ' same header line.
+                        csvStream.Write(My.Resources.ReportCsvByPersonDateHeader)
+                        For i = 0 To totalMatchingDays
+                            Dim displayDate = SearchTimePastEventModel.DateFrom
+                            displayDate = displayDate.AddDays(i)
+                            Dim displayDateString = displayDate.ToString("yyyy/MM/dd")
+                            csvStream.Write(displayDateString)
+                            ' No separator after the last date, so the row does not end in an empty
+                            ' column.
+                            If i < totalMatchingDays Then
+                                csvStream.Write(",")
+                            End If
+                        Next
+                        csvStream.Write(csvStream.NewLine)
 
-                    Dim faceName = String.Empty
-                    For Each ThumbnailItems In _FaceMatchingLists
-                        Dim faceItem = FaceRegistedItems.FirstOrDefault(Function(a) a.matching_list_id.Equals(ThumbnailItems.Key))
-                        If faceItem IsNot Nothing Then
-                            faceName = $"{faceItem.FirstName} {faceItem.LastName}"
-                            csvStream.Write($"""{RemoveCSVInjection(faceName).Replace("""", """""")}""")
+                        Dim faceName = String.Empty
+                        For Each ThumbnailItems In _FaceMatchingLists
+                            Dim faceItem = FaceRegistedItems.FirstOrDefault(Function(a) a.matching_list_id.Equals(ThumbnailItems.Key))
+                            If faceItem IsNot Nothing Then
+                                faceName = $"{faceItem.FirstName} {faceItem.LastName}"
+                                csvStream.Write($"""{RemoveCSVInjection(faceName).Replace("""", """""")}""")
+                                csvStream.Write(",")
+                                csvStream.Write(ThumbnailItems.Value.Sum())
+                                csvStream.Write(",")
+                                ' Each list holds totalMatchingDays + 1 entries, as built by
+                                ' SearchFaceAlarmRequest. The separator test therefore drops the comma
+                                ' only after the last day.
+                                For j = 0 To ThumbnailItems.Value.Count - 1
+                                    csvStream.Write(ThumbnailItems.Value(j))
+                                    If j < totalMatchingDays Then
+                                        csvStream.Write(",")
+                                    End If
+                                Next
+                                csvStream.Write(csvStream.NewLine)
+                            End If
+                        Next
+
+                    ' Same layout as CameraTime, except the first column is a person's name instead of
+                    ' a camera name.
+                    Case Constants.ReportType.PersonTime
+                        csvStream.Write(My.Resources.ReportCsvByPersonTimeHeader)
+                        csvStream.Write(csvStream.NewLine)
+                        For Each csvRecord In _ReportCsvSearch
+                            csvStream.Write(csvRecord.CameraName)
                             csvStream.Write(",")
-                            csvStream.Write(ThumbnailItems.Value.Sum())
+                            csvStream.Write(csvRecord.CameraSearchCount)
                             csvStream.Write(",")
-                            ' Each list holds totalMatchingDays + 1 entries, as built by
-                            ' SearchFaceAlarmRequest. The separator test therefore drops the comma
-                            ' only after the last day.
-                            For j = 0 To ThumbnailItems.Value.Count - 1
-                                csvStream.Write(ThumbnailItems.Value(j))
-                                If j < totalMatchingDays Then
+                            ' CameraSearchByHour needs at least 24 entries, one for each hour 0 to 23.
+                            For i = 0 To 23
+                                csvStream.Write(csvRecord.CameraSearchByHour(i))
+                                If i < 23 Then
                                     csvStream.Write(",")
                                 End If
                             Next
                             csvStream.Write(csvStream.NewLine)
-                        End If
-                    Next
-
-                ' Same layout as CameraTime, except the first column is a person's name instead of
-                ' a camera name.
-                Case Constants.ReportType.PersonTime
-                    csvStream.Write(My.Resources.ReportCsvByPersonTimeHeader)
-                    csvStream.Write(csvStream.NewLine)
-                    For Each csvRecord In _ReportCsvSearch
-                        csvStream.Write(csvRecord.CameraName)
-                        csvStream.Write(",")
-                        csvStream.Write(csvRecord.CameraSearchCount)
-                        csvStream.Write(",")
-                        ' CameraSearchByHour needs at least 24 entries, one for each hour 0 to 23.
-                        For i = 0 To 23
-                            csvStream.Write(csvRecord.CameraSearchByHour(i))
-                            If i < 23 Then
-                                csvStream.Write(",")
-                            End If
                         Next
+                    Case Constants.ReportType.CameraTime
+                        csvStream.Write(My.Resources.ReportCsvByCameraHeader)
                         csvStream.Write(csvStream.NewLine)
-                    Next
-                Case Constants.ReportType.CameraTime
-                    csvStream.Write(My.Resources.ReportCsvByCameraHeader)
-                    csvStream.Write(csvStream.NewLine)
-                    For Each csvRecord In _ReportCsvSearch
-                        csvStream.Write(csvRecord.CameraName)
-                        csvStream.Write(",")
-                        csvStream.Write(csvRecord.CameraSearchCount)
-                        csvStream.Write(",")
-                        For i = 0 To 23
-                            csvStream.Write(csvRecord.CameraSearchByHour(i))
-                            If i < 23 Then
-                                csvStream.Write(",")
-                            End If
+                        For Each csvRecord In _ReportCsvSearch
+                            csvStream.Write(csvRecord.CameraName)
+                            csvStream.Write(",")
+                            csvStream.Write(csvRecord.CameraSearchCount)
+                            csvStream.Write(",")
+                            For i = 0 To 23
+                                csvStream.Write(csvRecord.CameraSearchByHour(i))
+                                If i < 23 Then
+                                    csvStream.Write(",")
+                                End If
+                            Next
+                            csvStream.Write(csvStream.NewLine)
                         Next
-                        csvStream.Write(csvStream.NewLine)
-                    Next
-            End Select
+                End Select
 
 
-            ' Flush and Close run only when the writes above succeed.
-            csvStream.Flush()
-            csvStream.Close()
+                ' Flush and Close run only when the writes above succeed.
+                csvStream.Flush()
+                csvStream.Close()
             End Using
         Catch ex As Exception
             Logger.WriteException(ex, System.Reflection.MethodBase.GetCurrentMethod().Name)
@@ -315,14 +315,14 @@ Public Class ReportEngine
                 ' Wait blocks until the JPEG is on disk. Exceptions come back wrapped in an
                 ' AggregateException, which the outer Catch logs.
                 If bmpFrame IsNot Nothing Then
-                Task.Run(Sub()
-                             ' FileMode.Create overwrites an existing file of the same name.
-                             Using fileStream As New FileStream(faceFile, FileMode.Create)
-                                 Dim jpegEncoder = New JpegBitmapEncoder()
-                                 jpegEncoder.Frames.Add(BitmapFrame.Create(bmpFrame))
-                                 jpegEncoder.Save(fileStream)
-                             End Using
-                         End Sub).Wait()
+                    Task.Run(Sub()
+                                 ' FileMode.Create overwrites an existing file of the same name.
+                                 Using fileStream As New FileStream(faceFile, FileMode.Create)
+                                     Dim jpegEncoder = New JpegBitmapEncoder()
+                                     jpegEncoder.Frames.Add(BitmapFrame.Create(bmpFrame))
+                                     jpegEncoder.Save(fileStream)
+                                 End Using
+                             End Sub).Wait()
                 End If
             End If
 
