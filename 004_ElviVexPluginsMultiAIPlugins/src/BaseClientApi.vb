@@ -237,8 +237,7 @@ Public MustInherit Class BaseClientApi
     ''' <returns></returns>
     Public Function GetInterfaceUrl(paramKey As String, Optional isVersionRqst As Boolean = True, Optional specifyVersion As Boolean = False, Optional ver As String = "") As String
         Dim url As String = String.Empty
-        Dim hostIP As IPAddress = Nothing
-        Dim host As String = If(IPAddress.TryParse(m_server, hostIP) AndAlso hostIP.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 AndAlso Not m_server.StartsWith("["), "[" & m_server & "]", m_server)
+        Dim host As String = Utilities.GetUrlHost(m_server)
         Try
             If specifyVersion Then
                 url = m_schema & "://" & host & ":" & m_port & "/" & m_path & "/" & paramKey

@@ -1008,8 +1008,7 @@ Public Class PluginSetupViewModel
 
             If (result IsNot Nothing) Then
                 AIServerID = result.ServerId
-                Dim hostWeb As IPAddress = Nothing
-                AIWebAccess = $"https://{If(IPAddress.TryParse(serverItem.IPAddress, hostWeb) AndAlso hostWeb.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 AndAlso Not serverItem.IPAddress.StartsWith("["), "[" & serverItem.IPAddress & "]", serverItem.IPAddress)}{If(String.IsNullOrEmpty(result.HttpsPortTool), String.Empty, ":" & result.HttpsPortTool)}"
+                AIWebAccess = $"https://{Utilities.GetUrlHost(serverItem.IPAddress)}{If(String.IsNullOrEmpty(result.HttpsPortTool), String.Empty, ":" & result.HttpsPortTool)}"
             End If
         End If
 
@@ -1470,8 +1469,7 @@ Public Class PluginSetupViewModel
             Dim portAI = If(serverItem.HttpCheck, If(serverItem.HttpPort, AppConstant.DefaultPortHttp), If(serverItem.HttpsPort, AppConstant.DefaultPortHttps))
             ' The base URL ending in "/ai/" is kept in the result so UpdateServerConnectionData
             ' can append the versioned servers/info path.
-            Dim hostAI As IPAddress = Nothing
-            Dim hostText As String = If(IPAddress.TryParse(serverItem.IPAddress, hostAI) AndAlso hostAI.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 AndAlso Not serverItem.IPAddress.StartsWith("["), "[" & serverItem.IPAddress & "]", serverItem.IPAddress)
+            Dim hostText As String = Utilities.GetUrlHost(serverItem.IPAddress)
             testResult.Url = (New StringBuilder()).Append(protocolAI).Append(":").Append("//").Append(hostText).Append(":").Append(portAI)
             testResult.Url.Append("/ai/")
             Dim httpReq = DirectCast(WebRequest.Create(testResult.Url.ToString() & "system/info"), System.Net.HttpWebRequest)

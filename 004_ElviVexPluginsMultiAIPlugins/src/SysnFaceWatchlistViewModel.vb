@@ -947,8 +947,7 @@ Public Class SysnFaceWatchlistViewModel
         Try
             Dim protocol As String = If(serverItem.HttpCheck, "http", "https")
             Dim port As String = If(serverItem.HttpCheck, (If(serverItem.HttpPort, "8090")), (If(serverItem.HttpsPort, "8091")))
-            Dim hostAI As IPAddress = Nothing
-            Dim hostText As String = If(IPAddress.TryParse(serverItem.IPAddress, hostAI) AndAlso hostAI.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 AndAlso Not serverItem.IPAddress.StartsWith("["), "[" & serverItem.IPAddress & "]", serverItem.IPAddress)
+            Dim hostText As String = Utilities.GetUrlHost(serverItem.IPAddress)
             retObj.Url = New System.Text.StringBuilder().Append(protocol).Append(":").Append("//").Append(hostText).Append(":").Append(port)
             retObj.Url.Append("/ai/")
             Dim httpRequest As System.Net.HttpWebRequest = CType(WebRequest.Create(retObj.Url.ToString() & "system/info"), System.Net.HttpWebRequest)

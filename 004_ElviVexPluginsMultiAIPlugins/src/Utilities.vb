@@ -763,6 +763,15 @@ Public Module Utilities
     End Function
 
     ''' <summary>
+    ''' The server address as a URL's host: an IPv6 address in brackets (unless it has them),
+    ''' any other address or name as it is.
+    ''' </summary>
+    Public Function GetUrlHost(address As String) As String
+        Dim ip As System.Net.IPAddress = Nothing
+        Return If(System.Net.IPAddress.TryParse(address, ip) AndAlso ip.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 AndAlso Not address.StartsWith("["), "[" & address & "]", address)
+    End Function
+
+    ''' <summary>
     ''' Opens the export window for the recorder's camera at its play date. In Genetec (its recording
     ''' page sets the engine) the camera, whose ID is its Genetec entity's, is exported from the
     ''' archive instead: the download is queued and the download tray's list opens.
