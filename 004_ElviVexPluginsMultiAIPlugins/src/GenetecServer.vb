@@ -3,6 +3,14 @@ Public Class GenetecServer
     Public Property Name As String
 
     ''' <summary>
+    ''' PublicEndPoint without its scheme ("tcp://"), split at every colon.
+    ''' </summary>
+    Private Function SplitEndPoint() As String()
+        Dim endPoint As String = PublicEndPoint
+        If endPoint.Contains("://") Then endPoint = endPoint.Substring(endPoint.IndexOf("://") + 3)
+        Return Split(endPoint, ":")
+    End Function
+    ''' <summary>
     ''' Recomputed from PublicEndPoint on every read. Nothing when PublicEndPoint is null, empty
     ''' or has no colon.
     ''' </summary>
@@ -10,9 +18,7 @@ Public Class GenetecServer
         Get
             If Not String.IsNullOrEmpty(PublicEndPoint) AndAlso PublicEndPoint.Contains(":") Then
                 'tcp://192.168.100.153:5500
-                Dim endPoint As String = PublicEndPoint
-                If endPoint.Contains("://") Then endPoint = endPoint.Substring(endPoint.IndexOf("://") + 3)
-                Dim publicEdps As String() = Split(endPoint, ":")
+                Dim publicEdps As String() = SplitEndPoint()
                 ' Split cuts at every colon, so this is the text before the first colon after the scheme.
                 Return publicEdps(0)
             End If
@@ -24,9 +30,7 @@ Public Class GenetecServer
         Get
             If Not String.IsNullOrEmpty(PublicEndPoint) AndAlso PublicEndPoint.Contains(":") Then
                 'tcp://192.168.100.153:5500
-                Dim endPoint As String = PublicEndPoint
-                If endPoint.Contains("://") Then endPoint = endPoint.Substring(endPoint.IndexOf("://") + 3)
-                Dim publicEdps As String() = Split(endPoint, ":")
+                Dim publicEdps As String() = SplitEndPoint()
                 ' After the scheme, this is the text between the first and second colon, or up to
                 ' the end if there is only one colon.
                 If publicEdps.Length > 1 Then Return publicEdps(1)
