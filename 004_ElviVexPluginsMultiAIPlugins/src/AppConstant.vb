@@ -651,6 +651,7 @@ Public Class AppConstant
 
     'COD server
     Public Const CODPipeName = "activeguardcod1"
+    Public Const CODPipeConnectTimeOut = 10000
     Public Const CODProccessName = "cod"
     Public Const CODServerPath = "Libs\COD\"
     Public Const CODRequestApplication = "active guard plugin"

@@ -196,9 +196,9 @@ Public Class FaceDetectUtils
                 If pipeClient.IsConnected Then
                     pipeClient.Close()
                 End If
-                ' Connect without a timeout waits until the detection service accepts the
-                ' connection.
-                pipeClient.Connect()
+                ' Connect waits until the detection service accepts the connection, at most
+                ' CODPipeConnectTimeOut; a TimeoutException then gives the empty list.
+                pipeClient.Connect(AppConstant.CODPipeConnectTimeOut)
 
                 Dim ss As StreamString = New StreamString(pipeClient)
                 Dim request = New CODThumbnailSearchRequest

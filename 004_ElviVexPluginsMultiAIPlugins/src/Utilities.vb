@@ -689,7 +689,7 @@ Public Module Utilities
     Public Function AnalyticImage(fileName As String) As AnalyticImageResponse
         InitCODProcess(False)
         Using pipeClient As New IO.Pipes.NamedPipeClientStream(".", AppConstant.CODPipeName, IO.Pipes.PipeDirection.InOut, IO.Pipes.PipeOptions.None, Security.Principal.TokenImpersonationLevel.Impersonation)
-            pipeClient.Connect()
+            pipeClient.Connect(AppConstant.CODPipeConnectTimeOut)
             Dim ss As New StreamString(pipeClient)
             Dim request As New CODThumbnailSearchRequest With {.Application = AppConstant.CODRequestApplication, .Version = AppConstant.CODRequestVersion, .Request = AppConstant.CODRequestDetect, .File = fileName}
             ss.WriteStringToCpp(JsonConvert.SerializeObject(request))

@@ -10,4 +10,19 @@ Public Class StreamStringTests
             Assert.Equal("ab", New StreamString(pipe).ReadString())
         End Using
     End Sub
+
+    ' The helper process runs (here: this one) but nothing accepts its pipe: the image analysis
+    ' gives up after the connect timeout instead of waiting for ever.
+    <Fact>
+    Public Sub ImageAnalysisGivesUpWhenTheHelperDoesNotAcceptThePipe()
+        Dim codProcess = GetType(Utilities).GetField("_CODProcess", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        codProcess.SetValue(Nothing, Process.GetCurrentProcess())
+        Try
+            Dim analysis = Task.Run(Function() Utilities.AnalyticImage("frame.jpg"))
+            Dim thrown = Assert.Throws(Of AggregateException)(Sub() analysis.Wait(AppConstant.CODPipeConnectTimeOut + 5000))
+            Assert.IsType(Of TimeoutException)(thrown.InnerException)
+        Finally
+            codProcess.SetValue(Nothing, Nothing)
+        End Try
+    End Sub
 End Class
