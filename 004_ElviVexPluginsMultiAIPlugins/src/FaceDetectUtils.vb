@@ -286,7 +286,7 @@ Public Class FaceDetectUtils
                 If pipeClient.IsConnected Then
                     pipeClient.Close()
                 End If
-                pipeClient.Connect()
+                pipeClient.Connect(AppConstant.CODPipeConnectTimeOut)
 
                 Dim ss As StreamString = New StreamString(pipeClient)
                 Dim request = New CODThumbnailSearchRequest
