@@ -244,7 +244,7 @@ Public Class NewRegistrationViewModel
             _SliderValue = value
             OnPropertyChanged("SliderValue")
             _PhotoSimilarity = _SliderValue * 50
-            OnPropertyChanged("Similarity")
+            OnPropertyChanged("PhotoSimilarity")
         End Set
     End Property
 
