@@ -378,6 +378,7 @@ Public Class NewRegistrationViewModel
         Dim getBitmapImage As New BitmapImage()
         Using ms = New MemoryStream()
             getImage.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
+            getImage.Dispose()
             ms.Position = 0
             getBitmapImage.BeginInit()
             getBitmapImage.StreamSource = ms
