@@ -300,10 +300,13 @@ Public Class NewRegistrationViewModel
     End Sub
 
     ''' <summary>
-    ''' File mode: shows the unrotated file right away and starts the wait. Detection runs from the
-    ''' file when it ends.
+    ''' File mode: shows the unrotated file right away and starts the wait. Detection of the given
+    ''' type runs from the file when it ends; the type's hint texts and the canvas are set as well.
     ''' </summary>
     Public Sub New(filename As String, imageCanvas As Canvas, Optional detectType As Constants.SystemTypeDetect = Constants.SystemTypeDetect.Face)
+        Me.New(detectType)
+        IsLoadingDefaultImage = False
+        _ImageCanvas = imageCanvas
         _IsCheckArea = False
         _OriginalFileName = filename
         PreviewImage = LoadImageFile(filename, Rotation.Rotate0)
