@@ -849,11 +849,9 @@ Public Class NewRegistrationViewModel
                         newRotation = Rotation.Rotate0
                 End Select
 
-                ' At 0 degrees the file is copied unchanged. File.Copy without overwrite throws
-                ' when the temp file already exists. The exception is logged and _CurrenRotation
-                ' stays as it was.
+                ' At 0 degrees the file is copied unchanged, over a temp file left there.
                 If newRotation = Rotation.Rotate0 Then
-                    File.Copy(_OriginalFileName, rotationFilename)
+                    File.Copy(_OriginalFileName, rotationFilename, True)
                 Else
                     ' With BitmapCacheOption.None the decoder reads from the stream lazily, so
                     ' encoding and saving must happen inside this Using block.
@@ -948,15 +946,15 @@ Public Class NewRegistrationViewModel
     End Sub
 
     ''' <summary>
-    ''' Copies the file to the fixed temp path first. If that copy fails, for example because the
-    ''' file already exists, the exception is logged and tracking is not started.
+    ''' Copies the file to the fixed temp path first, over a copy left there. If that copy fails,
+    ''' the exception is logged and tracking is not started.
     ''' </summary>
     Public Sub TrackingImage(imageFile As String, imageCanvas As Canvas, imageRectangle As Rectangle)
         _OriginalFileName = imageFile
         Try
             If Not String.IsNullOrEmpty(_OriginalFileName) AndAlso File.Exists(_OriginalFileName) Then
                 Dim rotationFilename = System.IO.Path.Combine("C:\Temp\", "temp_image" & System.IO.Path.GetExtension(imageFile))
-                File.Copy(imageFile, rotationFilename)
+                File.Copy(imageFile, rotationFilename, True)
                 _RotationFileName = rotationFilename
                 SetImageControl(imageCanvas, imageRectangle)
                 StartTracking(imageFile)
