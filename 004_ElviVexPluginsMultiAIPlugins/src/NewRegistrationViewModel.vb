@@ -104,7 +104,8 @@ Public Class NewRegistrationViewModel
 
     ''' <summary>
     ''' Setting this also runs SelectionChangePreviewImage. For faces, that replaces the backing
-    ''' field with the re-detected item without raising another change notification.
+    ''' field with the re-detected item, when one is found, without raising another change
+    ''' notification.
     ''' </summary>
     Public Property DetectItemSelected As BaseDetectItem
         Get
@@ -783,13 +784,13 @@ Public Class NewRegistrationViewModel
             IsCheckArea = True
             ResetEyeMask()
             _CurrenRotation = Rotation.Rotate0
-            ' For faces, the selection is replaced by the first face found inside its crop. This
-            ' writes the backing field, so no change notification fires and this method is not
-            ' re-entered.
+            ' For faces, the selection is replaced by the first face found inside its crop, and
+            ' kept when none is found there. This writes the backing field, so no change
+            ' notification fires and this method is not re-entered.
             Dim image = BaseViewModel.Base64ToImage(DetectItemSelected.Base64DetectItem)
             Select Case SystemTypeDetect
                 Case Constants.SystemTypeDetect.Face
-                    _DetectItemSelected = CheckAreaFaceImage(image, True)
+                    _DetectItemSelected = If(CheckAreaFaceImage(image, True), _DetectItemSelected)
                 Case Constants.SystemTypeDetect.People
                     CheckAreaPeopleImage(_DetectItemSelected.ItemImage, _DetectItemSelected)
                 Case Constants.SystemTypeDetect.Vehicle
