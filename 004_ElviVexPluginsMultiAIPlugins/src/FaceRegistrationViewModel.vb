@@ -17,7 +17,7 @@ Public Class FaceRegistrationViewModel
     Private Const MinTimerInterval As Integer = 10 'miliseconds
     ''' <summary>
     ''' Must stay below FaceTrackingSpan; with 500 and 5000 ms at most about ten ticks fit, fewer
-    ''' when snapshot waits stretch a tick.
+    ''' when snapshots stretch a tick.
     ''' </summary>
     Private Const FaceTrackInterval As Double = 500 'miliseconds < FaceTrackingSpan
     Private Const FaceTrackingSpan As Double = 5000 'miliseconds
@@ -315,8 +315,8 @@ Public Class FaceRegistrationViewModel
 
     ''' <summary>
     ''' Polls every 300 ms and gives up after 3000 ms (10 polls) without raising an error, so
-    ''' callers go on even if the controller never became ready. From the tick this sleeps on the UI
-    ''' thread.
+    ''' callers go on even if the controller never became ready. On the UI thread (the tick) it does
+    ''' not wait: the controller reports its status on that thread, so no wait there could end it.
     ''' </summary>
     Public Sub WaitForVideoReady()
         Try
@@ -324,7 +324,7 @@ Public Class FaceRegistrationViewModel
             Dim waitedTime As Int64 = 0
             Const sleepTime As Int64 = 300
 
-            While Not Me._VideoController.CanChangeVideoStatus
+            While Not Me._VideoController.CanChangeVideoStatus AndAlso Not System.Windows.Application.Current.Dispatcher.CheckAccess()
                 System.Threading.Thread.Sleep(sleepTime)
                 waitedTime += sleepTime
                 If waitedTime >= maxWaitTime Then
