@@ -90,8 +90,8 @@ Public Class PluginConfigUtils
                             If Not String.IsNullOrEmpty(mAIServer.Version) Then
                                 If mAIServer.Version <> "-" Then
                                     Dim mTempServerInfo As New AIServerConnection
-                                    ' mCount counts every server that passes the version
-                                    ' check, whether or not the protocol check below adds it.
+                                    ' mCount counts the servers the protocol check below adds,
+                                    ' so the first one added gets IsSelected.
                                     If mCount = 0 Then
                                         mTempServerInfo.IsSelected = True
                                     End If
@@ -106,9 +106,8 @@ Public Class PluginConfigUtils
                                     If Not String.IsNullOrEmpty(CStr(IIf(mCheckSsl, "http", IIf(mCheckTls, "https", String.Empty)))) Then
                                         mTempServerInfo.AIServer = mAIServer
                                         mTempServerList.Add(mTempServerInfo)
+                                        mCount += 1
                                     End If
-
-                                    mCount += 1
                                 End If
                             End If
                         Next

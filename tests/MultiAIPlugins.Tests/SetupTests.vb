@@ -96,6 +96,22 @@ Public Class SetupTests
         Assert.Contains("owner", Assert.Single(Await ASMPluginSetting.GetSettingsAttributeAsync()).CharData)
     End Function
 
+    ' A server with neither HTTP nor HTTPS ticked is not offered, and the selection goes to one that is.
+    <Fact>
+    Public Async Function TheSelectedServerIsOneThatIsOffered() As Task
+        Dim noProtocol = StoredServer("Server A", 8090, "v2.0", "a")
+        noProtocol.HttpCheck = False
+        Dim connection As New PluginConnectionSetting()
+        connection.AIConnectionSettings.AddRange({noProtocol, StoredServer("Server C", 8090, "v2.0", "c"), StoredServer("Server B", 8090, "v2.0", "b")})
+        Assert.True(Await ASMPluginSetting.SaveSettingsAsync(New List(Of SettingInfo) From {Setting("9dbf5693-a21d-4a67-bd88-69cd3f579a01", connection)}))
+        Assert.True(Await PluginConfigUtils.LoadAuthenticate())
+        Dim selected = PluginConfigUtils.AIConnectionSetting
+        ' No servers again for the tests after this one.
+        Assert.True(Await ASMPluginSetting.SaveSettingsAsync(New List(Of SettingInfo) From {Setting("9dbf5693-a21d-4a67-bd88-69cd3f579a01", New PluginConnectionSetting())}))
+        Assert.True(Await PluginConfigUtils.LoadAuthenticate())
+        Assert.Equal("Server B", selected?.ServerName)
+    End Function
+
     ' PreferenceControl.SaveButton_Click → PreferenceViewModel.SaveConfig; the window reads them with
     ' LoadConfig when it opens, the players the pre-playback time with Utilities.GetPrePlaybackTime.
     ' (The time and port setters can show a WPF message, so Mono can't run them: the time is stored
