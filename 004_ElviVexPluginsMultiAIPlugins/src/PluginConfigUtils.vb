@@ -449,9 +449,8 @@ Public Class PluginConfigUtils
                                     If Not String.IsNullOrEmpty(CStr(IIf(mCheckSsl, "http", IIf(mCheckTls, "https", String.Empty)))) Then
                                         mTempServerInfo.AIServer = mAIServer
                                         mServerList.Add(mTempServerInfo)
+                                        mCount += 1
                                     End If
-
-                                    mCount += 1
                                 End If
                             End If
                         Next

@@ -106,10 +106,13 @@ Public Class SetupTests
         Assert.True(Await ASMPluginSetting.SaveSettingsAsync(New List(Of SettingInfo) From {Setting("9dbf5693-a21d-4a67-bd88-69cd3f579a01", connection)}))
         Assert.True(Await PluginConfigUtils.LoadAuthenticate())
         Dim selected = PluginConfigUtils.AIConnectionSetting
+        ' GetServerAIConnectionSetting keeps the stored order (no server is flagged default).
+        Dim listed = (Await PluginConfigUtils.GetServerAIConnectionSetting()).Where(Function(s) s.IsSelected).Select(Function(s) s.AIServer.ServerName).ToArray()
         ' No servers again for the tests after this one.
         Assert.True(Await ASMPluginSetting.SaveSettingsAsync(New List(Of SettingInfo) From {Setting("9dbf5693-a21d-4a67-bd88-69cd3f579a01", New PluginConnectionSetting())}))
         Assert.True(Await PluginConfigUtils.LoadAuthenticate())
         Assert.Equal("Server B", selected?.ServerName)
+        Assert.Equal({"Server C"}, listed)
     End Function
 
     ' PreferenceControl.SaveButton_Click → PreferenceViewModel.SaveConfig; the window reads them with
