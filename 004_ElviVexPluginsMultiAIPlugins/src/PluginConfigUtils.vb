@@ -78,10 +78,11 @@ Public Class PluginConfigUtils
             Try
                 If ConnectionSetting IsNot Nothing Then
                     If ConnectionSetting.AIConnectionSettings IsNot Nothing Then
-                        ' Sorted by ServerName, so the first usable name alphabetically gets
-                        ' IsSelected. GetServerAIConnectionSetting sorts by IsDefault instead.
+                        ' Servers marked IsDefault sort first, the rest by ServerName, so a
+                        ' usable default server gets IsSelected, else the first usable name
+                        ' alphabetically.
                         Dim mServerInfos = ConnectionSetting.AIConnectionSettings _
-                            .OrderBy(Function(x) x.ServerName)
+                            .OrderByDescending(Function(x) x.IsDefault).ThenBy(Function(x) x.ServerName)
 
                         Dim mCount = 0
                         For Each mAIServer In mServerInfos

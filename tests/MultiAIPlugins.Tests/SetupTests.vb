@@ -96,7 +96,8 @@ Public Class SetupTests
         Assert.Contains("owner", Assert.Single(Await ASMPluginSetting.GetSettingsAttributeAsync()).CharData)
     End Function
 
-    ' A server with neither HTTP nor HTTPS ticked is not offered, and the selection goes to one that is.
+    ' A server with neither HTTP nor HTTPS ticked is not offered, and the selection goes to one that is:
+    ' the one flagged default, else the first by name.
     <Fact>
     Public Async Function TheSelectedServerIsOneThatIsOffered() As Task
         Dim noProtocol = StoredServer("Server A", 8090, "v2.0", "a")
@@ -108,11 +109,16 @@ Public Class SetupTests
         Dim selected = PluginConfigUtils.AIConnectionSetting
         ' GetServerAIConnectionSetting keeps the stored order (no server is flagged default).
         Dim listed = (Await PluginConfigUtils.GetServerAIConnectionSetting()).Where(Function(s) s.IsSelected).Select(Function(s) s.AIServer.ServerName).ToArray()
+        connection.AIConnectionSettings(1).IsDefault = True
+        Assert.True(Await ASMPluginSetting.SaveSettingsAsync(New List(Of SettingInfo) From {Setting("9dbf5693-a21d-4a67-bd88-69cd3f579a01", connection)}))
+        Assert.True(Await PluginConfigUtils.LoadAuthenticate())
+        Dim defaultSelected = PluginConfigUtils.AIConnectionSetting
         ' No servers again for the tests after this one.
         Assert.True(Await ASMPluginSetting.SaveSettingsAsync(New List(Of SettingInfo) From {Setting("9dbf5693-a21d-4a67-bd88-69cd3f579a01", New PluginConnectionSetting())}))
         Assert.True(Await PluginConfigUtils.LoadAuthenticate())
         Assert.Equal("Server B", selected?.ServerName)
         Assert.Equal({"Server C"}, listed)
+        Assert.Equal("Server C", defaultSelected?.ServerName)
     End Function
 
     ' PreferenceControl.SaveButton_Click → PreferenceViewModel.SaveConfig; the window reads them with
