@@ -1688,49 +1688,48 @@ ContinueAddThumb:
         End If
 
         Me._IsGettingThumbnail = True
-        Using endEvent As ManualResetEvent = New ManualResetEvent(False)
-            For i As Integer = 0 To totalErr - 1
-                ' Queuing stops as soon as the search is cancelled or _IsGettingAdvancedThumbnail
-                ' is cleared. Callers must therefore set _IsGettingAdvancedThumbnail to True
-                ' before calling, as FillThumbnailFromSearchResult and
-                ' GetThumbnailFromAnotherThread do.
-                If (_CancelTokenSource.IsCancellationRequested OrElse Not Me._IsGettingAdvancedThumbnail) Then
-                    Me._IsGettingThumbnail = False
-                    Return
-                End If
-                Dim searchItem As ThumbnailItemResult = searchResult(i)
-                ' The loop index travels with the item as the key, so each result lands under its
-                ' own position in _LocalMultiThreadThumbnails even though pool items finish in any
-                ' order. The entry is declared inside the loop, so each queued lambda captures its
-                ' own entry.
-                Dim dictionaryEntry As DictionaryEntry = New DictionaryEntry()
-                dictionaryEntry.Key = i
-                dictionaryEntry.Value = searchItem
-                ThreadPool.QueueUserWorkItem(Sub(x)
-                                                 Dim token As CancellationToken = CType(x, CancellationToken)
-                                                 ' A work item that finds the token cancelled or the
-                                                 ' flag cleared returns without touching the
-                                                 ' countdown. In that case only the flags, not
-                                                 ' endEvent, end the wait.
-                                                 If Not token.IsCancellationRequested AndAlso Me._IsGettingAdvancedThumbnail Then
-                                                     GetThumbnailMultiThread(dictionaryEntry)
-                                                     ' Only the item that brings the shared count to zero
-                                                     ' releases the waiter. For example, with 3 items the
-                                                     ' decrements give 2, 1, 0, and only the third item
-                                                     ' clears the flag and sets the event.
-                                                     If Interlocked.Decrement(totalErr) = 0 Then
-                                                         Me._IsGettingThumbnail = False
-                                                         ' endEvent is set only while
-                                                         ' _IsGettingAdvancedThumbnail is still True.
-                                                         If Me._IsGettingAdvancedThumbnail Then
-                                                             endEvent.Set()
-                                                         End If
-                                                     End If
-                                                 End If
-                                             End Sub, _CancelTokenSource.Token)
-            Next
-            endEvent.WaitOne()
-        End Using
+        ' Not in a Using: when the prefetch thread is aborted in WaitOne, its items still run and the
+        ' last one still sets the event, which must not have been disposed by then.
+        Dim endEvent As ManualResetEvent = New ManualResetEvent(False)
+        For i As Integer = 0 To totalErr - 1
+            ' Queuing stops as soon as the search is cancelled or _IsGettingAdvancedThumbnail
+            ' is cleared. Callers must therefore set _IsGettingAdvancedThumbnail to True
+            ' before calling, as FillThumbnailFromSearchResult and
+            ' GetThumbnailFromAnotherThread do. The items queued so far never bring the count
+            ' to zero, so none of them touches endEvent.
+            If (_CancelTokenSource.IsCancellationRequested OrElse Not Me._IsGettingAdvancedThumbnail) Then
+                Me._IsGettingThumbnail = False
+                endEvent.Dispose()
+                Return
+            End If
+            Dim searchItem As ThumbnailItemResult = searchResult(i)
+            ' The loop index travels with the item as the key, so each result lands under its
+            ' own position in _LocalMultiThreadThumbnails even though pool items finish in any
+            ' order. The entry is declared inside the loop, so each queued lambda captures its
+            ' own entry.
+            Dim dictionaryEntry As DictionaryEntry = New DictionaryEntry()
+            dictionaryEntry.Key = i
+            dictionaryEntry.Value = searchItem
+            ThreadPool.QueueUserWorkItem(Sub(x)
+                                             Dim token As CancellationToken = CType(x, CancellationToken)
+                                             ' A work item that finds the token cancelled or the
+                                             ' flag cleared skips the fetch but still counts down,
+                                             ' so a cancelled batch also releases the waiter.
+                                             If Not token.IsCancellationRequested AndAlso Me._IsGettingAdvancedThumbnail Then
+                                                 GetThumbnailMultiThread(dictionaryEntry)
+                                             End If
+                                             ' Only the item that brings the shared count to zero
+                                             ' releases the waiter. For example, with 3 items the
+                                             ' decrements give 2, 1, 0, and only the third item
+                                             ' clears the flag and sets the event.
+                                             If Interlocked.Decrement(totalErr) = 0 Then
+                                                 Me._IsGettingThumbnail = False
+                                                 endEvent.Set()
+                                             End If
+                                         End Sub, _CancelTokenSource.Token)
+        Next
+        endEvent.WaitOne()
+        endEvent.Dispose()
 
     End Sub
 
