@@ -393,6 +393,9 @@ Public Class RecordingSearchControl
 
     Private Sub AddHandlerRecordingSearchControl()
         Try
+            ' The result control outlives each view model, so a rebuild must not attach these twice.
+            RemoveHandler RecordingResultConntrol.OnHandleSearchRecordingByScrollChanged, AddressOf SearchRecordingByScrollChanged
+            RemoveHandler RecordingResultConntrol.OnHandleSearchRecordingByLoadMoreButton, AddressOf SearchRecordingByLoadMoreButton
             AddHandler RecordingResultConntrol.OnHandleSearchRecordingByScrollChanged, AddressOf SearchRecordingByScrollChanged
             AddHandler RecordingResultConntrol.OnHandleSearchRecordingByLoadMoreButton, AddressOf SearchRecordingByLoadMoreButton
 
