@@ -81,14 +81,14 @@ Partial Public Class ThumbnailDetailControl
     Private Sub ResearchPeopleLessFalseResultFromPlaybackVideo(attributes As List(Of HighScoreAttribute))
         If attributes IsNot Nothing AndAlso attributes.Count > 0 Then
             Me.ClosePlayBackWindow()
-            Me._ViewModel.ResearchPeople(attributes, Constants.SystemType.People, True, "")
+            Me._ViewModel.ResearchPeople(attributes, Constants.SystemType.People, False, "")
         End If
     End Sub
 
     Private Sub ResearchPeopleLessMissingResultFromPlaybackVideo(attributes As List(Of HighScoreAttribute))
         If attributes IsNot Nothing AndAlso attributes.Count > 0 Then
             Me.ClosePlayBackWindow()
-            Me._ViewModel.ResearchPeople(attributes, Constants.SystemType.People, False, "")
+            Me._ViewModel.ResearchPeople(attributes, Constants.SystemType.People, True, "")
         End If
     End Sub
 
