@@ -828,8 +828,9 @@ Public Class LiveEventResultControl
 
     Private Async Sub OnChangeAlarmSelectedToNew(sender As Object, e As RoutedEventArgs)
         Try
-            ' With nothing selected, the code goes straight to the restore lines below, which also
-            ' clear the selection.
+            ' With nothing selected, the code goes straight to clearing the selection below. The
+            ' Finally restores the processing state, tab lock and grid on every path, also when an
+            ' update throws.
             If gridLiveResult.SelectedItems.Count > 0 Then
                 Dim maxRows As Integer = Utilities.GetMaxRowsCanSelectToUpdateConfig()
                 ' The limit comes from configuration. For example, with a limit of 50 and 51 rows
@@ -849,13 +850,14 @@ Public Class LiveEventResultControl
                     Await Task.Delay(500)
                 Next
             End If
-            DirectCast(Me.DataContext, LiveEventResultViewModel).IsDisplayMessageProcessing = False
-            DirectCast(Me.DataContext, LiveEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
-            gridLiveResult.IsEnabled = True
             ' Clears the selection once the update finishes.
             gridLiveResult.SelectedIndex = -1
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+        Finally
+            DirectCast(Me.DataContext, LiveEventResultViewModel).IsDisplayMessageProcessing = False
+            DirectCast(Me.DataContext, LiveEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
+            gridLiveResult.IsEnabled = True
         End Try
     End Sub
 
@@ -876,12 +878,13 @@ Public Class LiveEventResultControl
                     Await Task.Delay(500)
                 Next
             End If
-            DirectCast(Me.DataContext, LiveEventResultViewModel).IsDisplayMessageProcessing = False
-            DirectCast(Me.DataContext, LiveEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
-            gridLiveResult.IsEnabled = True
             gridLiveResult.SelectedIndex = -1
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+        Finally
+            DirectCast(Me.DataContext, LiveEventResultViewModel).IsDisplayMessageProcessing = False
+            DirectCast(Me.DataContext, LiveEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
+            gridLiveResult.IsEnabled = True
         End Try
     End Sub
 
@@ -902,12 +905,13 @@ Public Class LiveEventResultControl
                     Await Task.Delay(500)
                 Next
             End If
-            DirectCast(Me.DataContext, LiveEventResultViewModel).IsDisplayMessageProcessing = False
-            DirectCast(Me.DataContext, LiveEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
-            gridLiveResult.IsEnabled = True
             gridLiveResult.SelectedIndex = -1
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+        Finally
+            DirectCast(Me.DataContext, LiveEventResultViewModel).IsDisplayMessageProcessing = False
+            DirectCast(Me.DataContext, LiveEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
+            gridLiveResult.IsEnabled = True
         End Try
     End Sub
 

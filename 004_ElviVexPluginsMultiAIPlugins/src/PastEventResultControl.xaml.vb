@@ -362,7 +362,8 @@ Partial Public Class PastEventResultControl
             If gridAlarmResult.SelectedItems.Count > 0 Then
                 Dim maxRows As Integer = Utilities.GetMaxRowsCanSelectToUpdateConfig()
                 ' The limit is checked before any alarm changes, so an oversize selection changes
-                ' nothing and leaves the grid and tab state as they were.
+                ' nothing; the Finally only sets the grid and tab state to the idle values they
+                ' already hold.
                 If gridAlarmResult.SelectedItems.Count > maxRows Then
                     Utilities.ShowMessageBox(New MessageBoxUI(String.Format(My.Resources.LimitAlarmSelectMessage, maxRows), String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True), False, True, 1)
                     Exit Sub
@@ -381,14 +382,16 @@ Partial Public Class PastEventResultControl
                     Await Task.Delay(500)
                 Next
             End If
-            ' This reset also runs when nothing was selected. SelectedIndex -1 clears the
-            ' selection once the batch ends.
-            CType(Me.DataContext, PastEventResultViewModel).IsDisplayMessageProcessing = False
-            CType(Me.DataContext, PastEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
+            ' This also runs when nothing was selected. SelectedIndex -1 clears the selection once
+            ' the batch ends; the Finally restores the processing state, tab lock and grid on every
+            ' path, also when an update throws.
             gridAlarmResult.SelectedIndex = -1
-            gridAlarmResult.IsEnabled = True
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+        Finally
+            CType(Me.DataContext, PastEventResultViewModel).IsDisplayMessageProcessing = False
+            CType(Me.DataContext, PastEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
+            gridAlarmResult.IsEnabled = True
         End Try
     End Sub
 
@@ -408,12 +411,13 @@ Partial Public Class PastEventResultControl
                     Await Task.Delay(500)
                 Next
             End If
-            CType(Me.DataContext, PastEventResultViewModel).IsDisplayMessageProcessing = False
-            CType(Me.DataContext, PastEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
-            gridAlarmResult.IsEnabled = True
             gridAlarmResult.SelectedIndex = -1
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+        Finally
+            CType(Me.DataContext, PastEventResultViewModel).IsDisplayMessageProcessing = False
+            CType(Me.DataContext, PastEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
+            gridAlarmResult.IsEnabled = True
         End Try
     End Sub
 
@@ -433,12 +437,13 @@ Partial Public Class PastEventResultControl
                     Await Task.Delay(500)
                 Next
             End If
-            CType(Me.DataContext, PastEventResultViewModel).IsDisplayMessageProcessing = False
-            CType(Me.DataContext, PastEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
             gridAlarmResult.SelectedIndex = -1
-            gridAlarmResult.IsEnabled = True
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
+        Finally
+            CType(Me.DataContext, PastEventResultViewModel).IsDisplayMessageProcessing = False
+            CType(Me.DataContext, PastEventResultViewModel)._EventMonitorViewModel.IsLockedTab = True
+            gridAlarmResult.IsEnabled = True
         End Try
     End Sub
 
