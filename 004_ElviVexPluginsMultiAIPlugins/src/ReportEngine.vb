@@ -144,8 +144,9 @@ Public Class ReportEngine
     ''' <summary>
     ''' Prefixes an apostrophe when the value starts with =, +, - or @, so a spreadsheet reads it as
     ''' text rather than a formula. Example: "-5" becomes "'-5", and the "-" placeholder becomes
-    ''' "'-". Only the first character is checked. An empty string comes back unchanged. A null
-    ''' source throws on StartsWith.
+    ''' "'-". Only the first character is checked. Each double quote is doubled, so the value stays
+    ''' one field inside the quotes its callers put around it. An empty string comes back
+    ''' unchanged. A null source throws on StartsWith.
     ''' </summary>
     Public Function RemoveCSVInjection(ByVal source As String) As String
         Dim result As String = source
@@ -157,7 +158,7 @@ Public Class ReportEngine
                 Exit For
             End If
         Next
-        Return result
+        Return result.Replace("""", """""")
     End Function
 
     ''' <summary>
@@ -212,7 +213,7 @@ Public Class ReportEngine
                             Dim faceItem = FaceRegistedItems.FirstOrDefault(Function(a) a.matching_list_id.Equals(ThumbnailItems.Key))
                             If faceItem IsNot Nothing Then
                                 faceName = $"{faceItem.FirstName} {faceItem.LastName}"
-                                csvStream.Write($"""{RemoveCSVInjection(faceName).Replace("""", """""")}""")
+                                csvStream.Write($"""{RemoveCSVInjection(faceName)}""")
                                 csvStream.Write(",")
                                 csvStream.Write(ThumbnailItems.Value.Sum())
                                 csvStream.Write(",")
@@ -984,12 +985,12 @@ Public Class ReportEngine
                     For Each resultItem In results
                         Dim csvFormat = New ReportCsvFormat With
                         {
-                            .CameraName = $"""{RemoveCSVInjection(resultItem.CameraInfo.CameraName).Replace("""", """""")}""",
-                            .EventName = $"""{RemoveCSVInjection(resultItem.EventName).Replace("""", """""")}""",
+                            .CameraName = $"""{RemoveCSVInjection(resultItem.CameraInfo.CameraName)}""",
+                            .EventName = $"""{RemoveCSVInjection(resultItem.EventName)}""",
                             .EventTime = $"""{resultItem.DateItem.ToString("yyyy/MM/dd HH:mm:ss")}""",
-                            .Similarity = $"""{RemoveCSVInjection(If(Not String.IsNullOrEmpty(resultItem.Similarity), resultItem.Similarity, "-")).Replace("""", """""")}""",
+                            .Similarity = $"""{RemoveCSVInjection(If(Not String.IsNullOrEmpty(resultItem.Similarity), resultItem.Similarity, "-"))}""",
                             .Details =
-                                $"""{RemoveCSVInjection(If(Not String.IsNullOrEmpty(resultItem.Details), resultItem.Details.Replace(Environment.NewLine, ","), "-")).Replace("""", """""")}"""
+                                $"""{RemoveCSVInjection(If(Not String.IsNullOrEmpty(resultItem.Details), resultItem.Details.Replace(Environment.NewLine, ","), "-"))}"""
                         }
                         _ReportCsvSearch.Add(csvFormat)
                     Next
@@ -1138,7 +1139,7 @@ Public Class ReportEngine
                         Dim reportCsvItem = New ReportCsvFormat With
                         {
                             .CameraName =
-                                $"""{RemoveCSVInjection(CameraSearchModel.CameraInfoList.FirstOrDefault(Function(a) a.CameraId.Equals(ThumbnailItems.Key)).CameraName).Replace("""", """""")}""",
+                                $"""{RemoveCSVInjection(CameraSearchModel.CameraInfoList.FirstOrDefault(Function(a) a.CameraId.Equals(ThumbnailItems.Key)).CameraName)}""",
                             .CameraSearchByHour = ThumbnailItems.Value,
                             .CameraSearchCount = ThumbnailItems.Value.Sum
                         }
@@ -1169,7 +1170,7 @@ Public Class ReportEngine
                             Dim faceName = $"{faceItem.FirstName} {faceItem.LastName} "
                             Dim reportCsvItem = New ReportCsvFormat With
                             {
-                                .CameraName = $"""{RemoveCSVInjection(faceName).Replace("""", """""")}""",
+                                .CameraName = $"""{RemoveCSVInjection(faceName)}""",
                                 .CameraSearchByHour = ThumbnailItems.Value,
                                 .CameraSearchCount = ThumbnailItems.Value.Sum
                             }
