@@ -183,20 +183,16 @@ Public Class ASM300Snapshot
             Dim y As Integer = (top - (CanvasImage.ActualHeight - SnapshotImage.ActualHeight) / 2.0) / SnapshotImage.ActualHeight * _BitmapSource.PixelHeight
             Dim w As Integer = Math.Abs(_SelectRectWidth) / SnapshotImage.ActualWidth * _BitmapSource.PixelWidth
             Dim h As Integer = Math.Abs(_SelectRectHeight) / SnapshotImage.ActualHeight * _BitmapSource.PixelHeight
-            Dim right As Integer = Math.Min(x + w, _BitmapSource.PixelWidth)
-            Dim bottom As Integer = Math.Min(y + h, _BitmapSource.PixelHeight)
-            x = Math.Max(x, 0)
-            y = Math.Max(y, 0)
-            w = right - x
-            h = bottom - y
-            If w <= 0 Or h <= 0 Then
+            ' Only the part of the selection that lies on the frame is cropped.
+            Dim area As Rect = Rect.Intersect(New Rect(x, y, w, h), New Rect(0, 0, _BitmapSource.PixelWidth, _BitmapSource.PixelHeight))
+            If area.IsEmpty OrElse area.Width = 0 OrElse area.Height = 0 Then
                 Utilities.ShowMessageBox(New MessageBoxUI(My.Resources.SnapshotSelectImageArea, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, False), False, True, 1.0)
                 Return
             End If
 
             ' Replaces _BitmapSource, so the clipboard, file and print branches below all use the
             ' cropped frame.
-            _BitmapSource = New CroppedBitmap(_BitmapSource, New Int32Rect(x, y, w, h))
+            _BitmapSource = New CroppedBitmap(_BitmapSource, New Int32Rect(area.X, area.Y, area.Width, area.Height))
         End If
 
         If radioBtnClipboard.IsChecked Then

@@ -185,20 +185,16 @@ Partial Public Class GenetecSnapshot
                 Dim cropH As Integer = (_SelectRectHeight / SnapshotImage.ActualHeight) * _BitmapSource.Height
 
 
-                Dim cropRight As Integer = Math.Min(cropX + cropW, _BitmapSource.PixelWidth)
-                Dim cropBottom As Integer = Math.Min(cropY + cropH, _BitmapSource.PixelHeight)
-                cropX = Math.Max(cropX, 0)
-                cropY = Math.Max(cropY, 0)
-                cropW = cropRight - cropX
-                cropH = cropBottom - cropY
-                If cropW <= 0 OrElse cropH <= 0 Then
+                ' Only the part of the selection that lies on the frame is cropped.
+                Dim cropArea As Rect = Rect.Intersect(New Rect(cropX, cropY, cropW, cropH), New Rect(0, 0, _BitmapSource.PixelWidth, _BitmapSource.PixelHeight))
+                If cropArea.IsEmpty OrElse cropArea.Width = 0 OrElse cropArea.Height = 0 Then
                     Dim areaMessageBox = New MessageBoxUI(My.Resources.Resources.SnapshotSelectImageArea, String.Empty, Constants.MessageLayoutType.OKLayout, Nothing, True)
                     areaMessageBox.ShowDialog()
                     Return
                 End If
                 ' This replaces _BitmapSource, so from here on the uncropped frame is no longer
                 ' held in this field.
-                _BitmapSource = New CroppedBitmap(_BitmapSource, New Int32Rect(cropX, cropY, cropW, cropH))
+                _BitmapSource = New CroppedBitmap(_BitmapSource, New Int32Rect(cropArea.X, cropArea.Y, cropArea.Width, cropArea.Height))
             End If
         End If
 
