@@ -137,7 +137,7 @@ Public Class ConditionSearchControl
             Dim value As Integer
             ' Example: current text "10" plus "5" typed at the end parses as 105 and is rejected;
             ' "9" plus "5" gives 95 and is accepted. Selected text is replaced by the typed text.
-            Integer.TryParse(txtTarget.Text.Remove(txtTarget.SelectionStart, txtTarget.SelectionLength).Insert(txtTarget.SelectionStart, e.Text), value)
+            Integer.TryParse(Utilities.GetTextAfterInput(txtTarget, e.Text), value)
             outOfRange = IIf(value <= 100, False, True)
         End If
         ' Input is rejected if it contains a non-digit or would push the value above 100.

@@ -130,7 +130,7 @@ Partial Public Class InformationRegistrationWindow
         Dim isUpperBoundInput As Boolean = False
         If Not String.IsNullOrWhiteSpace(e.Text) AndAlso Not String.IsNullOrWhiteSpace(textboxProtect.Text) Then
             Dim tmpValue As Integer
-            Integer.TryParse(textboxProtect.Text.Remove(textboxProtect.SelectionStart, textboxProtect.SelectionLength).Insert(textboxProtect.SelectionStart, e.Text), tmpValue)
+            Integer.TryParse(Utilities.GetTextAfterInput(textboxProtect, e.Text), tmpValue)
             isUpperBoundInput = CBool(IIf(tmpValue <= 100, False, True))
         End If
         e.Handled = System.Text.RegularExpressions.Regex.IsMatch(e.Text, "[^0-9]+") Or isUpperBoundInput

@@ -108,7 +108,7 @@ Partial Public Class PreferenceControl
                 Dim dCheckNewPort As Integer
                 ' The check places the typed text at the caret, replacing any selection. For example,
                 ' "6553" plus "6" at the end gives 65536, which is above 65535 and is rejected.
-                Integer.TryParse(myTextBox.Text.Remove(myTextBox.SelectionStart, myTextBox.SelectionLength).Insert(myTextBox.SelectionStart, e.Text), dCheckNewPort)
+                Integer.TryParse(Utilities.GetTextAfterInput(myTextBox, e.Text), dCheckNewPort)
                 bIsPortInvalid = CBool(IIf(dCheckNewPort <= 65535, False, True))
             End If
         End If

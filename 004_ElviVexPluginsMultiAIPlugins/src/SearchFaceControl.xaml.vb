@@ -357,7 +357,7 @@ Public Class SearchFaceControl
         If Not String.IsNullOrWhiteSpace(e.Text) AndAlso
            Not String.IsNullOrWhiteSpace(inputTextBox.Text) Then
             Dim oldValue As Integer
-            Integer.TryParse(inputTextBox.Text.Remove(inputTextBox.SelectionStart, inputTextBox.SelectionLength).Insert(inputTextBox.SelectionStart, e.Text), oldValue)
+            Integer.TryParse(Utilities.GetTextAfterInput(inputTextBox, e.Text), oldValue)
             invalidToNumber = IIf(oldValue <= 100, False, True)
         End If
         e.Handled = Regex.IsMatch(e.Text, "[^0-9]+") Or invalidToNumber

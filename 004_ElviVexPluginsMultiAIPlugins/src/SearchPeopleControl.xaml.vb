@@ -411,7 +411,7 @@ Public Class SearchPeopleControl
         Dim isDisableText As Boolean = False
         If Not String.IsNullOrWhiteSpace(e.Text) AndAlso Not String.IsNullOrWhiteSpace(thresholedItem.Text) Then
             Dim _value As Integer
-            Integer.TryParse(thresholedItem.Text.Remove(thresholedItem.SelectionStart, thresholedItem.SelectionLength).Insert(thresholedItem.SelectionStart, e.Text), _value)
+            Integer.TryParse(Utilities.GetTextAfterInput(thresholedItem, e.Text), _value)
             isDisableText = IIf(_value <= 100, False, True)
         End If
         e.Handled = Regex.IsMatch(e.Text, "[^0-9]+") Or isDisableText

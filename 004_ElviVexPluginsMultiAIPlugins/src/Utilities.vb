@@ -772,6 +772,14 @@ Public Module Utilities
     End Function
 
     ''' <summary>
+    ''' The box's text as it will read once the typed text takes the place of the selection at the
+    ''' caret. Example: "10" with "5" typed at the end reads "105".
+    ''' </summary>
+    Public Function GetTextAfterInput(textBox As System.Windows.Controls.TextBox, input As String) As String
+        Return textBox.Text.Remove(textBox.SelectionStart, textBox.SelectionLength).Insert(textBox.SelectionStart, input)
+    End Function
+
+    ''' <summary>
     ''' Opens the export window for the recorder's camera at its play date. In Genetec (its recording
     ''' page sets the engine) the camera, whose ID is its Genetec entity's, is exported from the
     ''' archive instead: the download is queued and the download tray's list opens.
