@@ -732,9 +732,7 @@ Public Class PluginSetupViewModel
             End If
         Catch ex As Exception
             Logger.WriteException(ex, MethodBase.GetCurrentMethod().Name)
-            If (TypeOf ex Is WebException AndAlso DirectCast(ex, WebException).Response IsNot Nothing) Then
-                DirectCast(ex, WebException).Response.Close()
-            End If
+            TryCast(ex, WebException)?.Response?.Close()
         End Try
         Return Nothing
     End Function
